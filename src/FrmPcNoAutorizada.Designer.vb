@@ -1,0 +1,6 @@
+Partial Class FrmPcNoAutorizada
+    Inherits Form
+
+    Private lblInfo As Label
+
+End Class

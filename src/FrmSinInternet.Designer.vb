@@ -1,0 +1,10 @@
+Partial Class FrmSinInternet
+    Inherits Form
+
+    ' ── Controles internos ──
+    Private lblContador As Label
+    Private lblEstado As Label
+    Private btnReintentar As Button
+    Private tmr As Timer
+
+End Class

@@ -1,0 +1,4 @@
+Partial Class FrmVentas
+    Inherits Callavia.DpiFormBaseOptimized
+
+End Class

@@ -1,0 +1,50 @@
+Partial Class Ventana_Principal
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents ToolsMenu As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents Mesa01 As System.Windows.Forms.Button
+    Friend WithEvents Mesa02 As System.Windows.Forms.Button
+    Friend WithEvents Mesa03 As System.Windows.Forms.Button
+    Friend WithEvents Mesa04 As System.Windows.Forms.Button
+    Friend WithEvents Mesa05 As System.Windows.Forms.Button
+    Friend WithEvents Mesa06 As System.Windows.Forms.Button
+    Friend WithEvents Mesa07 As System.Windows.Forms.Button
+    Friend WithEvents Mesa08 As System.Windows.Forms.Button
+    Friend WithEvents Mesa09 As System.Windows.Forms.Button
+    Friend WithEvents Mesa11 As System.Windows.Forms.Button
+    Friend WithEvents Mesa12 As System.Windows.Forms.Button
+    Friend WithEvents Mesa13 As System.Windows.Forms.Button
+    Friend WithEvents Mesa14 As System.Windows.Forms.Button
+    Friend WithEvents Mesa15 As System.Windows.Forms.Button
+    Friend WithEvents Mesa16 As System.Windows.Forms.Button
+    Friend WithEvents Mesa17 As System.Windows.Forms.Button
+    Friend WithEvents Mesa18 As System.Windows.Forms.Button
+    Friend WithEvents Mesa19 As System.Windows.Forms.Button
+    Friend WithEvents Mesa10 As System.Windows.Forms.Button
+    Friend WithEvents Mesa20 As System.Windows.Forms.Button
+    Friend WithEvents Mesa00 As System.Windows.Forms.Button
+    Friend WithEvents Lista_Domicilios As System.Windows.Forms.DataGridView
+    Friend WithEvents Confirmado As System.Windows.Forms.Button
+    Friend WithEvents Domicilio_Pendiente As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents Valor_Domicilio As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents Cajon As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ReferenciasToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ProductosToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents Tsp_Insumos As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents Tsp_Insumos_Asigandos As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents Tsp_Inventario As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MovimientosInventarioToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents IngresosToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents FacturasToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents GestionToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents EgresosToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents RubrosEgresosToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator10 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripSeparator9 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ActualizarSoftwareToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents AyudaRemotaToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ClientesToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents CreditosToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents UsuariosToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents UsuariosNewToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+End Class

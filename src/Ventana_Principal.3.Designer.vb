@@ -1,0 +1,53 @@
+Partial Class Ventana_Principal
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents Login As System.Windows.Forms.ToolStripButton
+    Friend WithEvents Txt_Usuario As System.Windows.Forms.TextBox
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents Logo As System.Windows.Forms.PictureBox
+    Friend WithEvents Mesa30 As System.Windows.Forms.Button
+    Friend WithEvents Mesa29 As System.Windows.Forms.Button
+    Friend WithEvents Mesa28 As System.Windows.Forms.Button
+    Friend WithEvents Mesa27 As System.Windows.Forms.Button
+    Friend WithEvents Mesa26 As System.Windows.Forms.Button
+    Friend WithEvents Mesa25 As System.Windows.Forms.Button
+    Friend WithEvents Mesa24 As System.Windows.Forms.Button
+    Friend WithEvents Mesa23 As System.Windows.Forms.Button
+    Friend WithEvents Mesa22 As System.Windows.Forms.Button
+    Friend WithEvents Mesa21 As System.Windows.Forms.Button
+    Friend WithEvents PrintDialog1 As System.Windows.Forms.PrintDialog
+    Friend WithEvents ConfiguracionToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ConfiguracionDesarrolloToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator11 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents Label2 As Label
+    Friend WithEvents Txt_Rol As TextBox
+    Friend WithEvents PanelEntorno As Panel
+    Friend WithEvents LblEntorno As Label
+    Friend WithEvents ChkModoDesarrollo As CheckBox
+    Friend WithEvents Mesa50 As Button
+    Friend WithEvents Mesa49 As Button
+    Friend WithEvents Mesa48 As Button
+    Friend WithEvents Mesa47 As Button
+    Friend WithEvents Mesa46 As Button
+    Friend WithEvents Mesa45 As Button
+    Friend WithEvents Mesa44 As Button
+    Friend WithEvents Mesa43 As Button
+    Friend WithEvents Mesa42 As Button
+    Friend WithEvents Mesa41 As Button
+    Friend WithEvents Mesa40 As Button
+    Friend WithEvents Mesa39 As Button
+    Friend WithEvents Mesa38 As Button
+    Friend WithEvents Mesa37 As Button
+    Friend WithEvents Mesa36 As Button
+    Friend WithEvents Mesa35 As Button
+    Friend WithEvents Mesa34 As Button
+    Friend WithEvents Mesa33 As Button
+    Friend WithEvents Mesa32 As Button
+    Friend WithEvents Mesa31 As Button
+    Friend WithEvents VerificacionInventarioToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents Configuracion_InventarioToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator12 As ToolStripSeparator
+    Friend WithEvents FidelizacionToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator13 As ToolStripSeparator
+    Friend WithEvents ProgresoToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+End Class
