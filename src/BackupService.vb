@@ -134,7 +134,7 @@ Public Class BackupService
             Dim backupFiles() As String = Directory.GetFiles(_backupPath, "*.bak")
             
             For Each backupFile As String In backupFiles
-                Dim fileInfo As New FileInfo(backupFile)
+                Dim fileInfo As New System.IO.FileInfo(backupFile)
                 Dim backupInfo As New BackupInfo() With {
                     .FilePath = backupFile,
                     .FileName = fileInfo.Name,

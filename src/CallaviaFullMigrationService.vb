@@ -228,14 +228,9 @@ Public Class CallaviaFullMigrationService
 
         ' Filtrar: solo columnas que existen en SQLite
         Dim validColumns As New List(Of Tuple(Of String, String)) ' (AccessCol, SQLiteCol)
-        ' The Access ID is dropped unless the column map renames it, to legacy_access_id for
-        ' Egresos, Creditos, Arqueo, Rubros and Movimientos_Inventario. SQLite gives every row a
-        ' new id.
+        ' The Access ID is kept as the SQLite id unless the column map renames it, to
+        ' legacy_access_id for Egresos, Creditos, Arqueo, Rubros and Movimientos_Inventario.
         For Each col As DataColumn In dt.Columns
-            ' Skip ID column (use auto-increment in SQLite)
-            If col.ColumnName.Equals("ID", StringComparison.OrdinalIgnoreCase) AndAlso Not colMap.ContainsKey(col.ColumnName) Then
-                Continue For
-            End If
             Dim sqliteColName = col.ColumnName
             If colMap.ContainsKey(col.ColumnName) Then sqliteColName = colMap(col.ColumnName)
 
@@ -632,6 +627,7 @@ Public Class CallaviaFullMigrationService
             Case "INSUMOS"
                 map("Insumo") = "nombre"
                 map("Grupo") = "grupo"
+                map("Inventario_Directo") = "inventariable"
 
             Case "INSUMOS_ASIGNADOS"
                 map("Cantidad") = "cantidad"
@@ -642,6 +638,7 @@ Public Class CallaviaFullMigrationService
 
             Case "MESA"
                 map("Producto") = "nombre_producto"
+                map("ID") = "producto_id"
 
             Case "USUARIOS"
                 map("Nombre") = "nombre"
@@ -1263,7 +1260,7 @@ Public Class CallaviaFullMigrationService
             '    Trata de usar un usuario activo; si no hay, el de menor id; si no hay ninguno, skip.
             Dim usuarioFallbackId As Integer = 0
             ' A NULL activo counts as active. The lowest matching id is taken.
-            Using cmd As New SQLiteCommand("SELECT id FROM usuarios WHERE COALESCE(activo, 1) = 1 ORDER BY id LIMIT 1", conn)
+            Using cmd As New SQLiteCommand("SELECT id FROM usuarios WHERE COALESCE(activo, 'Si') IN ('Si', '1') ORDER BY id LIMIT 1", conn)
                 Dim raw = cmd.ExecuteScalar()
                 If raw IsNot Nothing AndAlso Not IsDBNull(raw) Then usuarioFallbackId = Convert.ToInt32(raw)
             End Using

@@ -92,7 +92,7 @@ Public NotInheritable Class CapacitacionV15Service
                 cn.Open()
                 Using cmd As New SQLiteCommand(
                     "SELECT documento, COALESCE(NULLIF(nombre_completo,''), nombre) AS nombre " &
-                    "FROM usuarios WHERE activo = 1 AND documento IS NOT NULL AND documento <> '' " &
+                    "FROM usuarios WHERE activo IN (1, 'Si') AND documento IS NOT NULL AND documento <> '' " &
                     "ORDER BY nombre", cn)
                     Using dr = cmd.ExecuteReader()
                         While dr.Read()

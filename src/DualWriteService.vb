@@ -431,7 +431,7 @@ Public Class DualWriteService
             conn.Open()
             Using trans As SQLiteTransaction = conn.BeginTransaction()
                 Try
-                    For Each sql In statements
+                    For Each sql As String In statements
                         If Not String.IsNullOrWhiteSpace(sql) Then
                             Using cmd As New SQLiteCommand(sql, conn, trans)
                                 cmd.ExecuteNonQuery()

@@ -21,7 +21,7 @@ Public Module FormularioDataGridView
     ''' <param name="grid">DataGridView que contiene las columnas</param>
     ''' <param name="columnas">Nombres de las columnas a formatear</param>
     ''' <remarks>Sustituye el uso de la función "AplicarFormatoMoneda" de la librería CallaviaCM_Forms.dll</remarks>
-    Public Sub AplicarFormatoMoneda_dgv(ByVal grid As DataGridView, ByVal columnas As String())
+    Public Sub AplicarFormatoMoneda_dgv(ByVal grid As DataGridView, ByVal ParamArray columnas As String())
         For Each columna As String In columnas
             If grid.Columns.Contains(columna) Then
                 grid.Columns(columna).DefaultCellStyle.Format = "c0"
@@ -33,7 +33,7 @@ Public Module FormularioDataGridView
     ''' </summary>
     ''' <param name="grid">DataGridView que contiene las columnas</param>
     ''' <param name="columnas">Nombres de las columnas a formatear</param>
-    Public Sub AplicarFormatoHora_dgv(ByVal grid As DataGridView, ByVal columnas As String())
+    Public Sub AplicarFormatoHora_dgv(ByVal grid As DataGridView, ByVal ParamArray columnas As String())
         For Each columna As String In columnas
             If grid.Columns.Contains(columna) Then
                 grid.Columns(columna).DefaultCellStyle.Format = "hh:mm tt"
@@ -45,7 +45,7 @@ Public Module FormularioDataGridView
     ''' </summary>
     ''' <param name="grid">DataGridView que contiene las columnas</param>
     ''' <param name="columnas">Nombres de las columnas a formatear</param>
-    Public Sub AplicarFormatoFecha_dgv(ByVal grid As DataGridView, ByVal columnas As String())
+    Public Sub AplicarFormatoFecha_dgv(ByVal grid As DataGridView, ByVal ParamArray columnas As String())
         For Each columna As String In columnas
             If grid.Columns.Contains(columna) Then
                 grid.Columns(columna).DefaultCellStyle.Format = "dd/MM/yyyy"
@@ -84,7 +84,7 @@ Public Module FormularioDataGridView
     ''' <param name="grid">DataGridView a configurar</param>
     ''' <param name="columnasOcultas">Nombres de las columnas a ocultar</param>
     ''' <remarks>Sustituye el uso de la función "OcultarColumnas" de la librería CallaviaCM_Forms.dll</remarks>
-    Public Sub ConfigurarVisibilidadColumnas_dgv(ByVal grid As DataGridView, ByVal columnasOcultas As String())
+    Public Sub ConfigurarVisibilidadColumnas_dgv(ByVal grid As DataGridView, ByVal ParamArray columnasOcultas As String())
         For Each columna As String In columnasOcultas
             If grid.Columns.Contains(columna) Then
                 grid.Columns(columna).Visible = False
@@ -97,7 +97,7 @@ Public Module FormularioDataGridView
     ''' <param name="grid">DataGridView a configurar</param>
     ''' <param name="columnasReadOnly">Nombres de las columnas a establecer como solo lectura</param>
     ''' <remarks>Sustituye el uso de la función "ColumnasReadOnly_dgv" de la librería CallaviaCM_Forms.dll</remarks>
-    Public Sub ConfigurarColumnasReadOnly_dgv(ByVal grid As DataGridView, ByVal columnasReadOnly As String())
+    Public Sub ConfigurarColumnasReadOnly_dgv(ByVal grid As DataGridView, ByVal ParamArray columnasReadOnly As String())
         For Each columna As String In columnasReadOnly
             If grid.Columns.Contains(columna) Then
                 grid.Columns(columna).ReadOnly = True
@@ -126,7 +126,7 @@ Public Module FormularioDataGridView
     ''' </summary>
     ''' <param name="grid">DataGridView a configurar</param>
     ''' <param name="columnasCentradas">Nombres de las columnas a centrar</param>
-    Public Sub ConfigurarAlineacionColumnas_dgv(ByVal grid As DataGridView, ByVal columnasCentradas As String())
+    Public Sub ConfigurarAlineacionColumnas_dgv(ByVal grid As DataGridView, ByVal ParamArray columnasCentradas As String())
         For Each columna As String In columnasCentradas
             If grid.Columns.Contains(columna) Then
                 grid.Columns(columna).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter

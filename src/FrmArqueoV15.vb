@@ -1162,13 +1162,13 @@ Public Class FrmArqueoV15
             _tCreditos = EscalarDecimal("SELECT COALESCE(SUM(total),0) FROM ventas " &
                 "WHERE date(fecha)='{F}' AND lower(COALESCE(estado,''))='credito'", f)
             ' Abonos de crédito: en efectivo SUMAN a ingresos, por transferencia a transferencias.
-            _tIngresos += EscalarDecimal("SELECT COALESCE(SUM(monto),0) FROM creditos " &
-                "WHERE date(fecha)='{F}' AND lower(COALESCE(estado,'')) IN ('abono','efectivo-parcial')", f)
+            _tIngresos += EscalarDecimal("SELECT COALESCE(SUM(monto),0) FROM credito_abono " &
+                "WHERE date(fecha_abono)='{F}' AND anulado=0 AND lower(COALESCE(metodo_pago,''))='efectivo'", f)
             ' Cash abonos were added to _tIngresos just above and transfer abonos are added here,
             ' both after the lists were loaded. The card totals can therefore exceed the sum of
             ' the rows in the grids.
-            _tTransfer += EscalarDecimal("SELECT COALESCE(SUM(monto),0) FROM creditos " &
-                "WHERE date(fecha)='{F}' AND lower(COALESCE(estado,'')) IN ('transferencia-parcial','abono-transferencia')", f)
+            _tTransfer += EscalarDecimal("SELECT COALESCE(SUM(monto),0) FROM credito_abono " &
+                "WHERE date(fecha_abono)='{F}' AND anulado=0 AND lower(COALESCE(metodo_pago,''))<>'efectivo'", f)
 
             ' Panel externo: ingresos por transferencia/crédito y egresos externos.
             CargarLista(_gridIngresosExt, _lblAnulIngresosExt,

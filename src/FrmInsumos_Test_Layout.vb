@@ -1,6 +1,6 @@
 Option Compare Text
 
-Imports Callavia.Application.Commands
+Imports Callavia.ApplicationLayer.Commands
 Imports Callavia.Core.Commands
 Imports Callavia.Infrastructure.Commands
 Imports Callavia.Infrastructure.Extensions
@@ -1060,7 +1060,7 @@ Partial Public Class FrmInsumos_Test_Layout
                                        If _commandBus IsNot Nothing Then
                                            ' The command carries the trimmed text. The local
                                            ' filter below runs whether or not a bus exists.
-                                           Dim cmd As New Callavia.Application.Commands.SearchItemsCommand(TxtBuscar.Text.Trim())
+                                           Dim cmd As New Callavia.ApplicationLayer.Commands.SearchItemsCommand(TxtBuscar.Text.Trim())
                                            _commandBus.Send(cmd)
                                        End If
 

@@ -3,22 +3,27 @@ Option Compare Text
 Imports System.Data.OleDb
 Imports System.Data
 
-Public Class FrmLogin_Legacy
+Public Class FrmLoginNew
     Private Sub Frm_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Dim Usuario_Actual As String = String.Empty
         Dim Rol_Actual As String = String.Empty
 
         Usuario = Usuario_Actual
+        AplicarColoresTema()
+        LlenarCombo()
+    End Sub
+    Public Sub AplicarColoresTema()
         Me.BackColor = Color_Fondo
+        Cerrar.UseVisualStyleBackColor = False
         Cerrar.ForeColor = Color_Label
         Cerrar.BackColor = Color_Form
+        Confirmar.UseVisualStyleBackColor = False
         Confirmar.ForeColor = Color_Label
         Confirmar.BackColor = Color_Form
         Label1.BackColor = Color_Form
         Label2.BackColor = Color_Form
         Label1.ForeColor = Color_Label
         Label2.ForeColor = Color_Label
-        LlenarCombo()
     End Sub
     Private Sub LlenarCombo()
         Instruccion = "SELECT Nombre FROM Usuarios WHERE Rol <> 'Basico'"

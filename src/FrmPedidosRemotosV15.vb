@@ -52,6 +52,7 @@ Public Class FrmPedidosRemotosV15
             If Not Directory.Exists(carpeta) Then Directory.CreateDirectory(carpeta)
             Using conn As New Data.SQLite.SQLiteConnection(_connStr)
                 conn.Open()
+                CallaviaSQLiteSchema.ApplySchema(conn)
                 Using cmd As New Data.SQLite.SQLiteCommand(conn)
                     ' sync_id is UNIQUE. The sync checks for an existing row before inserting so
                     ' that a repeated order is skipped rather than failing.
@@ -602,19 +603,23 @@ Public Class FrmPedidosRemotosV15
         If String.IsNullOrEmpty(_businessId) OrElse _businessId = "default" Then
             Throw New InvalidOperationException("Business ID no configurado. Ve a Config Desarrollo > Conexion, o configura Business_Id en la BD.")
         End If
+        Return Await DescargarPedidosAsync(_apiBaseUrl, _apiKey, _businessId, _connStr)
+    End Function
 
+    ' Tambien la usa RemoteOrderService en cada poll; nuevos recibe el id local de cada pedido importado.
+    Friend Shared Async Function DescargarPedidosAsync(apiBaseUrl As String, apiKey As String, businessId As String, connStr As String, Optional nuevos As List(Of Long) = Nothing) As Task(Of Integer)
         Dim json As String
         Using httpClient As New Net.Http.HttpClient()
             ' When the 15 s timeout is hit, GetAsync throws. The error reaches the button handler
             ' and is shown in its message box.
             httpClient.Timeout = TimeSpan.FromSeconds(15)
-            If Not String.IsNullOrEmpty(_apiKey) Then
-                httpClient.DefaultRequestHeaders.Add("Authorization", $"Bearer {_apiKey}")
+            If Not String.IsNullOrEmpty(apiKey) Then
+                httpClient.DefaultRequestHeaders.Add("Authorization", $"Bearer {apiKey}")
             End If
 
             ' One request with pageSize=50, so each click imports at most 50 orders from the first
             ' page of results.
-            Dim url As String = $"{_apiBaseUrl.TrimEnd("/"c)}/api/sync/ordenes?businessId={_businessId}&pageSize=50"
+            Dim url As String = $"{apiBaseUrl.TrimEnd("/"c)}/api/sync/ordenes?businessId={businessId}&pageSize=50"
             Dim response As Net.Http.HttpResponseMessage = Await httpClient.GetAsync(url)
             If Not response.IsSuccessStatusCode Then
                 ' The response body is included so that the server's own error text reaches the
@@ -635,7 +640,7 @@ Public Class FrmPedidosRemotosV15
             Dim items As JsonElement = Nothing
             If Not data.TryGetProperty("items", items) Then Return 0
 
-            Using conn As New SQLiteConnection(_connStr)
+            Using conn As New SQLiteConnection(connStr)
                 conn.Open()
                 For Each elem As JsonElement In items.EnumerateArray()
                     Dim orden As JsonElement = Nothing
@@ -704,6 +709,7 @@ Public Class FrmPedidosRemotosV15
 
                             tx.Commit()
                             importados += 1
+                            nuevos?.Add(pedidoId)
                         Catch
                             tx.Rollback()
                             Throw

@@ -253,7 +253,7 @@ Public Class FrmSinInternet
     Private Shared Function TieneConexion() As Boolean
         Try
             Dim ping As New Ping()
-            Dim reply = ping.Send("8.8.8.8", 4000)
+            Dim reply = ping.Send(LocalConfigurationService.Instance.GetValue("HostVerificacionInternet", "8.8.8.8").ToString(), 4000)
             If reply.Status = IPStatus.Success Then Return True
         Catch
         End Try

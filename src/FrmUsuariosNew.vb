@@ -1501,7 +1501,7 @@ Public Class FrmUsuariosNew
 
             Try
                 ' Usar el PermissionService para cargar permisos desde la base de datos
-                Dim permissionsResult = Await Services.DependencyContainer.Instance.Resolve(Of Services.PermissionService)().LoadUserPermissionsAsync(_currentUser.Username)
+                Dim permissionsResult = Await DependencyContainer.Instance.Resolve(Of PermissionService)().LoadUserPermissionsAsync(_currentUser.Username)
 
                 If permissionsResult IsNot Nothing AndAlso permissionsResult.Rows.Count > 0 Then
                     Dim permissionsRow = permissionsResult.Rows(0)

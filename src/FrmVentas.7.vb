@@ -49,22 +49,22 @@ Partial Public Class FrmVentas
                 .HorizontalAlignment = Element.ALIGN_CENTER
         }
 
-            Dim parEmpresa As New Paragraph(nombreEmpresa, New Font(Font.FontFamily.HELVETICA, 18, Font.BOLD)) With {
+            Dim parEmpresa As New Paragraph(nombreEmpresa, New Font(iTextSharp.text.Font.HELVETICA, 18, iTextSharp.text.Font.BOLD)) With {
                 .Alignment = Element.ALIGN_CENTER
         }
             centroCell.AddElement(parEmpresa)
 
-            Dim parAsesoriaEmpresarial As New Paragraph("Asesoría Empresarial", New Font(Font.FontFamily.HELVETICA, 12, Font.NORMAL, colorTextoAdicional)) With {
+            Dim parAsesoriaEmpresarial As New Paragraph("Asesoría Empresarial", New Font(iTextSharp.text.Font.HELVETICA, 12, iTextSharp.text.Font.NORMAL, colorTextoAdicional)) With {
                 .Alignment = Element.ALIGN_CENTER
         }
             centroCell.AddElement(parAsesoriaEmpresarial)
 
-            Dim parDesarrolloSoftware As New Paragraph("Desarrollo de Software", New Font(Font.FontFamily.HELVETICA, 12, Font.NORMAL, colorTextoAdicional)) With {
+            Dim parDesarrolloSoftware As New Paragraph("Desarrollo de Software", New Font(iTextSharp.text.Font.HELVETICA, 12, iTextSharp.text.Font.NORMAL, colorTextoAdicional)) With {
                 .Alignment = Element.ALIGN_CENTER
         }
             centroCell.AddElement(parDesarrolloSoftware)
 
-            Dim parMarketingDigital As New Paragraph("Marketing Digital", New Font(Font.FontFamily.HELVETICA, 12, Font.NORMAL, colorTextoAdicional)) With {
+            Dim parMarketingDigital As New Paragraph("Marketing Digital", New Font(iTextSharp.text.Font.HELVETICA, 12, iTextSharp.text.Font.NORMAL, colorTextoAdicional)) With {
                 .Alignment = Element.ALIGN_CENTER
         }
             centroCell.AddElement(parMarketingDigital)
@@ -81,9 +81,9 @@ Partial Public Class FrmVentas
             tableCasillaSup.SetWidths({1, 1})
             ' Border flags are separate bits, so adding them joins sides. The header keeps its top
             ' and sides, and the two cells below close the box at the bottom.
-            tableCasillaSup.AddCell(New PdfPCell(Fn_CrearCelda("Factura de Venta", New Font(Font.FontFamily.HELVETICA, 12, Font.BOLD), 2, 1, colorFondoPrimeraFila, BaseColor.BLACK, 1)) With {.Border = Rectangle.TOP_BORDER + Rectangle.LEFT_BORDER + Rectangle.RIGHT_BORDER})
-            tableCasillaSup.AddCell(New PdfPCell(Fn_CrearCelda("N°", New Font(Font.FontFamily.HELVETICA, 12, Font.BOLD), 1, 1, BaseColor.WHITE, BaseColor.BLACK, 1)) With {.Border = Rectangle.LEFT_BORDER + Rectangle.BOTTOM_BORDER})
-            tableCasillaSup.AddCell(New PdfPCell(Fn_CrearCelda("12345", New Font(Font.FontFamily.HELVETICA, 12), 1, 1, BaseColor.WHITE, BaseColor.BLACK, 1)) With {.Border = Rectangle.RIGHT_BORDER + Rectangle.BOTTOM_BORDER})
+            tableCasillaSup.AddCell(New PdfPCell(Fn_CrearCelda("Factura de Venta", New Font(iTextSharp.text.Font.HELVETICA, 12, iTextSharp.text.Font.BOLD), 2, 1, colorFondoPrimeraFila, BaseColor.BLACK, 1)) With {.Border = Rectangle.TOP_BORDER + Rectangle.LEFT_BORDER + Rectangle.RIGHT_BORDER})
+            tableCasillaSup.AddCell(New PdfPCell(Fn_CrearCelda("N°", New Font(iTextSharp.text.Font.HELVETICA, 12, iTextSharp.text.Font.BOLD), 1, 1, BaseColor.WHITE, BaseColor.BLACK, 1)) With {.Border = Rectangle.LEFT_BORDER + Rectangle.BOTTOM_BORDER})
+            tableCasillaSup.AddCell(New PdfPCell(Fn_CrearCelda("12345", New Font(iTextSharp.text.Font.HELVETICA, 12), 1, 1, BaseColor.WHITE, BaseColor.BLACK, 1)) With {.Border = Rectangle.RIGHT_BORDER + Rectangle.BOTTOM_BORDER})
             ' This replaces the 1:1 widths set above with the text lengths of the "N°" and number
             ' cells, so "N°" (2 characters) and "12345" (5) give a 2:5 split. Row 1 holds just
             ' those two cells only because the header cell fills all of row 0. Changing that
@@ -92,7 +92,7 @@ Partial Public Class FrmVentas
             tableCasillaSup.SetWidths({tableCasillaSup.GetRow(1).GetCells()(0).Phrase.Content.Length, tableCasillaSup.GetRow(1).GetCells()(1).Phrase.Content.Length})
             casillaSupCell.AddElement(tableCasillaSup)
 
-            Dim noResponsableIVA As New Paragraph("No responsable de IVA", New Font(Font.FontFamily.HELVETICA, 9, Font.BOLDITALIC)) With {
+            Dim noResponsableIVA As New Paragraph("No responsable de IVA", New Font(iTextSharp.text.Font.HELVETICA, 9, iTextSharp.text.Font.BOLDITALIC)) With {
                 .Alignment = Element.ALIGN_RIGHT
         }
             casillaSupCell.AddElement(noResponsableIVA)
@@ -104,13 +104,13 @@ Partial Public Class FrmVentas
         }
             tableFecha.SetWidths({1, 1, 1})
 
-            tableFecha.AddCell(Fn_CrearCelda("Día", New Font(Font.FontFamily.HELVETICA, 12, Font.BOLD), 1, 1, BaseColor.WHITE, BaseColor.BLACK, 1))
-            tableFecha.AddCell(Fn_CrearCelda("Mes", New Font(Font.FontFamily.HELVETICA, 12, Font.BOLD), 1, 1, BaseColor.WHITE, BaseColor.BLACK, 1))
-            tableFecha.AddCell(Fn_CrearCelda("Año", New Font(Font.FontFamily.HELVETICA, 12, Font.BOLD), 1, 1, BaseColor.WHITE, BaseColor.BLACK, 1))
+            tableFecha.AddCell(Fn_CrearCelda("Día", New Font(iTextSharp.text.Font.HELVETICA, 12, iTextSharp.text.Font.BOLD), 1, 1, BaseColor.WHITE, BaseColor.BLACK, 1))
+            tableFecha.AddCell(Fn_CrearCelda("Mes", New Font(iTextSharp.text.Font.HELVETICA, 12, iTextSharp.text.Font.BOLD), 1, 1, BaseColor.WHITE, BaseColor.BLACK, 1))
+            tableFecha.AddCell(Fn_CrearCelda("Año", New Font(iTextSharp.text.Font.HELVETICA, 12, iTextSharp.text.Font.BOLD), 1, 1, BaseColor.WHITE, BaseColor.BLACK, 1))
 
-            tableFecha.AddCell(New PdfPCell(Fn_CrearCelda("01", New Font(Font.FontFamily.HELVETICA, 12), 1, 1, colorSegundaFila, BaseColor.BLACK, 1)) With {.Border = Rectangle.TOP_BORDER + Rectangle.BOTTOM_BORDER + Rectangle.LEFT_BORDER, .Padding = 2})
-            tableFecha.AddCell(New PdfPCell(Fn_CrearCelda("Ene", New Font(Font.FontFamily.HELVETICA, 12), 1, 1, colorSegundaFila, BaseColor.BLACK, 1)) With {.Border = Rectangle.TOP_BORDER + Rectangle.BOTTOM_BORDER, .Padding = 2})
-            tableFecha.AddCell(New PdfPCell(Fn_CrearCelda("2023", New Font(Font.FontFamily.HELVETICA, 12), 1, 1, colorSegundaFila, BaseColor.BLACK, 1)) With {.Border = Rectangle.TOP_BORDER + Rectangle.BOTTOM_BORDER + Rectangle.RIGHT_BORDER, .Padding = 2})
+            tableFecha.AddCell(New PdfPCell(Fn_CrearCelda("01", New Font(iTextSharp.text.Font.HELVETICA, 12), 1, 1, colorSegundaFila, BaseColor.BLACK, 1)) With {.Border = Rectangle.TOP_BORDER + Rectangle.BOTTOM_BORDER + Rectangle.LEFT_BORDER, .Padding = 2})
+            tableFecha.AddCell(New PdfPCell(Fn_CrearCelda("Ene", New Font(iTextSharp.text.Font.HELVETICA, 12), 1, 1, colorSegundaFila, BaseColor.BLACK, 1)) With {.Border = Rectangle.TOP_BORDER + Rectangle.BOTTOM_BORDER, .Padding = 2})
+            tableFecha.AddCell(New PdfPCell(Fn_CrearCelda("2023", New Font(iTextSharp.text.Font.HELVETICA, 12), 1, 1, colorSegundaFila, BaseColor.BLACK, 1)) With {.Border = Rectangle.TOP_BORDER + Rectangle.BOTTOM_BORDER + Rectangle.RIGHT_BORDER, .Padding = 2})
 
             casillaSupCell.AddElement(tableFecha)
             tableSup.AddCell(casillaSupCell)
@@ -132,18 +132,18 @@ Partial Public Class FrmVentas
             tableInferiores.SetWidths({1, 3, 1, 1})
 
             ' Añadir celdas con etiquetas y valores
-            tableInferiores.AddCell(New PdfPCell(New Phrase("Cliente", New Font(Font.FontFamily.HELVETICA, 12, Font.BOLD, BaseColor.BLACK))) With {.HorizontalAlignment = Element.ALIGN_LEFT, .BackgroundColor = colorColumnas, .Border = Rectangle.BOTTOM_BORDER, .Padding = 5})
+            tableInferiores.AddCell(New PdfPCell(New Phrase("Cliente", New Font(iTextSharp.text.Font.HELVETICA, 12, iTextSharp.text.Font.BOLD, BaseColor.BLACK))) With {.HorizontalAlignment = Element.ALIGN_LEFT, .BackgroundColor = colorColumnas, .Border = Rectangle.BOTTOM_BORDER, .Padding = 5})
             ' These lookups need the keys Cliente, CCoNit, Direccion, Telefono and, further down,
             ' Total. Dictionary keys match exactly and are not affected by Option Compare Text, so
             ' a different spelling or case throws and ends in the Catch below.
-            tableInferiores.AddCell(New PdfPCell(New Phrase(datosFactura("Cliente"), New Font(Font.FontFamily.HELVETICA, 12))) With {.HorizontalAlignment = Element.ALIGN_LEFT, .Border = Rectangle.BOTTOM_BORDER, .Padding = 5})
-            tableInferiores.AddCell(New PdfPCell(New Phrase("CC o Nit", New Font(Font.FontFamily.HELVETICA, 12, Font.BOLD, BaseColor.BLACK))) With {.HorizontalAlignment = Element.ALIGN_LEFT, .BackgroundColor = colorColumnas, .Border = Rectangle.BOTTOM_BORDER, .Padding = 5})
-            tableInferiores.AddCell(New PdfPCell(New Phrase(datosFactura("CCoNit"), New Font(Font.FontFamily.HELVETICA, 12))) With {.HorizontalAlignment = Element.ALIGN_LEFT, .Border = Rectangle.BOTTOM_BORDER, .Padding = 5})
+            tableInferiores.AddCell(New PdfPCell(New Phrase(datosFactura("Cliente"), New Font(iTextSharp.text.Font.HELVETICA, 12))) With {.HorizontalAlignment = Element.ALIGN_LEFT, .Border = Rectangle.BOTTOM_BORDER, .Padding = 5})
+            tableInferiores.AddCell(New PdfPCell(New Phrase("CC o Nit", New Font(iTextSharp.text.Font.HELVETICA, 12, iTextSharp.text.Font.BOLD, BaseColor.BLACK))) With {.HorizontalAlignment = Element.ALIGN_LEFT, .BackgroundColor = colorColumnas, .Border = Rectangle.BOTTOM_BORDER, .Padding = 5})
+            tableInferiores.AddCell(New PdfPCell(New Phrase(datosFactura("CCoNit"), New Font(iTextSharp.text.Font.HELVETICA, 12))) With {.HorizontalAlignment = Element.ALIGN_LEFT, .Border = Rectangle.BOTTOM_BORDER, .Padding = 5})
 
-            tableInferiores.AddCell(New PdfPCell(New Phrase("Dirección", New Font(Font.FontFamily.HELVETICA, 12, Font.BOLD, BaseColor.BLACK))) With {.HorizontalAlignment = Element.ALIGN_LEFT, .BackgroundColor = colorColumnas, .Border = Rectangle.TOP_BORDER, .Padding = 5})
-            tableInferiores.AddCell(New PdfPCell(New Phrase(datosFactura("Direccion"), New Font(Font.FontFamily.HELVETICA, 12))) With {.HorizontalAlignment = Element.ALIGN_LEFT, .Border = Rectangle.TOP_BORDER, .Padding = 5})
-            tableInferiores.AddCell(New PdfPCell(New Phrase("Teléfono", New Font(Font.FontFamily.HELVETICA, 12, Font.BOLD, BaseColor.BLACK))) With {.HorizontalAlignment = Element.ALIGN_LEFT, .BackgroundColor = colorColumnas, .Border = Rectangle.TOP_BORDER, .Padding = 5})
-            tableInferiores.AddCell(New PdfPCell(New Phrase(datosFactura("Telefono"), New Font(Font.FontFamily.HELVETICA, 12))) With {.HorizontalAlignment = Element.ALIGN_LEFT, .Border = Rectangle.TOP_BORDER, .Padding = 5})
+            tableInferiores.AddCell(New PdfPCell(New Phrase("Dirección", New Font(iTextSharp.text.Font.HELVETICA, 12, iTextSharp.text.Font.BOLD, BaseColor.BLACK))) With {.HorizontalAlignment = Element.ALIGN_LEFT, .BackgroundColor = colorColumnas, .Border = Rectangle.TOP_BORDER, .Padding = 5})
+            tableInferiores.AddCell(New PdfPCell(New Phrase(datosFactura("Direccion"), New Font(iTextSharp.text.Font.HELVETICA, 12))) With {.HorizontalAlignment = Element.ALIGN_LEFT, .Border = Rectangle.TOP_BORDER, .Padding = 5})
+            tableInferiores.AddCell(New PdfPCell(New Phrase("Teléfono", New Font(iTextSharp.text.Font.HELVETICA, 12, iTextSharp.text.Font.BOLD, BaseColor.BLACK))) With {.HorizontalAlignment = Element.ALIGN_LEFT, .BackgroundColor = colorColumnas, .Border = Rectangle.TOP_BORDER, .Padding = 5})
+            tableInferiores.AddCell(New PdfPCell(New Phrase(datosFactura("Telefono"), New Font(iTextSharp.text.Font.HELVETICA, 12))) With {.HorizontalAlignment = Element.ALIGN_LEFT, .Border = Rectangle.TOP_BORDER, .Padding = 5})
 
             ' Añadir la tabla inferior al documento
             doc.Add(tableInferiores)
@@ -159,21 +159,21 @@ Partial Public Class FrmVentas
             tableProductos.SetWidths({1.5F, 4.0F, 2.0F, 2.5F})
 
             ' Añadir celdas con los encabezados de las columnas de productos
-            tableProductos.AddCell(New PdfPCell(New Phrase("Cantidad", New Font(Font.FontFamily.HELVETICA, 12, Font.BOLD))) With {.HorizontalAlignment = Element.ALIGN_CENTER, .BackgroundColor = colorPrimeraFilaProductos, .Border = Rectangle.NO_BORDER, .Padding = 8})
-            tableProductos.AddCell(New PdfPCell(New Phrase("Descripción", New Font(Font.FontFamily.HELVETICA, 12, Font.BOLD))) With {.HorizontalAlignment = Element.ALIGN_CENTER, .BackgroundColor = colorPrimeraFilaProductos, .Border = Rectangle.NO_BORDER, .Padding = 8})
-            tableProductos.AddCell(New PdfPCell(New Phrase("Valor Unidad", New Font(Font.FontFamily.HELVETICA, 12, Font.BOLD))) With {.HorizontalAlignment = Element.ALIGN_CENTER, .BackgroundColor = colorPrimeraFilaProductos, .Border = Rectangle.NO_BORDER, .Padding = 8})
-            tableProductos.AddCell(New PdfPCell(New Phrase("Total", New Font(Font.FontFamily.HELVETICA, 12, Font.BOLD))) With {.HorizontalAlignment = Element.ALIGN_CENTER, .BackgroundColor = colorPrimeraFilaProductos, .Border = Rectangle.NO_BORDER, .Padding = 8})
+            tableProductos.AddCell(New PdfPCell(New Phrase("Cantidad", New Font(iTextSharp.text.Font.HELVETICA, 12, iTextSharp.text.Font.BOLD))) With {.HorizontalAlignment = Element.ALIGN_CENTER, .BackgroundColor = colorPrimeraFilaProductos, .Border = Rectangle.NO_BORDER, .Padding = 8})
+            tableProductos.AddCell(New PdfPCell(New Phrase("Descripción", New Font(iTextSharp.text.Font.HELVETICA, 12, iTextSharp.text.Font.BOLD))) With {.HorizontalAlignment = Element.ALIGN_CENTER, .BackgroundColor = colorPrimeraFilaProductos, .Border = Rectangle.NO_BORDER, .Padding = 8})
+            tableProductos.AddCell(New PdfPCell(New Phrase("Valor Unidad", New Font(iTextSharp.text.Font.HELVETICA, 12, iTextSharp.text.Font.BOLD))) With {.HorizontalAlignment = Element.ALIGN_CENTER, .BackgroundColor = colorPrimeraFilaProductos, .Border = Rectangle.NO_BORDER, .Padding = 8})
+            tableProductos.AddCell(New PdfPCell(New Phrase("Total", New Font(iTextSharp.text.Font.HELVETICA, 12, iTextSharp.text.Font.BOLD))) With {.HorizontalAlignment = Element.ALIGN_CENTER, .BackgroundColor = colorPrimeraFilaProductos, .Border = Rectangle.NO_BORDER, .Padding = 8})
 
             ' Iterar sobre la lista de productos y añadir celdas con los datos de cada producto
             For i As Integer = 0 To productos.Count - 1
                 Dim producto = productos(i)
-                Dim cantidadCell As New PdfPCell(New Phrase(producto("Cantidad"), New Font(Font.FontFamily.HELVETICA, 12))) With {.HorizontalAlignment = Element.ALIGN_CENTER, .Border = Rectangle.BOTTOM_BORDER, .Padding = 5}
+                Dim cantidadCell As New PdfPCell(New Phrase(producto("Cantidad"), New Font(iTextSharp.text.Font.HELVETICA, 12))) With {.HorizontalAlignment = Element.ALIGN_CENTER, .Border = Rectangle.BOTTOM_BORDER, .Padding = 5}
                 ' Each product needs Cantidad, Descripción with its accent, Precio Unitario and
                 ' Total as keys. A product missing one raises an error that ends in the Catch, so
                 ' the table is never added.
-                Dim descripcionCell As New PdfPCell(New Phrase(producto("Descripción"), New Font(Font.FontFamily.HELVETICA, 12))) With {.HorizontalAlignment = Element.ALIGN_CENTER, .Border = Rectangle.BOTTOM_BORDER, .Padding = 5}
-                Dim precioUnitarioCell As New PdfPCell(New Phrase(producto("Precio Unitario"), New Font(Font.FontFamily.HELVETICA, 12))) With {.HorizontalAlignment = Element.ALIGN_CENTER, .Border = Rectangle.BOTTOM_BORDER, .Padding = 5}
-                Dim totalCell As New PdfPCell(New Phrase(producto("Total"), New Font(Font.FontFamily.HELVETICA, 12))) With {.HorizontalAlignment = Element.ALIGN_CENTER, .Border = Rectangle.BOTTOM_BORDER, .Padding = 5}
+                Dim descripcionCell As New PdfPCell(New Phrase(producto("Descripción"), New Font(iTextSharp.text.Font.HELVETICA, 12))) With {.HorizontalAlignment = Element.ALIGN_CENTER, .Border = Rectangle.BOTTOM_BORDER, .Padding = 5}
+                Dim precioUnitarioCell As New PdfPCell(New Phrase(producto("Precio Unitario"), New Font(iTextSharp.text.Font.HELVETICA, 12))) With {.HorizontalAlignment = Element.ALIGN_CENTER, .Border = Rectangle.BOTTOM_BORDER, .Padding = 5}
+                Dim totalCell As New PdfPCell(New Phrase(producto("Total"), New Font(iTextSharp.text.Font.HELVETICA, 12))) With {.HorizontalAlignment = Element.ALIGN_CENTER, .Border = Rectangle.BOTTOM_BORDER, .Padding = 5}
 
                 ' The border set in the initializers is overwritten here. Every row but the last
                 ' keeps a bottom line, and the last gets only a top line. With one product, that
@@ -247,23 +247,23 @@ Partial Public Class FrmVentas
 
             ' Columna izquierda: información de la empresa
             Dim leftCell As New PdfPCell()
-            leftCell.AddElement(New Paragraph("Empresa Ejemplo - Carlos Ruiz Mora", New Font(Font.FontFamily.HELVETICA, 8)))
-            leftCell.AddElement(New Paragraph("Nit: 900000000-0", New Font(Font.FontFamily.HELVETICA, 8)))
-            leftCell.AddElement(New Paragraph("Chigorodó, Colombia", New Font(Font.FontFamily.HELVETICA, 8)))
-            leftCell.AddElement(New Paragraph("Calle 1 # 2-34, Barrio Centro", New Font(Font.FontFamily.HELVETICA, 8)))
-            leftCell.AddElement(New Paragraph("Teléfono: 3000000000", New Font(Font.FontFamily.HELVETICA, 8)))
+            leftCell.AddElement(New Paragraph("Empresa Ejemplo - Carlos Ruiz Mora", New Font(iTextSharp.text.Font.HELVETICA, 8)))
+            leftCell.AddElement(New Paragraph("Nit: 900000000-0", New Font(iTextSharp.text.Font.HELVETICA, 8)))
+            leftCell.AddElement(New Paragraph("Chigorodó, Colombia", New Font(iTextSharp.text.Font.HELVETICA, 8)))
+            leftCell.AddElement(New Paragraph("Calle 1 # 2-34, Barrio Centro", New Font(iTextSharp.text.Font.HELVETICA, 8)))
+            leftCell.AddElement(New Paragraph("Teléfono: 3000000000", New Font(iTextSharp.text.Font.HELVETICA, 8)))
             footerTable.AddCell(leftCell)
 
             ' Columna derecha: información de cuenta de ahorros Bancolombia
             Dim rightCell As New PdfPCell()
-            rightCell.AddElement(New Paragraph("Los pagos deben ser realizados a través de transacción bancaria", New Font(Font.FontFamily.HELVETICA, 8))) ' Agregar párrafo aquí
-            rightCell.AddElement(New Paragraph("Cuenta de Ahorros Bancolombia: 00000000000", New Font(Font.FontFamily.HELVETICA, 8)))
-            rightCell.AddElement(New Paragraph("CC: 1000000000", New Font(Font.FontFamily.HELVETICA, 8)))
+            rightCell.AddElement(New Paragraph("Los pagos deben ser realizados a través de transacción bancaria", New Font(iTextSharp.text.Font.HELVETICA, 8))) ' Agregar párrafo aquí
+            rightCell.AddElement(New Paragraph("Cuenta de Ahorros Bancolombia: 00000000000", New Font(iTextSharp.text.Font.HELVETICA, 8)))
+            rightCell.AddElement(New Paragraph("CC: 1000000000", New Font(iTextSharp.text.Font.HELVETICA, 8)))
             footerTable.AddCell(rightCell)
 
             doc.Add(footerTable)
 
-            Dim footerInfo As New Paragraph("Factura generada por Software Empresa Ejemplo", FontFactory.GetFont("Helvetica", 8, Font.ITALIC))
+            Dim footerInfo As New Paragraph("Factura generada por Software Empresa Ejemplo", FontFactory.GetFont("Helvetica", 8, iTextSharp.text.Font.ITALIC))
             footerInfo.Alignment = Element.ALIGN_LEFT
             doc.Add(footerInfo)
 

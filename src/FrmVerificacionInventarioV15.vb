@@ -1894,10 +1894,10 @@ Public Class FrmVerificacionInventarioV15
                             Dim contado As Decimal = 0
                             Dim tieneValor As Boolean = False
                             If itEl.TryGetProperty("contado", tmp) Then
-                                If tmp.ValueKind = Text.Json.JsonValueKind.Number Then
+                                If tmp.ValueKind = System.Text.Json.JsonValueKind.Number Then
                                     contado = tmp.GetDecimal()
                                     tieneValor = True
-                                ElseIf tmp.ValueKind = Text.Json.JsonValueKind.String Then
+                                ElseIf tmp.ValueKind = System.Text.Json.JsonValueKind.String Then
                                     tieneValor = Decimal.TryParse(tmp.GetString(), System.Globalization.NumberStyles.Number, System.Globalization.CultureInfo.InvariantCulture, contado)
                                 End If
                             End If
@@ -2026,7 +2026,7 @@ Public Class FrmVerificacionInventarioV15
             If doc.RootElement.TryGetProperty("conflictos", conflictsEl) AndAlso conflictsEl.ValueKind = System.Text.Json.JsonValueKind.Array Then
                 Dim conflictos As New List(Of String)
                 For Each c In conflictsEl.EnumerateArray()
-                    If c.ValueKind = Text.Json.JsonValueKind.String Then conflictos.Add(c.GetString())
+                    If c.ValueKind = System.Text.Json.JsonValueKind.String Then conflictos.Add(c.GetString())
                 Next
                 If conflictos.Count > 0 Then
                     Dim extraC As String = ""
@@ -2048,10 +2048,10 @@ Public Class FrmVerificacionInventarioV15
                 Dim contado As Decimal = 0
                 Dim tieneValor As Boolean = False
                 If el.TryGetProperty("contado", tmp) Then
-                    If tmp.ValueKind = Text.Json.JsonValueKind.Number Then
+                    If tmp.ValueKind = System.Text.Json.JsonValueKind.Number Then
                         contado = tmp.GetDecimal()
                         tieneValor = True
-                    ElseIf tmp.ValueKind = Text.Json.JsonValueKind.String Then
+                    ElseIf tmp.ValueKind = System.Text.Json.JsonValueKind.String Then
                         tieneValor = Decimal.TryParse(tmp.GetString(), System.Globalization.NumberStyles.Number, System.Globalization.CultureInfo.InvariantCulture, contado)
                     End If
                 End If

@@ -3,7 +3,6 @@ Option Compare Text
 Imports System.Management
 Imports System.Data.OleDb
 Imports System.Data.OleDb.OleDbConnection
-Imports System.Data.OleDb.OleDbDataReader
 Imports System.Data.OleDb.OleDbCommand
 Imports System.IO
 Imports System.Deployment.Application

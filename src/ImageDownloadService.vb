@@ -170,7 +170,7 @@ Public Class ImageDownloadService
                         File.WriteAllBytes(rutaDestino, bytes)
 
                         ' Verificar que el archivo se guardó correctamente
-                        If File.Exists(rutaDestino) AndAlso New FileInfo(rutaDestino).Length > 0 Then
+                        If File.Exists(rutaDestino) AndAlso New System.IO.FileInfo(rutaDestino).Length > 0 Then
                             ' Success means the file exists with a length above zero after
                             ' writing. An existing file at that path is overwritten.
                             Return True

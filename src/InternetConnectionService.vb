@@ -50,7 +50,7 @@ Public Class InternetConnectionService
             End If
 
             ' Intentar hacer ping a hosts conocidos
-            For Each host In HostsVerificacion
+            For Each host In LocalConfigurationService.Instance.GetValue("HostVerificacionInternet", String.Join(",", HostsVerificacion)).ToString().Split(","c)
                 Try
                     Using pingSender As New Ping()
                         ' "google.com" needs name resolution. If the ping throws, the loop moves

@@ -25,7 +25,7 @@ Public Class LicenseVerificationService
         End Get
     End Property
 
-    Private ReadOnly _http As New HttpClient()
+    Private ReadOnly _http As New HttpClient() With {.Timeout = TimeSpan.FromSeconds(12)}
     Private _fingerprint As String = Nothing   ' Cacheado: calcular 1 sola vez por sesion
 
     ' ==========================================================================
@@ -372,7 +372,6 @@ Public Class LicenseVerificationService
         Try
             ' Construir el JSON body manualmente (sin Newtonsoft)
             Dim baseUrl_val As String = If(Variables_Generales.API_MODE = "Production", "https://api.licencias-servidor.example", "http://localhost:5258")
-            _http.Timeout = TimeSpan.FromSeconds(12)
             Dim machineName_val = System.Environment.MachineName
             ' Obtener versión real de la aplicación (ClickOnce o Assembly)
             Dim appVersion_val As String = ""
@@ -448,7 +447,7 @@ Public Class LicenseVerificationService
         ' Nivel 1 primario: ICMP directo a servidor DNS publico (8.8.8.8)
         Try
             Dim p As New System.Net.NetworkInformation.Ping()
-            Dim reply = p.Send("8.8.8.8", 4000)
+            Dim reply = p.Send(LocalConfigurationService.Instance.GetValue("HostVerificacionInternet", "8.8.8.8").ToString(), 4000)
             If reply.Status = System.Net.NetworkInformation.IPStatus.Success Then Return True
         Catch
         End Try

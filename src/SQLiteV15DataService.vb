@@ -359,7 +359,7 @@ Public Class SQLiteV15DataService
             End Using
 
             Dim hasRequiredSqlite As Boolean = cols.Contains("created_at") AndAlso cols.Contains("activo")
-            Dim hasLegacyAccess As Boolean = cols.Contains("Anexo") OrElse cols.Contains("Fecha_Nacimiento")
+            Dim hasLegacyAccess As Boolean = cols.Contains("Fecha_Nacimiento")
 
             If hasRequiredSqlite AndAlso Not hasLegacyAccess Then
                 Return

@@ -84,7 +84,7 @@ Public Class SystemVerificationService
             ' Verificar que los directorios críticos existen
             Dim directories = {"Logs", "Backups", "Temp"}
 
-            For Each dir In directories
+            For Each dir As String In directories
                 Dim dirPath = System.IO.Path.Combine(Application.StartupPath, dir)
                 If Not System.IO.Directory.Exists(dirPath) Then
                     System.IO.Directory.CreateDirectory(dirPath)

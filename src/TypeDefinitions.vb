@@ -123,6 +123,11 @@ Public Module TypeDefinitions
         Critical
     End Enum
 
+    ''' <summary>Tipo de entrada de LogService.</summary>
+    Public Enum LogType
+        ConfigInfo
+    End Enum
+
     ''' <summary>
     ''' Enumeración que define los diferentes modos de operación de la aplicación según el tipo de negocio.
     ''' </summary>

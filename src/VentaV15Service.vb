@@ -89,7 +89,7 @@ Public NotInheritable Class VentaV15Service
                 ' The same @t pattern is matched against both name and code, as a substring in
                 ' each.
                 If Not String.IsNullOrWhiteSpace(texto) Then sql &= " AND (nombre LIKE @t OR codigo LIKE @t)"
-                If categoriaId.HasValue Then sql &= " AND categoria_id = @cat"
+                If categoriaId.HasValue Then sql &= " AND id IN (SELECT producto_id FROM producto_categorias WHERE categoria_id = @cat)"
                 sql &= " ORDER BY nombre LIMIT @lim"
                 Using cmd As New SQLiteCommand(sql, cn)
                     If Not String.IsNullOrWhiteSpace(texto) Then cmd.Parameters.AddWithValue("@t", "%" & texto.Trim() & "%")

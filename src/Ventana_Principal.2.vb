@@ -11,7 +11,7 @@ Partial Public Class Ventana_Principal
 #Region "Menu Configuracion"
 #End Region 'Form Designer
     'Revisión----------------------------------------------------------------
-    Private Sub MDIParent1_Load(sender As System.Object, e As System.EventArgs)
+    Private Sub MDIParent1_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
         ' ════ CRÍTICO: OCULTAR FORMULARIO INMEDIATAMENTE EN PRIMER LUGAR ════
         ' La ventana sale instantáneamente al abrir la app, invisible al usuario
         Me.Opacity = 0 ' Invisible desde el primer ciclo de vida
@@ -367,7 +367,7 @@ Partial Public Class Ventana_Principal
 
     End Sub
 
-    Private Sub MDIParent1_Closed(sender As Object, e As EventArgs)
+    Private Sub MDIParent1_Closed(sender As Object, e As EventArgs) Handles MyBase.FormClosed
         Try
             ' Detener sincronización remota antes de cerrar conexiones
             Try

@@ -1,7 +1,7 @@
 Imports System
 Imports Callavia.Core.Commands
 
-Namespace Application.Commands
+Namespace ApplicationLayer.Commands
 
     Public Class SearchItemsCommand
         Implements ICommand

@@ -1,8 +1,8 @@
 Imports Callavia.Core.Commands
-Imports Callavia.Application.Commands
+Imports Callavia.ApplicationLayer.Commands
 Imports Callavia.Infrastructure.Services
 
-Namespace Application.Handlers
+Namespace ApplicationLayer.Handlers
 
     Public Class SearchItemsHandler
         Implements ICommandHandler(Of SearchItemsCommand)

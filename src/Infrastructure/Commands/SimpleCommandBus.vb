@@ -77,10 +77,10 @@ Namespace Infrastructure.Commands
             ' for those command types fails with InvalidOperationException.
             Try
                 ' Registrar handlers de los comandos de items
-                RegisterHandler(Of Callavia.Application.Commands.CreateItemCommand, Callavia.Application.Handlers.CreateItemHandler)(New Callavia.Application.Handlers.CreateItemHandler(_logger))
-                RegisterHandler(Of Callavia.Application.Commands.UpdateItemCommand, Callavia.Application.Handlers.UpdateItemHandler)(New Callavia.Application.Handlers.UpdateItemHandler(_logger))
-                RegisterHandler(Of Callavia.Application.Commands.DeleteItemCommand, Callavia.Application.Handlers.DeleteItemHandler)(New Callavia.Application.Handlers.DeleteItemHandler(_logger))
-                RegisterHandler(Of Callavia.Application.Commands.SearchItemsCommand, Callavia.Application.Handlers.SearchItemsHandler)(New Callavia.Application.Handlers.SearchItemsHandler(_logger))
+                RegisterHandler(Of Callavia.ApplicationLayer.Commands.CreateItemCommand, Callavia.ApplicationLayer.Handlers.CreateItemHandler)(New Callavia.ApplicationLayer.Handlers.CreateItemHandler(_logger))
+                RegisterHandler(Of Callavia.ApplicationLayer.Commands.UpdateItemCommand, Callavia.ApplicationLayer.Handlers.UpdateItemHandler)(New Callavia.ApplicationLayer.Handlers.UpdateItemHandler(_logger))
+                RegisterHandler(Of Callavia.ApplicationLayer.Commands.DeleteItemCommand, Callavia.ApplicationLayer.Handlers.DeleteItemHandler)(New Callavia.ApplicationLayer.Handlers.DeleteItemHandler(_logger))
+                RegisterHandler(Of Callavia.ApplicationLayer.Commands.SearchItemsCommand, Callavia.ApplicationLayer.Handlers.SearchItemsHandler)(New Callavia.ApplicationLayer.Handlers.SearchItemsHandler(_logger))
 
             Catch ex As Exception
                 If _logger IsNot Nothing Then
@@ -120,7 +120,7 @@ Namespace Infrastructure.Commands
                 End If
 
                 ' Ejecutar middleware BeforeExecute
-                For Each middleware In _middleware
+                For Each middleware As ICommandMiddleware In _middleware
                     ' Cancellation returns normally without an exception. Only the AfterExecute
                     ' calls in Finally receive the failure result.
                     If Not middleware.BeforeExecute(command) Then
@@ -183,7 +183,7 @@ Namespace Infrastructure.Commands
                     ' Runs after success, failure and cancellation alike. Each call has its own
                     ' Try, so a failing middleware does not stop the others or replace the
                     ' exception being rethrown.
-                    For Each middleware In _middleware
+                    For Each middleware As ICommandMiddleware In _middleware
                         Try
                             middleware.AfterExecute(command, result)
                         Catch ex As Exception

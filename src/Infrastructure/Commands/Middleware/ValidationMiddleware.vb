@@ -72,19 +72,19 @@ Namespace Infrastructure.Commands.Middleware
             ' be of the matching class, or DirectCast throws.
             Select Case command.CommandId
                 Case "CreateItem"
-                    Dim createCmd = DirectCast(command, Callavia.Application.Commands.CreateItemCommand)
+                    Dim createCmd = DirectCast(command, Callavia.ApplicationLayer.Commands.CreateItemCommand)
                     ValidateCreateItem(createCmd, result)
 
                 Case "UpdateItem"
-                    Dim updateCmd = DirectCast(command, Callavia.Application.Commands.UpdateItemCommand)
+                    Dim updateCmd = DirectCast(command, Callavia.ApplicationLayer.Commands.UpdateItemCommand)
                     ValidateUpdateItem(updateCmd, result)
 
                 Case "DeleteItem"
-                    Dim deleteCmd = DirectCast(command, Callavia.Application.Commands.DeleteItemCommand)
+                    Dim deleteCmd = DirectCast(command, Callavia.ApplicationLayer.Commands.DeleteItemCommand)
                     ValidateDeleteItem(deleteCmd, result)
 
                 Case "SearchItems"
-                    Dim searchCmd = DirectCast(command, Callavia.Application.Commands.SearchItemsCommand)
+                    Dim searchCmd = DirectCast(command, Callavia.ApplicationLayer.Commands.SearchItemsCommand)
                     ' SearchItems generalmente no necesita validación estricta
                     If searchCmd.SearchText IsNot Nothing AndAlso searchCmd.SearchText.Length > 100 Then
                         ' A warning only, so a 150-character search still runs. Exactly 100
@@ -96,7 +96,7 @@ Namespace Infrastructure.Commands.Middleware
             Return result
         End Function
 
-        Private Sub ValidateCreateItem(command As Callavia.Application.Commands.CreateItemCommand, result As ValidationResult)
+        Private Sub ValidateCreateItem(command As Callavia.ApplicationLayer.Commands.CreateItemCommand, result As ValidationResult)
             ' Validar nombre
             If String.IsNullOrWhiteSpace(command.Nombre) Then
                 result.AddError("El nombre del item es requerido")
@@ -125,7 +125,7 @@ Namespace Infrastructure.Commands.Middleware
         ''' <summary>
         ''' Unlike create, no cost ceiling warning and no group check.
         ''' </summary>
-        Private Sub ValidateUpdateItem(command As Callavia.Application.Commands.UpdateItemCommand, result As ValidationResult)
+        Private Sub ValidateUpdateItem(command As Callavia.ApplicationLayer.Commands.UpdateItemCommand, result As ValidationResult)
             ' Validar ID
             If command.Id <= 0 Then
                 result.AddError("El ID del item es inválido")
@@ -145,7 +145,7 @@ Namespace Infrastructure.Commands.Middleware
 
         End Sub
 
-        Private Sub ValidateDeleteItem(command As Callavia.Application.Commands.DeleteItemCommand, result As ValidationResult)
+        Private Sub ValidateDeleteItem(command As Callavia.ApplicationLayer.Commands.DeleteItemCommand, result As ValidationResult)
             ' Validar ID
             If command.Id <= 0 Then
                 result.AddError("El ID del item es inválido")

@@ -1,0 +1,72 @@
+Imports System.IO
+
+' Puesta en marcha de cada prueba detras de las compuertas de licencia: fija lo que la lista de PCs de
+' Restricciones fija para un PC conocido (Ruta a una carpeta de datos propia, Modo_App, Modo_Instalador,
+' Cantidad_Mesas...) y desde ahi llama al codigo del programa.
+Public Module Entorno
+
+    Public ReadOnly Dialogos As New List(Of String)
+    Public RespuestaDialogos As DialogResult = DialogResult.OK
+    Private _vigia As Timer
+
+    Public Function Preparar(Optional mesas As Integer = 21) As String
+        Dim carpeta As String = Path.Combine(Path.GetTempPath(), "callavia-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(carpeta)
+        Ruta = carpeta & "\"
+        Nombre_Pc = "PRUEBAS"
+        Modo_App = 0
+        Modo_Instalador = "CM"
+        Limite_Impresion = 21
+        Cantidad_Mesas = mesas
+        Fecha_Inventario = "01/01/2025"
+        Decimales = "No"
+        Business_Id = Nothing
+        API_MODE = "Development"
+        LocalConfigurationService.Instance.SetValue("HostVerificacionInternet", "127.0.0.1")
+        VigilarDialogos()
+
+        EnsureBDTemplates(Ruta)
+        Conexion_Datos = Conexion("Datos")
+        Conexion_Registros = Conexion("Registros")
+        Conexion_Configuracion = Conexion("Config")
+        Conectarse()
+        Return carpeta
+    End Function
+
+    ' El tipo OleDbConnection del programa (el sustituto de stubs/) choca aqui con el de System.Data.
+    Private Function Conexion(base As String) As Object
+        Dim tipo As Type = GetType(Variables_Generales).GetField("Conexion_Datos").FieldType
+        Return Activator.CreateInstance(tipo, "Provider = Microsoft.ACE.OLEDB.12.0;Data Source=" & Ruta & base & ".accdb;Persist Security Info=False;")
+    End Function
+
+    Public Sub Cerrar()
+        For Each c In {Conexion_Datos, Conexion_Registros, Conexion_Configuracion}
+            Try : c.Close() : Catch : End Try
+        Next
+    End Sub
+
+    ' Los dialogos modales (MsgBox, formularios con ShowDialog) se responden solos para que ninguna prueba
+    ' se quede esperando; su texto queda en Dialogos.
+    Public Sub VigilarDialogos()
+        Dialogos.Clear()
+        If _vigia IsNot Nothing Then Return
+        _vigia = New Timer With {.Interval = 300}
+        AddHandler _vigia.Tick, Sub()
+                                    For Each f As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form).ToList()
+                                        If f.Modal Then
+                                            Dialogos.Add(f.Text & ": " & TextoDe(f))
+                                            f.DialogResult = RespuestaDialogos
+                                        End If
+                                    Next
+                                End Sub
+        _vigia.Start()
+    End Sub
+
+    ' El MessageBox de Mono dibuja su texto sin controles: se lee de sus campos.
+    Private Function TextoDe(f As Form) As String
+        Dim campos = f.GetType().GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+            Where(Function(c) c.FieldType Is GetType(String)).Select(Function(c) CStr(c.GetValue(f)))
+        Return String.Join(" ", campos.Concat(f.Controls.Cast(Of Control).Select(Function(c) c.Text)))
+    End Function
+
+End Module
