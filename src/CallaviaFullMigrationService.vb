@@ -627,7 +627,6 @@ Public Class CallaviaFullMigrationService
             Case "INSUMOS"
                 map("Insumo") = "nombre"
                 map("Grupo") = "grupo"
-                map("Inventario_Directo") = "inventariable"
 
             Case "INSUMOS_ASIGNADOS"
                 map("Cantidad") = "cantidad"

@@ -42,7 +42,7 @@ Public Class DpiHelper
         Try
             ' DeviceDpi is the DPI of the monitor the form is on. A designDpi of 0 returns
             ' Infinity rather than 1, because Single division does not throw.
-            Dim currentDpi As UInteger = CUInt(form.DeviceDpi)
+            Dim currentDpi As UInteger = CUInt(CallByName(form, "DeviceDpi", CallType.Get))
             Return CSng(currentDpi) / CSng(designDpi)
         Catch
             Return 1.0F

@@ -535,8 +535,8 @@ Public MustInherit Class FrmBaseListadoVisual
     Protected Function EscalaPagina144() As Single
         Try
             ' Gives 0.667 at 96 DPI, 1.0 at 144 and 1.333 at 192. The 0.6 floor applies below 86.4
-            ' DPI. If reading DeviceDpi throws, no scaling is applied.
-            Return Math.Max(0.6F, Me.DeviceDpi / 144.0F)
+            ' DPI. If reading DeviceDpi throws (Mono has no DeviceDpi), no scaling is applied.
+            Return Math.Max(0.6F, CObj(Me).DeviceDpi / 144.0F)
         Catch
             Return 1.0F
         End Try

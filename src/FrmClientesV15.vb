@@ -49,7 +49,7 @@ Public Class FrmClientesV15
         Try
             ' The factor never drops below 1. At 144 DPI it is 1.5, giving 1470x960, which is then
             ' capped to the working area minus 40 px on each axis and centred.
-            Dim factor As Single = Math.Max(1.0F, Me.DeviceDpi / 96.0F)
+            Dim factor As Single = Math.Max(1.0F, CObj(Me).DeviceDpi / 96.0F)
             Dim w = CInt(980 * factor)
             Dim h = CInt(640 * factor)
             Dim wa = Screen.FromControl(Me).WorkingArea

@@ -239,10 +239,15 @@ Public Class SQLiteV15DataService
         ' Full table-by-table migration reading from Datos.accdb (master data) and Registros.accdb (facts)
         ' into callavia.db.
         Dim migOk As Boolean = False
+        ' MigrateAll asks the factory for a service (CedulaAccessSeedService) while this one is
+        ' still being built; that inner service must not start the migration again.
+        SQLiteV15DataService.SuppressAutoMigrationOnce = True
         Try
             migOk = migration.MigrateAll(datosAccdb, registrosAccdb, sqlitePath).GetAwaiter().GetResult()
         Catch ex As Exception
             Return
+        Finally
+            SQLiteV15DataService.SuppressAutoMigrationOnce = False
         End Try
 
         ' Second pass: resolve string-based references back to integer IDs in callavia.db.

@@ -7,7 +7,7 @@ Public Module Entorno
 
     Public ReadOnly Dialogos As New List(Of String)
     Public RespuestaDialogos As DialogResult = DialogResult.OK
-    Private _vigia As Timer
+    <ThreadStatic> Private _vigia As Timer
 
     Public Function Preparar(Optional mesas As Integer = 21) As String
         Dim carpeta As String = Path.Combine(Path.GetTempPath(), "callavia-" & Guid.NewGuid().ToString("N"))
@@ -44,6 +44,50 @@ Public Module Entorno
             Try : c.Close() : Catch : End Try
         Next
     End Sub
+
+    ' Arranca el sustituto del API (stubs/ApiServer) en 5258/3000 con su archivo de datos en la carpeta de la
+    ' prueba (se relee en cada peticion: la prueba puede editarlo). Detenerlo con Dispose (Using).
+    Public Function IniciarApi(datosJson As String) As ApiLocal
+        Dim archivo As String = Path.Combine(Path.GetTempPath(), "callavia-api-" & Guid.NewGuid().ToString("N") & ".json")
+        If Ruta IsNot Nothing Then archivo = Path.Combine(Ruta.TrimEnd("\"c), "api.json")
+        File.WriteAllText(archivo, datosJson)
+        Dim dir As New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
+        Do Until dir Is Nothing OrElse Directory.Exists(Path.Combine(dir.FullName, "stubs", "ApiServer", "bin"))
+            dir = dir.Parent
+        Loop
+        Dim exe = Directory.GetFiles(Path.Combine(dir.FullName, "stubs", "ApiServer", "bin"), "ApiServer.exe", SearchOption.AllDirectories).
+            OrderByDescending(Function(f) File.GetLastWriteTimeUtc(f)).First()
+        Dim inicio As New ProcessStartInfo("mono", $"""{exe}"" ""{archivo}"" 5258 3000") With {
+            .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True, .CreateNoWindow = True}
+        Dim api As New ApiLocal With {.Archivo = archivo, .Proceso = Process.Start(inicio)}
+        api.Proceso.BeginOutputReadLine()
+        api.Proceso.BeginErrorReadLine()
+        Dim limite = DateTime.Now.AddSeconds(15)
+        Using cliente As New Net.WebClient()
+            Do
+                Try
+                    cliente.DownloadString("http://127.0.0.1:5258/health")
+                    Return api
+                Catch ex As Net.WebException
+                    If api.Proceso.HasExited OrElse DateTime.Now > limite Then api.Dispose() : Throw New InvalidOperationException("El sustituto del API no arranco", ex)
+                    Threading.Thread.Sleep(200)
+                End Try
+            Loop
+        End Using
+    End Function
+
+    Public Class ApiLocal
+        Implements IDisposable
+        Public Archivo As String
+        Public Proceso As Process
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Try
+                If Not Proceso.HasExited Then Proceso.Kill() : Proceso.WaitForExit(5000)
+            Catch
+            End Try
+        End Sub
+    End Class
 
     ' Los dialogos modales (MsgBox, formularios con ShowDialog) se responden solos para que ninguna prueba
     ' se quede esperando; su texto queda en Dialogos.
