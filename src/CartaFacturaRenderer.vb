@@ -27,6 +27,8 @@ Public Class CartaFacturaRenderer
     Private Const ALTO_FOOTER As Integer = 50
     Private Const ALTO_TOTALES As Integer = 90
 
+    ' Los StringFormat van con NoClip: en Mono (libgdiplus) el texto recortado al rectángulo no sale en la hoja impresa.
+
     ' Anchos relativos de columna (deben sumar 1.0)
     ' CANT=7% | DESCRIPCION=55% | P.UNIT=19% | TOTAL=19%
     Private ReadOnly _colWidths As Single() = {0.07F, 0.55F, 0.19F, 0.19F}
@@ -169,7 +171,7 @@ Public Class CartaFacturaRenderer
                 g.FillRectangle(rectBrush, logoRect)
             End Using
             Using borderTextBr As New SolidBrush(Color.FromArgb(180, 255, 255, 255))
-                Dim sf As New StringFormat() With {.Alignment = StringAlignment.Center, .LineAlignment = StringAlignment.Center}
+                Dim sf As New StringFormat() With {.FormatFlags = StringFormatFlags.NoClip, .Alignment = StringAlignment.Center, .LineAlignment = StringAlignment.Center}
                 g.DrawString("LOGO", _fntBold, borderTextBr, logoRect, sf)
             End Using
         End If
@@ -182,8 +184,8 @@ Public Class CartaFacturaRenderer
         Dim textoY As Integer = y + 12
 
         Using brush As New SolidBrush(cTxt)
-            Dim sfDer As New StringFormat() With {.Alignment = StringAlignment.Far}
-            Dim sfIzq As New StringFormat() With {.Alignment = StringAlignment.Near}
+            Dim sfDer As New StringFormat() With {.FormatFlags = StringFormatFlags.NoClip, .Alignment = StringAlignment.Far}
+            Dim sfIzq As New StringFormat() With {.FormatFlags = StringFormatFlags.NoClip, .Alignment = StringAlignment.Near}
             Dim zoneTxt As New RectangleF(textoX, textoY, textoW, ALTO_HEADER - 16)
 
             ' Nombre empresa
@@ -228,7 +230,7 @@ Public Class CartaFacturaRenderer
         ' Integer division: with w = 770 each column is 256 wide, so the three end 2 units short
         ' of the right edge.
         Dim divisor As Integer = w \ 3
-        Dim sfCentro As New StringFormat() With {.Alignment = StringAlignment.Center,
+        Dim sfCentro As New StringFormat() With {.FormatFlags = StringFormatFlags.NoClip, .Alignment = StringAlignment.Center,
                                                  .LineAlignment = StringAlignment.Near}
 
         Using brushTxt As New SolidBrush(cTxt)
@@ -283,7 +285,7 @@ Public Class CartaFacturaRenderer
         Dim yText As Integer = y + 6
         Dim wTexto As Integer = w - pad * 2
 
-        Dim sfIzq As New StringFormat() With {.Alignment = StringAlignment.Near}
+        Dim sfIzq As New StringFormat() With {.FormatFlags = StringFormatFlags.NoClip, .Alignment = StringAlignment.Near}
 
         ' Titulo pequeño
         Using brushEtiq As New SolidBrush(Color.FromArgb(110, 110, 110))
@@ -438,9 +440,9 @@ Public Class CartaFacturaRenderer
             g.DrawRectangle(pen, boxX, boxTop, boxW, ALTO_TOTALES)
         End Using
 
-        Dim sfEtiq As New StringFormat() With {.Alignment = StringAlignment.Near,
+        Dim sfEtiq As New StringFormat() With {.FormatFlags = StringFormatFlags.NoClip, .Alignment = StringAlignment.Near,
                                            .LineAlignment = StringAlignment.Center}
-        Dim sfVal As New StringFormat() With {.Alignment = StringAlignment.Far,
+        Dim sfVal As New StringFormat() With {.FormatFlags = StringFormatFlags.NoClip, .Alignment = StringAlignment.Far,
                                           .LineAlignment = StringAlignment.Center}
 
         ' With only Pago and Subtotal visible, the separator lands at boxTop + 42 and the total
@@ -496,7 +498,7 @@ Public Class CartaFacturaRenderer
             g.FillRectangle(brushTot, rectTotal)
         End Using
         Using brushTxtTot As New SolidBrush(Color.White)
-            Dim sfTotal As New StringFormat() With {.Alignment = StringAlignment.Far,
+            Dim sfTotal As New StringFormat() With {.FormatFlags = StringFormatFlags.NoClip, .Alignment = StringAlignment.Far,
                                                 .LineAlignment = StringAlignment.Center}
             ' Shows _datos.Total as given; it is not computed from the rows above.
             g.DrawString("TOTAL  " & Format(_datos.Total, "$#,##0"), _fntBold, brushTxtTot, rectTotal, sfTotal)
@@ -509,7 +511,7 @@ Public Class CartaFacturaRenderer
                 ' is clipped at 90 high.
                 g.DrawString(_datos.TextoAdicional, _fntPequena, brushGris,
                              New RectangleF(x, boxTop + 4, w - boxW - 10, 90),
-                             New StringFormat())
+                             New StringFormat(StringFormatFlags.NoClip Or StringFormatFlags.LineLimit))
             End Using
         End If
 
@@ -558,7 +560,7 @@ Public Class CartaFacturaRenderer
         End Using
 
         ' Texto del badge
-        Dim sfBadge As New StringFormat() With {.Alignment = StringAlignment.Center,
+        Dim sfBadge As New StringFormat() With {.FormatFlags = StringFormatFlags.NoClip, .Alignment = StringAlignment.Center,
                                             .LineAlignment = StringAlignment.Center}
         Using brTxt As New SolidBrush(Color.White)
             g.DrawString(estado.ToUpper(), _fntPequena, brTxt,
@@ -575,9 +577,9 @@ Public Class CartaFacturaRenderer
 
         ' The message is centred in w - 80, which leaves the right 80 units for the right-aligned
         ' company name on the same line.
-        Dim sfCentro As New StringFormat() With {.Alignment = StringAlignment.Center,
+        Dim sfCentro As New StringFormat() With {.FormatFlags = StringFormatFlags.NoClip, .Alignment = StringAlignment.Center,
                                              .LineAlignment = StringAlignment.Center}
-        Dim sfDerecha As New StringFormat() With {.Alignment = StringAlignment.Far,
+        Dim sfDerecha As New StringFormat() With {.FormatFlags = StringFormatFlags.NoClip, .Alignment = StringAlignment.Far,
                                               .LineAlignment = StringAlignment.Center}
 
         Using brush As New SolidBrush(Color.FromArgb(100, 100, 100))
@@ -608,7 +610,7 @@ Public Class CartaFacturaRenderer
             ' Each width is rounded on its own, so the total can drift from w by a unit. With w =
             ' 770 they come to 54, 424, 146 and 146.
             Dim cw As Integer = CInt(w * _colWidths(col))
-            Dim sf As New StringFormat() With {.Alignment = alineaciones(col),
+            Dim sf As New StringFormat() With {.FormatFlags = StringFormatFlags.NoClip Or StringFormatFlags.LineLimit, .Alignment = alineaciones(col),
                                                .LineAlignment = StringAlignment.Center,
                                                .Trimming = StringTrimming.EllipsisCharacter}
             ' Five units of padding on each side keep text off the column borders; longer text is

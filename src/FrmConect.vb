@@ -14,8 +14,8 @@ Public Class FrmConect
     Private Sub Confirmar_Click(sender As Object, e As EventArgs) Handles Confirmar.Click
         If Ordenes.Rows.Count > 0 Then
             ' Only runs with at least one row, since CurrentRow is read; the grid needs a column
-            ' named "ID", and MultiSelect is off so one order is loaded.
-            Cargar_Orden_Online(Ordenes.Rows(Ordenes.CurrentRow.Index).Cells("ID").Value)
+            ' named "Id", and MultiSelect is off so one order is loaded.
+            Cargar_Orden_Online(Ordenes.Rows(Ordenes.CurrentRow.Index).Cells("Id").Value)
             ' Reuses the close handler so the dialog shuts after loading.
             Cerrar.PerformClick()
         End If

@@ -19,7 +19,6 @@ Public Class FrmConsolidacion
         Label2.ForeColor = Color_Label
         ' Ruta is joined to the file name directly, so it must end with a path separator.
         Conexion_Data = New OleDb.OleDbConnection("Provider = Microsoft.ACE.OLEDB.12.0;Data Source=" & Ruta & "Data.accdb;Persist Security Info=False;")
-        Conexion_Data.Open()
         ' NumericUpDown throws on values outside the designer ranges (month 1-12, year 2011-3000).
         Nup_Mes.Value = Date.Now.Month
         Nup_Año.Value = Date.Now.Year

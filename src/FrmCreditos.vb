@@ -806,9 +806,10 @@ Public Class FrmCreditos
             Dim Fuente_Detalle As New Font("Arial", 6, FontStyle.Regular)
 
             ' --- Formatos ---
-            Dim Formato_Centro As New StringFormat With {.Alignment = StringAlignment.Center}
-            Dim Formato_Izq As New StringFormat With {.Alignment = StringAlignment.Near}
-            Dim Formato_Der As New StringFormat With {.Alignment = StringAlignment.Far}
+            ' Sin recorte: en Mono (libgdiplus) el texto recortado al rectángulo no sale en la hoja impresa.
+            Dim Formato_Centro As New StringFormat With {.Alignment = StringAlignment.Center, .FormatFlags = StringFormatFlags.NoClip}
+            Dim Formato_Izq As New StringFormat With {.Alignment = StringAlignment.Near, .FormatFlags = StringFormatFlags.NoClip}
+            Dim Formato_Der As New StringFormat With {.Alignment = StringAlignment.Far, .FormatFlags = StringFormatFlags.NoClip}
 
             Using Brocha As New SolidBrush(Color.Black)
 
@@ -1007,8 +1008,8 @@ Public Class FrmCreditos
     Private Sub DibujarFilaResumen(g As Graphics, x As Integer, ancho As Integer,
                                    fnt As Drawing.Font, br As Brush, y As Integer,
                                    etiqueta As String, valor As String)
-        Dim formIzq As New StringFormat With {.Alignment = StringAlignment.Near}
-        Dim formDer As New StringFormat With {.Alignment = StringAlignment.Far}
+        Dim formIzq As New StringFormat With {.Alignment = StringAlignment.Near, .FormatFlags = StringFormatFlags.NoClip}
+        Dim formDer As New StringFormat With {.Alignment = StringAlignment.Far, .FormatFlags = StringFormatFlags.NoClip}
         g.DrawString(etiqueta, fnt, br, New RectangleF(x, y, ancho, fnt.Height), formIzq)
         g.DrawString(valor, fnt, br, New RectangleF(x, y, ancho, fnt.Height), formDer)
     End Sub

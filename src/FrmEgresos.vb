@@ -27,10 +27,11 @@ Public Class FrmEgresos
 
     Private ReadOnly Property CallaviaDbConnString As String
         Get
-            Dim ruta As String = AppDomain.CurrentDomain.BaseDirectory & "Data\callavia.db"
+            ' La callavia.db de Ruta, la misma que usan V1.5 y los servicios de sincronizacion.
             ' SQLite leaves foreign keys off for each new connection unless asked, so "foreign
             ' keys=true" is what turns on constraint checks for item rows.
-            Return $"Data Source={ruta};Version=3;foreign keys=true;"
+            Dim dbPath As String = IO.Path.Combine(Variables_Generales.Ruta.TrimEnd("\"c, "/"c), "callavia.db")
+            Return $"Data Source={dbPath};Version=3;foreign keys=true;"
         End Get
     End Property
 

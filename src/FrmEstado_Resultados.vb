@@ -35,7 +35,7 @@ Public Class FrmEstado_Resultados
         Instruccion = "SELECT Grupo FROM Rubros "
         Instruccion += " GROUP BY Grupo"
         Call Fun_Cargar_Tabla(Grupos, "Registros")
-        Grupos.Columns.Add("Total", "Total")
+        If Not Grupos.Columns.Contains("Total") Then Grupos.Columns.Add("Total", "Total")
         Grupos.Columns("Total").DefaultCellStyle.Format = "c0"
         Grupos.AutoResizeColumns()
 
@@ -68,6 +68,10 @@ Public Class FrmEstado_Resultados
             Total_Grupo = 0
         Next
 
+    End Sub
+
+    Private Sub Buscar_Click(sender As Object, e As EventArgs) Handles Buscar.Click
+        LlenarGrid()
     End Sub
 
     Private Sub Cerrar_Click(sender As Object, e As EventArgs) Handles Cerrar.Click

@@ -52,6 +52,8 @@ Public Class FrmHistorial_Insumos
 
         Instruccion = "SELECT Insumo FROM Insumos"
         Fun_Cargar_Combo_Box(Cmb_Insumo, "Datos", "Insumo")
+        ' FrmInventario hands over the selected supply in Respuesta(1).
+        If Respuesta(1) IsNot Nothing Then Cmb_Insumo.Text = Respuesta(1).ToString
 
         ' Fecha holds the date only, with no time, so it can be compared with today's short date
         ' in Calcular_Inventario.

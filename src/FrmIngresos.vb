@@ -14,8 +14,8 @@ Public Class FrmIngresos
 
     Private ReadOnly Property CallaviaDbConnString As String
         Get
-            ' Usa rutas relativas (Data\callavia.db junto al ejecutable)
-            Dim dbPath As String = System.AppDomain.CurrentDomain.BaseDirectory & "Data\callavia.db"
+            ' La callavia.db de Ruta, la misma que usan V1.5 y los servicios de sincronizacion
+            Dim dbPath As String = IO.Path.Combine(Variables_Generales.Ruta.TrimEnd("\"c, "/"c), "callavia.db")
             Return $"Data Source={dbPath};Version=3;foreign keys=true;"
         End Get
     End Property
@@ -817,6 +817,8 @@ Public Class FrmIngresos
             Dim formatoCentro = New System.Drawing.StringFormat()
             formatoCentro.Alignment = StringAlignment.Center
             formatoCentro.LineAlignment = StringAlignment.Center
+            ' Sin recorte: en Mono (libgdiplus) el texto recortado al rectángulo no sale en la hoja impresa.
+            formatoCentro.FormatFlags = StringFormatFlags.NoClip
 
             posicion_texto = posicion_texto + 80
 
@@ -1174,6 +1176,19 @@ Public Class FrmIngresos
     ''' Punto de inicialización del cambio de medio de pago.
     ''' </summary>
     Private Sub InicializarCambioMetodo()
+        _metodoSvc = New VentaMetodoService(CallaviaDbConnString)
+        _btnCambiarMetodo = New Button() With {
+            .Name = "BtnCambiarMetodo",
+            .Text = "Cambiar Metodo",
+            .Font = Imprimir.Font,
+            .FlatStyle = FlatStyle.Flat,
+            .Location = New Point(Imprimir.Left, Imprimir.Bottom + 2),
+            .Size = New Size(Imprimir.Width, 45),
+            .BackColor = Color_Form,
+            .ForeColor = Color_Label
+        }
+        AddHandler _btnCambiarMetodo.Click, AddressOf BtnCambiarMetodo_Click
+        Imprimir.Parent.Controls.Add(_btnCambiarMetodo)
     End Sub
 
     ''' <summary>

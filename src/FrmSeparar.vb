@@ -54,10 +54,8 @@ Public Class FrmSeparar
         Mesa_Principal.Columns.Add("Total", "Total")
         Mesa_Principal.Columns.Add("ID", "ID")
         Mesa_Principal.Columns.Add("ID_Venta", "ID_Venta")
-        ' DataGridView looks up columns by name without regard to case, so "Id" and "Id_Venta"
-        ' find the "ID" and "ID_Venta" columns added above.
-        Mesa_Principal.Columns.Item("Id").Visible = False
-        Mesa_Principal.Columns.Item("Id_Venta").Visible = False
+        Mesa_Principal.Columns.Item("ID").Visible = False
+        Mesa_Principal.Columns.Item("ID_Venta").Visible = False
         ' Formato de separacion de Miles
         Mesa_Principal.Columns("Total").DefaultCellStyle.Format = "c0"
         Mesa_Principal.Columns("Precio").DefaultCellStyle.Format = "c0"
@@ -118,8 +116,8 @@ Public Class FrmSeparar
         Mesa_Traspaso.Columns.Add("Total", "Total")
         Mesa_Traspaso.Columns.Add("ID", "ID")
         Mesa_Traspaso.Columns.Add("ID_Venta", "ID_Venta")
-        Mesa_Traspaso.Columns.Item("Id").Visible = False
-        Mesa_Traspaso.Columns.Item("Id_Venta").Visible = False
+        Mesa_Traspaso.Columns.Item("ID").Visible = False
+        Mesa_Traspaso.Columns.Item("ID_Venta").Visible = False
         ' Formato de separacion de Miles
         Mesa_Traspaso.Columns("Total").DefaultCellStyle.Format = "c0"
         Mesa_Traspaso.Columns("Precio").DefaultCellStyle.Format = "c0"
@@ -237,6 +235,13 @@ Public Class FrmSeparar
 
         End If
     End Sub
+    Private Sub Pasar_Todo_Click(sender As Object, e As EventArgs) Handles Pasar_Todo.Click
+        For Each _Fila As DataGridViewRow In Mesa_Principal.Rows.Cast(Of DataGridViewRow).ToList()
+            Mesa_Principal.CurrentCell = _Fila.Cells(0)
+            Actualizar_Cantidad()
+            Pasar_Click(sender, e)
+        Next
+    End Sub
     Private Sub Regresar_Click(sender As Object, e As EventArgs) Handles Regresar.Click
 
         Fila = Mesa_Principal.Rows.Count
@@ -352,6 +357,19 @@ Public Class FrmSeparar
                     'Se ejecuta insert
                     Fun_Ejecutar_Consulta("Datos")
 
+                    ' La linea sale de la mesa de origen (por su ID_Venta): se descuenta y se borra si queda vacia
+                    Comando.Parameters.Clear()
+                    Comando.Parameters.AddWithValue("@Cantidad", Cantidad)
+                    Comando.Parameters.AddWithValue("@Total", Total)
+                    Comando.Parameters.AddWithValue("@ID_Venta", ID_Venta)
+                    Instruccion = "UPDATE Mesa SET Cantidad = Cantidad - ?, Total = Total - ? WHERE ID_Venta = ?"
+                    Fun_Ejecutar_Consulta("Datos")
+                    Comando.Parameters.Clear()
+                    Comando.Parameters.AddWithValue("@ID_Venta", ID_Venta)
+                    Instruccion = "DELETE FROM Mesa WHERE ID_Venta = ? AND Cantidad <= 0"
+                    Fun_Ejecutar_Consulta("Datos")
+                    Comando.Parameters.Clear()
+
                 Next
                 'Limpiamos el grid
                 Mesa_Traspaso.Rows.Clear()
@@ -372,10 +390,10 @@ Public Class FrmSeparar
     Private Sub Flechas_Direccion(sender As Object, e As KeyEventArgs) Handles Txt_Total_Separar.KeyDown
         Call Fun_Felchas_Direccion(sender, e, Me)
     End Sub
-    Private Sub Boton_Enter_Combo(sender As Object, e As KeyEventArgs)
+    Private Sub Boton_Enter_Combo(sender As Object, e As KeyEventArgs) Handles Cmb_Mesa.KeyDown
         Call Fun_Cmb_Enter(sender, e, Nothing)
     End Sub
-    Private Sub Combo_Leave(sender As Object, e As EventArgs)
+    Private Sub Combo_Leave(sender As Object, e As EventArgs) Handles Cmb_Mesa.Leave
         Call Fun_Cmb_Leave(sender, e, "")
     End Sub
     Private Sub Solo_Numeros_Textos_KeyPress(sender As Object, e As KeyPressEventArgs)

@@ -1234,7 +1234,8 @@ Public Class FrmVentaV15
                 _lineasComandaAImprimir = grupo.ToList()
                 Using docComanda As New PrintDocument()
                     If Not String.IsNullOrWhiteSpace(printerNombre) Then
-                        docComanda.PrinterSettings.PrinterName = printerNombre
+                        ' Mono lanza al asignar una impresora que no existe; IsValid lo dice abajo.
+                        Try : docComanda.PrinterSettings.PrinterName = printerNombre : Catch ex As NullReferenceException : End Try
                     End If
                     If Not docComanda.PrinterSettings.IsValid Then
                         MessageBox.Show($"La impresora de comanda no es válida ({printerNombre}). Revisa Configuración → Impresión o la impresora de la sección.",
@@ -1288,6 +1289,8 @@ Public Class FrmVentaV15
             ' La nota del producto sale debajo de la línea.
             Dim fTachada As Font = New Font("Arial", 15, FontStyle.Bold Or FontStyle.Strikeout)
             Dim fSubLinea As Font = New Font("Arial", 11, FontStyle.Regular)
+            ' Sin recorte: en Mono (libgdiplus) el texto recortado al rectángulo no sale en la hoja impresa.
+            Dim fmtLinea As New StringFormat() With {.FormatFlags = StringFormatFlags.NoClip Or StringFormatFlags.LineLimit}
             If _lineasComandaAImprimir IsNot Nothing Then
                 For Each l As VentaV15Service.LineaVenta In _lineasComandaAImprimir
                     ' Strikeout needs both conditions: an addition ticket and a line already
@@ -1296,11 +1299,11 @@ Public Class FrmVentaV15
                     Dim texto As String = $"{l.Cantidad:0.##} x {l.Nombre}"
                     ' El texto se limita a dos líneas como máximo.
                     Dim anchoTextoPx As Integer = CInt(Math.Ceiling(Math.Min(e.Graphics.MeasureString(texto, f, 266).Height, f.Height * 2)))
-                    e.Graphics.DrawString(texto, f, Brushes.Black, New RectangleF(10, y, 266, anchoTextoPx))
+                    e.Graphics.DrawString(texto, f, Brushes.Black, New RectangleF(10, y, 266, anchoTextoPx), fmtLinea)
                     ' Each item row advances at least 26 px, even for short one-line text.
                     y += Math.Max(26, anchoTextoPx + 2)
                     If Not String.IsNullOrWhiteSpace(l.Nota) Then
-                        e.Graphics.DrawString("* " & l.Nota.Trim(), fSubLinea, Brushes.Black, New RectangleF(28, y, 240, fSubLinea.Height * 3))
+                        e.Graphics.DrawString("* " & l.Nota.Trim(), fSubLinea, Brushes.Black, New RectangleF(28, y, 240, fSubLinea.Height * 3), fmtLinea)
                         Dim hNotaPx As Single = e.Graphics.MeasureString("* " & l.Nota.Trim(), fSubLinea, 240).Height
                         y += CInt(Math.Max(fSubLinea.Height, hNotaPx)) + 4
                     End If
@@ -1316,7 +1319,7 @@ Public Class FrmVentaV15
 
             ' Bloque inferior grande con la modalidad, para distinguir de un vistazo a dónde va.
             Dim fModo As Font = New Font("Arial", 16, FontStyle.Bold)
-            Dim fmtCentro As New StringFormat() With {.Alignment = StringAlignment.Center}
+            Dim fmtCentro As New StringFormat() With {.Alignment = StringAlignment.Center, .FormatFlags = StringFormatFlags.NoClip}
             ' "Mesa N" → "MESA N", "Mostrador" → "MOSTRADOR"; cualquier otra modalidad → "LLEVAR".
             Dim modoTexto As String
             ' "Mesa 4" prints as "MESA 4" and "Mostrador" as "MOSTRADOR". Every other mode,
@@ -1351,7 +1354,7 @@ Public Class FrmVentaV15
             If _factLineas Is Nothing OrElse _factLineas.Count = 0 Then Exit Sub
             Using docFactura As New PrintDocument()
                 If Not String.IsNullOrWhiteSpace(Variables_Generales.Impresora_Factura) Then
-                    docFactura.PrinterSettings.PrinterName = Variables_Generales.Impresora_Factura
+                    Try : docFactura.PrinterSettings.PrinterName = Variables_Generales.Impresora_Factura : Catch ex As NullReferenceException : End Try
                 End If
                 If Not docFactura.PrinterSettings.IsValid Then
                     ' The sale is already committed by the time this runs, so printer errors only
@@ -1377,7 +1380,8 @@ Public Class FrmVentaV15
             Dim fCuerpo As Font = New Font("Arial", 9, FontStyle.Regular)
             Dim fItem As Font = New Font("Arial", 10, FontStyle.Regular)
             Dim fTotal As Font = New Font("Arial", 12, FontStyle.Bold)
-            Dim fmtCentro As New StringFormat() With {.Alignment = StringAlignment.Center}
+            ' Sin recorte: en Mono (libgdiplus) el texto recortado al rectángulo no sale en la hoja impresa.
+            Dim fmtCentro As New StringFormat() With {.Alignment = StringAlignment.Center, .FormatFlags = StringFormatFlags.NoClip}
 
             ' Logo desde Logo_RutaLocal (si no hay, sigue sin logo).
             Try
@@ -1450,7 +1454,7 @@ Public Class FrmVentaV15
                     ' The address is clipped to two lines of the body font. The next row moves
                     ' down by the measured height, with the same cap.
                     Dim rectDir As New RectangleF(8, y, anchoTicket - 16, fCuerpo.Height * 2)
-                    e.Graphics.DrawString("Dirección: " & _factClienteDireccion, fCuerpo, Brushes.Black, rectDir)
+                    e.Graphics.DrawString("Dirección: " & _factClienteDireccion, fCuerpo, Brushes.Black, rectDir, New StringFormat(StringFormatFlags.NoClip Or StringFormatFlags.LineLimit))
                     Dim hDirPx As Single = Math.Min(e.Graphics.MeasureString("Dirección: " & _factClienteDireccion, fCuerpo, anchoTicket - 16).Height, fCuerpo.Height * 2)
                     y += CInt(Math.Ceiling(hDirPx)) + 2
                 End If

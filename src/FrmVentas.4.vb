@@ -242,6 +242,8 @@ Partial Public Class FrmVentas
             Dim formato As New StringFormat
             formato.Alignment = StringAlignment.Center
             formato.LineAlignment = StringAlignment.Center
+            ' Sin recorte: en Mono (libgdiplus) el texto recortado al rectángulo no sale en la hoja impresa.
+            formato.FormatFlags = StringFormatFlags.NoClip
 
             ' A table number of 0 is the counter sale and prints as "Caja". A non-numeric value
             ' throws and ends in the error message below.

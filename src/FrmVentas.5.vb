@@ -130,6 +130,8 @@ Partial Class FrmVentas
             Dim formato As New StringFormat()
             formato.Alignment = StringAlignment.Center
             formato.LineAlignment = StringAlignment.Center
+            ' Sin recorte: en Mono (libgdiplus) el texto recortado al rectángulo no sale en la hoja impresa.
+            formato.FormatFlags = StringFormatFlags.NoClip
             ' This width is only the box used to center the LLEVAR, MESA and ADICION labels. Item
             ' lines wrap by Limite_Impresion.
             If Limite_Impresion_2 = 21 Then

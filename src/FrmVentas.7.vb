@@ -311,8 +311,9 @@ Partial Public Class FrmVentas
         }
 
         ' Definir la ruta del archivo y la ruta del logo
-        Dim rutaArchivo As String = "D:\Escritorio\Factura Callavia.pdf"
-        Dim rutaLogo As String = "D:\Escritorio\Logo Callavia.png"
+        Dim escritorio As String = Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory)
+        Dim rutaArchivo As String = Path.Combine(escritorio, "Factura Callavia.pdf")
+        Dim rutaLogo As String = Path.Combine(escritorio, "Logo Callavia.png")
 
         ' Definir colores (RGB)
         Dim colorFondoPrimeraFila As New BaseColor(255, 0, 0) ' Fondo para la primera fila de la casilla superior
@@ -334,6 +335,7 @@ Partial Public Class FrmVentas
 
     Private Sub Separar_Click(sender As Object, e As EventArgs) Handles Separar.Click
         FrmSeparar.ShowDialog()
+        LlenarGrid()
     End Sub
 
     Private Sub Anotaciones_Leave(sender As Object, e As EventArgs) Handles Anotaciones.Leave

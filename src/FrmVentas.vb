@@ -255,7 +255,7 @@ Partial Public Class FrmVentas
         Variables_Generales.Instruccion = Variables_Generales.Instruccion + " FROM Mesa WHERE Mesa = '" & Variables_Generales.Nombre_Mesa.Replace("'", "''") & "'"
 
         Funciones.Fun_Cargar_Tabla(Ordenes, "Datos")
-        Ordenes.Columns("Id").Visible = False
+        Ordenes.Columns("ID").Visible = False
         Ordenes.Columns("Estado").Visible = False
 
         ' "c0" shows currency with no decimal places.

@@ -1570,8 +1570,9 @@ Public Class FrmVerificacionInventarioV15
                             Dim sist As String = If(drow.Cells("Cantidad_Sistema").Value?.ToString(), "")
                             Dim fis As String = If(drow.Cells("Cantidad_Fisica").Value?.ToString(), "")
                             Dim linea As String = nombre & "    Sist: " & sist & "    Fis: " & fis & "    Dif: " & difText
-                            ' The full layout clips each row to a single box 16 units high.
-                            g.DrawString(linea, fRowBold, Brushes.Black, New RectangleF(x, y, w, 16))
+                            ' The full layout keeps each row to the lines that fit a box 16 units high (Mono
+                            ' loses text clipped to a rectangle on the printed page).
+                            g.DrawString(linea, fRowBold, Brushes.Black, New RectangleF(x, y, w, 16), New StringFormat(StringFormatFlags.NoClip Or StringFormatFlags.LineLimit))
                             y += 18
                         End If
                         _printRowIdx += 1

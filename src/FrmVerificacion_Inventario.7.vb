@@ -420,10 +420,13 @@ Partial Public Class FrmVerificacion_Inventario
             Dim formatoCentrado As New StringFormat()
             formatoCentrado.Alignment = StringAlignment.Center
             formatoCentrado.LineAlignment = StringAlignment.Center
+            ' Sin recorte: en Mono (libgdiplus) el texto recortado al rectángulo no sale en la hoja impresa.
+            formatoCentrado.FormatFlags = StringFormatFlags.NoClip
             ' Se establece el formato para justificar el texto.
             Dim formatoJustificado As New StringFormat()
             formatoJustificado.Alignment = StringAlignment.Near
             formatoJustificado.LineAlignment = StringAlignment.Near
+            formatoJustificado.FormatFlags = StringFormatFlags.NoClip
 
             Dim Fuente As New Drawing.Font("Arial", 10, FontStyle.Bold)
 

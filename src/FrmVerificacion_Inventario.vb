@@ -37,7 +37,7 @@ Partial Public Class FrmVerificacion_Inventario
 
     ' Cache ligera para mostrar el último valor verificado en el grid (cantidades + daños)
     ' Clave = [Nombre] & "|" & [Cod_Interno]
-    Private _valoresVerificacion As Dictionary(Of String, Integer)
+    Private _valoresVerificacion As New Dictionary(Of String, Integer)(StringComparer.OrdinalIgnoreCase)
 
     ' Flag de solo lectura cuando la máquina está en otra sucursal
     Private _modoSoloLectura As Boolean
@@ -85,7 +85,7 @@ Partial Public Class FrmVerificacion_Inventario
     ''' <summary>
     ''' Grupos predeterminados de insumos por número de caja.
     ''' </summary>
-    Private ReadOnly GRUPOS_PREDETERMINADOS() As String
+    Private ReadOnly GRUPOS_PREDETERMINADOS() As String = {"General"}
 
 #End Region
 

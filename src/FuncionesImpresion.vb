@@ -128,17 +128,17 @@ Public Module FuncionesImpresion
         Try
             If doc Is Nothing Then Return False
 
+            ' Validar disponibilidad antes de imprimir (Mono falla al asignar un nombre que no existe)
+            If Not EsImpresoraDisponible(If(String.IsNullOrWhiteSpace(printerName), doc.PrinterSettings.PrinterName, printerName)) Then
+                MostrarImpresoraNoDisponible(Variables_Generales.Nombre_Empresa)
+                Return False
+            End If
+
             ' Configurar impresora si fue especificada
             If Not String.IsNullOrWhiteSpace(printerName) Then
                 ' This overwrites the caller's document settings, and the new printer name stays
                 ' on doc after the call.
                 doc.PrinterSettings.PrinterName = printerName
-            End If
-
-            ' Validar disponibilidad antes de imprimir
-            If Not EsImpresoraDisponible(doc.PrinterSettings.PrinterName) Then
-                MostrarImpresoraNoDisponible(Variables_Generales.Nombre_Empresa)
-                Return False
             End If
 
             doc.Print()

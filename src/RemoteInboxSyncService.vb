@@ -400,24 +400,24 @@ Public Class RemoteInboxSyncService
                     Dim egreso = DeserializeEgreso(payload, syncId)
                     If egreso Is Nothing OrElse String.IsNullOrEmpty(egreso.SyncId) Then Return False
                     ' The ack goes out only after the Process call returns, and True counts
-                    ' the item. AcknowledgeItem is an Async Sub, so this method does not wait
-                    ' for the POST.
+                    ' the item. The POST is waited for, since the poll's client is disposed
+                    ' when the poll ends.
                     ProcessEgresoFromSync(egreso)
-                    AcknowledgeItem(client, egreso.SyncId, "egreso")
+                    AcknowledgeItem(client, egreso.SyncId, "egreso").Wait()
                     Return True
 
                 Case "movimiento_inventario", "movimiento", "mov_inventario"
                     Dim mov = DeserializeMovInventario(payload, syncId)
                     If mov Is Nothing OrElse String.IsNullOrEmpty(mov.SyncId) Then Return False
                     ProcessMovInventarioFromSync(mov)
-                    AcknowledgeItem(client, mov.SyncId, "movimiento_inventario")
+                    AcknowledgeItem(client, mov.SyncId, "movimiento_inventario").Wait()
                     Return True
 
                 Case "egreso_item", "egreso_items"
                     Dim item_e = DeserializeEgresoItem(payload, syncId)
                     If item_e Is Nothing OrElse String.IsNullOrEmpty(item_e.SyncId) Then Return False
                     ProcessEgresoItemFromSync(item_e)
-                    AcknowledgeItem(client, item_e.SyncId, "egreso_item")
+                    AcknowledgeItem(client, item_e.SyncId, "egreso_item").Wait()
                     Return True
 
                 Case Else
@@ -942,10 +942,10 @@ Public Class RemoteInboxSyncService
         End If
     End Sub
 
-    ' POST fire-and-forget al ack del item procesado. Best-effort: si falla
+    ' POST al ack del item procesado. Best-effort: si falla
     ' el ack, el backend lo re-sirve en el proximo poll y aplicamos UPSERT
     ' idempotente por sync_id.
-    Private Async Sub AcknowledgeItem(client As HttpClient, syncId As String, entidad As String)
+    Private Async Function AcknowledgeItem(client As HttpClient, syncId As String, entidad As String) As Task
         Try
             If String.IsNullOrEmpty(syncId) Then Return
             ' syncId and entidad are both URI-escaped. The poll's client is used, so the
@@ -958,7 +958,7 @@ Public Class RemoteInboxSyncService
         Catch
             ' Silencioso. El retry idempotente lo cubre.
         End Try
-    End Sub
+    End Function
 
 #End Region
 
@@ -1043,12 +1043,13 @@ Public Class RemoteInboxSyncService
                 LogToFile("INFO", String.Format("PollInbox done: itemsProcesados={0} totalEgresos={1} totalMovInv={2}", procesados, TotalEgresosRecibidos, TotalMovimientosRecibidos))
                 ResetBackoff()
             Catch ex As HttpRequestException
-                ' Network errors and timeouts neither back off nor clear the failure count.
-                ' They leave LastError untouched and raise no SyncFailed, and the next tick
-                ' runs at the current interval.
-                LogToFile("WARN", String.Format("PollInbox HttpRequestException: {0} (transient, sin backoff)", ex.Message))
+                ' Network errors and timeouts back off like an HTTP error. They leave LastError
+                ' untouched and raise no SyncFailed.
+                LogToFile("WARN", String.Format("PollInbox HttpRequestException: {0}", ex.Message))
+                ApplyBackoff()
             Catch ex As TaskCanceledException
                 LogToFile("WARN", String.Format("PollInbox TaskCanceledException (timeout 15s o cancel) - InnerException={0}", If(ex.InnerException IsNot Nothing, ex.InnerException.Message, "(none)")))
+                ApplyBackoff()
             Catch ex As Exception
                 LastError = ex.Message
                 LogToFile("ERROR", String.Format("PollInbox Exception {0}: {1}", ex.GetType().Name, ex.Message))

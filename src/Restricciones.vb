@@ -45,6 +45,10 @@ Module Restricciones
                     Mesa.Txt_Precio.Focus()
                 End If
 
+            Case "Orden-Unica"
+                ' Solo la linea seleccionada de la orden (HojaImpresion3) a la impresora de ordenes.
+                ImprimirDocumentoSeguro(Mesa.HojaImpresion3, Impresora_Orden, "la orden")
+
             Case "Configuracion"
                 FrmConfiguracion.Label9.Visible = True
                 FrmConfiguracion.Cmb_Venta.Visible = True
@@ -551,9 +555,11 @@ Module Restricciones
                     Try
                         System.Diagnostics.Process.Start(localUrlWa)
                     Catch ex As Exception
-                        ' An exception from this second attempt is not caught in this method.
-                        System.Diagnostics.Process.Start(
-                            "https://wa.me/575550100000")
+                        Try
+                            System.Diagnostics.Process.Start(
+                                "https://wa.me/575550100000")
+                        Catch
+                        End Try
                     End Try
 
                     ' ExitThread ends the message loop on this thread, and Return stops any

@@ -124,6 +124,13 @@ Public Class SQLiteV15DataService
     ' (Variables_Generales.Conexion_Datos). Safe to call on every startup: it does nothing
     ' when the sentinel tables already have rows.
     Private Sub AutoPopulateFromAccess(conn As System.Data.SQLite.SQLiteConnection)
+        ' Migracion legacy completa ya marcada (VentanaPrincipalV15.MarcarMigracionLegacyHecha): nada que poblar.
+        Try
+            Using cmd As New System.Data.SQLite.SQLiteCommand("SELECT COUNT(*) FROM configuracion WHERE clave = 'migracion_legacy_completa'", conn)
+                If CInt(cmd.ExecuteScalar()) > 0 Then Return
+            End Using
+        Catch
+        End Try
         Try
             ' Check sentinels: if already populated, skip.
             ' Use productos/Usuarios/clientes as sentinels.

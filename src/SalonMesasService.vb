@@ -14,7 +14,7 @@ Public NotInheritable Class SalonMesasService
     Public Const ESTADO_POR_COBRAR As String = "por_cobrar"
     Public Const ESTADO_RESERVADA As String = "reservada"
 
-    Public Const CFG_CANTIDAD_MESAS As String = "salon_mesas_cantidad"
+    Public Const CFG_CANTIDAD_MESAS As String = "Mod_CantidadMesas"
     Public Const CANTIDAD_MESAS_DEFAULT As Integer = 20
 
     ''' <summary>
@@ -24,7 +24,7 @@ Public NotInheritable Class SalonMesasService
     End Sub
 
     ''' <summary>
-    ''' Crea los registros faltantes (1..n) según el <c>salon_mesas_cantidad</c>
+    ''' Crea los registros faltantes (1..n) según el <c>Mod_CantidadMesas</c>
     ''' de la configuración y actualiza la columna <c>activo</c> con ese mismo conteo
     ''' (1..n visibles, el resto queda como inactivo). Idempotente.
     ''' </summary>
@@ -64,24 +64,19 @@ Public NotInheritable Class SalonMesasService
     End Sub
 
     ''' <summary>
-    ''' Devuelve la cantidad de mesas que el admin configuró en "salon_mesas_cantidad"
+    ''' Devuelve la cantidad de mesas que el admin configuró en "Mod_CantidadMesas"
     ''' (entre 1 y 60). Si no hay valor guardado, usa el default (20).
     ''' </summary>
     Public Shared Function LeerCantidadConfigurada() As Integer
         Try
-            Using con As New SQLiteConnection(ConnString())
-                con.Open()
-                Using cmd As New SQLiteCommand("SELECT valor FROM configuracion WHERE clave = @k LIMIT 1", con)
-                    cmd.Parameters.AddWithValue("@k", CFG_CANTIDAD_MESAS)
-                    Dim v = cmd.ExecuteScalar()
-                    Dim n As Integer
-                    ' The value must parse as a positive integer and is capped at 60. For example,
-                    ' "75" gives 60, while "0", "-3" or "abc" fall through to the default.
-                    If v IsNot Nothing AndAlso Not IsDBNull(v) AndAlso Integer.TryParse(v.ToString(), n) AndAlso n > 0 Then
-                        Return Math.Min(n, 60)
-                    End If
-                End Using
-            End Using
+            ' El mismo valor que guarda Configuracion (Mod_CantidadMesas en ConfigurationService).
+            Dim v = ConfigurationService.Instance.GetConfigValue(CFG_CANTIDAD_MESAS, "")
+            Dim n As Integer
+            ' The value must parse as a positive integer and is capped at 60. For example,
+            ' "75" gives 60, while "0", "-3" or "abc" fall through to the default.
+            If Integer.TryParse(v, n) AndAlso n > 0 Then
+                Return Math.Min(n, 60)
+            End If
         Catch ex As Exception
         End Try
         ' Also reached when the key is missing or when any database error occurs.

@@ -764,6 +764,13 @@ Partial Public Class VentanaPrincipalV15
             Dim sinTransacciones As Boolean
             Using con As New System.Data.SQLite.SQLiteConnection($"Data Source={dbPath};Version=3;")
                 con.Open()
+                ' Con el marcador de MarcarMigracionLegacyHecha la migracion ya corrio: no se repite.
+                Try
+                    Using cmd As New System.Data.SQLite.SQLiteCommand("SELECT COUNT(*) FROM configuracion WHERE clave = 'migracion_legacy_completa'", con)
+                        If CInt(cmd.ExecuteScalar()) > 0 Then Return False
+                    End Using
+                Catch
+                End Try
                 sinProductos = ContarTablaSegura(con, "productos") = 0
                 ' Transactions count as missing only when ventas, egresos and arqueos are all
                 ' empty. One row in any of them is enough to skip this reason.

@@ -74,6 +74,7 @@ Partial Public Class Ventana_Principal
         ActualizarVisibilidadPorModoInstalador()
 
         ' INYECTAR MENÚ DE ALQUILERES DINÁMICAMENTE
+        Variables_Generales.Modo_Inventario = ConfigurationService.Instance.GetConfigValue("Modo_Inventario", Variables_Generales.Modo_Inventario)
         ConfigurarMenuAlquiler()
 
         ' ════ INYECTAR BOTÓN TEMPORAL "V1.5" EN ESQUINA TOP-RIGHT ════
@@ -212,11 +213,12 @@ Partial Public Class Ventana_Principal
             ' Verificar si existe el menú Referencias
             If ReferenciasToolStripMenuItem Is Nothing Then Return
 
+            ' A later call (FrmConfiguracionGeneral) finds the items already there.
+            If ReferenciasToolStripMenuItem.DropDownItems.ContainsKey("MnuAlquilerArticulos") Then Return
+
             ' Crear separador
             Dim separadorAlquiler As New ToolStripSeparator()
-            ' Items are appended on every call without checking for existing ones, so a second
-            ' call adds duplicates. If an exception occurs partway, the items already added stay
-            ' in the menu.
+            ' If an exception occurs partway, the items already added stay in the menu.
             ReferenciasToolStripMenuItem.DropDownItems.Add(separadorAlquiler)
 
             ' ═══ ITEM 1: Artículos de Alquiler ═══
@@ -242,6 +244,8 @@ Partial Public Class Ventana_Principal
             mnuActivos.Name = "MnuAlquilerActivos"
             AddHandler mnuActivos.Click, AddressOf MnuAlquilerActivos_Click
             ReferenciasToolStripMenuItem.DropDownItems.Add(mnuActivos)
+
+            FrmPrestamosActivos.VerificarVencimientosAlIniciar()
 
         Catch ex As Exception
         End Try

@@ -7,6 +7,10 @@ Public Module Entorno
 
     Public ReadOnly Dialogos As New List(Of String)
     Public RespuestaDialogos As DialogResult = DialogResult.OK
+    ' Por nombre de formulario: la proxima vez que se muestre modal, la prueba lo maneja con esta accion
+    ' (llenar y pulsar sus botones; debe cerrarlo) en vez de responderlo con RespuestaDialogos.
+    Public ReadOnly AlMostrar As New Dictionary(Of String, Action(Of Form))
+    Private ReadOnly _manejados As New HashSet(Of Form)
     <ThreadStatic> Private _vigia As Timer
 
     Public Function Preparar(Optional mesas As Integer = 21) As String
@@ -24,6 +28,9 @@ Public Module Entorno
         API_MODE = "Development"
         LocalConfigurationService.Instance.SetValue("HostVerificacionInternet", "127.0.0.1")
         VigilarDialogos()
+        ' El programa se usa con la cultura de Colombia (fechas dd/MM, miles con punto).
+        Globalization.CultureInfo.DefaultThreadCurrentCulture = New Globalization.CultureInfo("es-CO")
+        Threading.Thread.CurrentThread.CurrentCulture = Globalization.CultureInfo.DefaultThreadCurrentCulture
 
         EnsureBDTemplates(Ruta)
         Conexion_Datos = Conexion("Datos")
@@ -93,18 +100,59 @@ Public Module Entorno
     ' se quede esperando; su texto queda en Dialogos.
     Public Sub VigilarDialogos()
         Dialogos.Clear()
+        AlMostrar.Clear()
         If _vigia IsNot Nothing Then Return
         _vigia = New Timer With {.Interval = 300}
         AddHandler _vigia.Tick, Sub()
                                     For Each f As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form).ToList()
-                                        If f.Modal Then
+                                        If f.Modal AndAlso Not _manejados.Contains(f) Then
                                             Dialogos.Add(f.Text & ": " & TextoDe(f))
-                                            f.DialogResult = RespuestaDialogos
+                                            Dim accion As Action(Of Form) = Nothing
+                                            If AlMostrar.TryGetValue(f.Name, accion) Then
+                                                ' La accion corre fuera del Tick (que no se repite mientras corre); si deja
+                                                ' el formulario abierto, el Tick siguiente lo responde.
+                                                AlMostrar.Remove(f.Name)
+                                                _manejados.Add(f)
+                                                f.BeginInvoke(New Action(Sub()
+                                                                             Try : accion(f) : Catch ex As Exception : Dialogos.Add("Error: " & ex.ToString()) : Finally : _manejados.Remove(f) : End Try
+                                                                         End Sub))
+                                            Else
+                                                f.DialogResult = RespuestaDialogos
+                                            End If
                                         End If
                                     Next
                                 End Sub
         _vigia.Start()
     End Sub
+
+    ' Impresora de las pruebas: la cola de CUPS "Callavia_PDF" (cups-pdf) deja cada trabajo como un PDF en la
+    ' carpeta PDF del usuario (Out ${HOME}/PDF de cups-pdf.conf). Impresos espera (acotado) a que la cola quede
+    ' vacia con al menos "cuantos" PDF escritos desde "desde", y devuelve su texto (pdftotext), en orden.
+    Public Const ImpresoraPdf As String = "Callavia_PDF"
+
+    Public Function Impresos(desde As DateTime, Optional cuantos As Integer = 1, Optional segundos As Integer = 20) As List(Of String)
+        Dim carpeta As New DirectoryInfo(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF"))
+        Dim limite = DateTime.Now.AddSeconds(segundos)
+        Dim nuevos As New List(Of System.IO.FileInfo)
+        Do
+            If carpeta.Exists Then nuevos = carpeta.GetFiles("*.pdf").Where(Function(f) f.LastWriteTime >= desde).OrderBy(Function(f) f.LastWriteTime).ToList()
+            If nuevos.Count >= cuantos AndAlso Salida("lpstat", "-o " & ImpresoraPdf).Trim() = "" Then Exit Do
+            If DateTime.Now > limite Then Exit Do
+            Threading.Thread.Sleep(250)
+            carpeta.Refresh()
+        Loop
+        Return nuevos.Select(Function(f) Salida("pdftotext", $"-layout ""{f.FullName}"" -")).ToList()
+    End Function
+
+    Private Function Salida(programa As String, argumentos As String) As String
+        Dim inicio As New ProcessStartInfo(programa, argumentos) With {
+            .UseShellExecute = False, .RedirectStandardOutput = True, .StandardOutputEncoding = Text.Encoding.UTF8, .CreateNoWindow = True}
+        Using p = Process.Start(inicio)
+            Dim texto = p.StandardOutput.ReadToEnd()
+            p.WaitForExit(10000)
+            Return texto
+        End Using
+    End Function
 
     ' El MessageBox de Mono dibuja su texto sin controles: se lee de sus campos.
     Private Function TextoDe(f As Form) As String

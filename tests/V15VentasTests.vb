@@ -1,0 +1,364 @@
+Imports System.Data.SQLite
+Imports System.Reflection
+
+' V1.5: el shell (primer arranque, sesion), el POS y el plano de salon.
+Public Class V15VentasTests
+
+    ' Datos del legado que el primer arranque migra: dos usuarios, dos productos y la receta de uno.
+    Private Shared Sub Preparar()
+        Entorno.Preparar()
+        V15DataServiceFactory.Reset()
+        DirectBootV15 = False
+        Usuario = Nothing
+        Usuario_Permisos = Nothing
+        Impresora_Orden = Entorno.ImpresoraPdf
+        Impresora_Factura = Entorno.ImpresoraPdf
+        For Each texto In {"INSERT INTO Usuarios (Nombre, Contraseña, Rol, Activo) VALUES ('Ana', '1234', 'Administrador', 'Si')",
+                         "INSERT INTO Usuarios (Nombre, Contraseña, Rol, Activo) VALUES ('Beto', '9999', 'Mesero', 'Si')",
+                         "INSERT INTO Productos (Producto, Precio, Inventario_Directo, Inventario, Costo, Codigo) VALUES ('Hamburguesa', 15000, False, 0, 0, '770001')",
+                         "INSERT INTO Productos (Producto, Precio, Inventario_Directo, Inventario, Costo, Codigo) VALUES ('Gaseosa', 4000, False, 0, 0, '770002')",
+                         "INSERT INTO Insumos (Insumo, Inventario_Directo, Inventario, Costo) VALUES ('Pan', False, 50, 500)",
+                         "INSERT INTO Insumos (Insumo, Inventario_Directo, Inventario, Costo) VALUES ('Carne', False, 40, 3000)",
+                         "INSERT INTO Insumos_Asignados (Producto, Insumo, Cantidad, Costo, Total) VALUES ('Hamburguesa', 'Pan', 1, 500, 500)",
+                         "INSERT INTO Insumos_Asignados (Producto, Insumo, Cantidad, Costo, Total) VALUES ('Hamburguesa', 'Carne', 2, 3000, 6000)"}
+            Instruccion = texto
+            Fun_Ejecutar_Consulta("Datos")
+        Next
+    End Sub
+
+    Private Shared Function Sql(consulta As String) As DataTable
+        Return V15DataServiceFactory.GetService().ExecuteQuery(consulta)
+    End Function
+
+    Private Shared Function Valor(consulta As String) As Object
+        Dim t = Sql(consulta)
+        Return If(t.Rows.Count = 0, Nothing, t.Rows(0)(0))
+    End Function
+
+    ' Bombea mensajes hasta que se cumpla la condicion (acotado).
+    Private Shared Function Esperar(condicion As Func(Of Boolean), Optional segundos As Integer = 30) As Boolean
+        Dim limite = DateTime.Now.AddSeconds(segundos)
+        Do Until condicion()
+            If DateTime.Now > limite Then Return False
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop
+        Return True
+    End Function
+
+    Private Shared Function Campo(Of T)(obj As Object, nombre As String) As T
+        ' Los campos WithEvents de VB guardan el control en "_Nombre".
+        Dim f = If(obj.GetType().GetField(nombre, BindingFlags.NonPublic Or BindingFlags.Instance), obj.GetType().GetField("_" & nombre, BindingFlags.NonPublic Or BindingFlags.Instance))
+        Return CType(f.GetValue(obj), T)
+    End Function
+
+    Private Shared Function Llamar(obj As Object, metodo As String, ParamArray args As Object()) As Object
+        Return obj.GetType().GetMethod(metodo, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(obj, args)
+    End Function
+
+    Private Shared Function Controles(raiz As Control) As IEnumerable(Of Control)
+        Return raiz.Controls.Cast(Of Control).SelectMany(Function(c) {c}.Concat(Controles(c)))
+    End Function
+
+    Private Shared Function Boton(raiz As Control, texto As String) As Button
+        Return Controles(raiz).OfType(Of Button).First(Function(b) b.Text = texto)
+    End Function
+
+    ' Entra por el dialogo de sesion abierto (modal): elige el usuario y prueba cada clave en orden (PIN por el
+    ' teclado, o contrasena), guardando el aviso que deja cada intento.
+    Private Shared Function ConducirLogin(nombre As String, claves As String(), avisos As List(Of String), porPin As Boolean) As Timer
+        Dim paso As Integer = 0
+        Dim limite = DateTime.Now.AddSeconds(40)
+        Dim t As New Timer With {.Interval = 100}
+        AddHandler t.Tick, Sub()
+                               ' Ningun otro modal ni un dialogo que no cede dejan colgada la prueba.
+                               For Each otro In Application.OpenForms.Cast(Of Form).Where(Function(f) f.Modal AndAlso (DateTime.Now > limite OrElse TypeOf f IsNot FrmCambioUsuarioV15)).ToList()
+                                   avisos.Add(otro.Text)
+                                   otro.DialogResult = If(TypeOf otro Is FrmCambioUsuarioV15, DialogResult.Cancel, DialogResult.Yes)
+                               Next
+                               Dim dlg = Application.OpenForms.OfType(Of FrmCambioUsuarioV15).FirstOrDefault()
+                               If dlg Is Nothing OrElse paso > claves.Length Then Return
+                               Dim estado = Campo(Of Label)(dlg, "_lblEstado")
+                               If paso > 0 Then
+                                   If estado.Text = "Validando..." Then Return
+                                   avisos.Add(estado.Text)
+                               End If
+                               If paso = claves.Length Then paso += 1 : Return
+                               Dim cmb = Campo(Of ComboBox)(dlg, "_cmbUsuarios")
+                               cmb.SelectedIndex = cmb.Items.Cast(Of Object).ToList().FindIndex(Function(i) i.ToString().StartsWith(nombre))
+                               Dim clave = claves(paso)
+                               paso += 1
+                               If porPin Then
+                                   For Each digito As Char In clave
+                                       Boton(dlg, digito.ToString()).PerformClick()
+                                   Next
+                                   Boton(dlg, "OK").PerformClick()
+                               Else
+                                   If Not Campo(Of Boolean)(dlg, "_modoPassword") Then Llamar(dlg, "AlternarModo")
+                                   Campo(Of TextBox)(dlg, "_txtPassword").Text = clave
+                                   Boton(dlg, "Entrar").PerformClick()
+                               End If
+                           End Sub
+        t.Start()
+        Return t
+    End Function
+
+    ' Un arranque directo de V1.5 (como lo deja Carga_Incial): sesion por el dialogo y luego el inicio (el plano).
+    Private Shared Function Arrancar(nombre As String, claves As String(), Optional porPin As Boolean = False) As List(Of String)
+        V15DataServiceFactory.Reset()
+        DirectBootV15 = True
+        Entorno.RespuestaDialogos = DialogResult.None
+        Dim avisos As New List(Of String)
+        Dim conductor = ConducirLogin(nombre, claves, avisos, porPin)
+        Dim shell As New VentanaPrincipalV15()
+        Try
+            shell.Show()
+            Assert.True(Esperar(Function() Controles(shell).OfType(Of FrmPlanoSalonV15).Any()), String.Join(vbLf, avisos.Concat(Entorno.Dialogos)))
+        Finally
+            conductor.Stop()
+            shell.Close() : shell.Dispose()
+            Entorno.RespuestaDialogos = DialogResult.OK
+            DirectBootV15 = False
+        End Try
+        Return avisos
+    End Function
+
+    <Fact>
+    Public Sub Primer_arranque_migra_el_legado_y_pide_sesion_luego_entra_por_PIN()
+        Preparar()
+        Try
+            Assert.Equal("Contraseña incorrecta.", Arrancar("Ana", {"0000", "1234"})(0))
+            Assert.Equal("Ana", Usuario)
+            Assert.Equal(2L, Valor("SELECT COUNT(*) FROM productos"))
+            Assert.Equal(2L, Valor("SELECT COUNT(*) FROM recetas"))
+            ' Los PIN llegan de los colaboradores del Panel; el siguiente arranque no vuelve a migrar encima.
+            Dim uuid = Guid.NewGuid().ToString()
+            V15DataServiceFactory.GetService().ExecuteNonQuery(
+                $"UPDATE usuarios SET colaborador_uuid = '{uuid}', pin_hash = '{FrmCambioUsuarioV15.HashPin("4321", uuid)}' WHERE nombre = 'Beto'")
+            Assert.Equal("PIN incorrecto. Intenta de nuevo.", Arrancar("Beto", {"1111", "4321"}, porPin:=True)(0))
+            Assert.Equal("Beto", Usuario)
+        Finally
+            Entorno.Cerrar()
+        End Try
+    End Sub
+
+    ' Shell sin arranque directo: migra, abre el plano como inicio y devuelve el formulario embebido de tipo T.
+    Private Shared Function Embebido(Of T As Form)(shell As VentanaPrincipalV15) As T
+        Dim frm As T = Nothing
+        Assert.True(Esperar(Function()
+                                frm = Controles(shell).OfType(Of T).FirstOrDefault(Function(f) Not f.IsDisposed)
+                                Return frm IsNot Nothing
+                            End Function), String.Join(vbLf, Entorno.Dialogos))
+        Return frm
+    End Function
+
+    Private Shared Function Tile(plano As FrmPlanoSalonV15, numero As Integer) As Control
+        Return Controles(plano).First(Function(c) TypeOf c.Tag Is SalonMesasService.MesaTile AndAlso CType(c.Tag, SalonMesasService.MesaTile).Numero = numero)
+    End Function
+
+    Private Shared Sub Evento(ctrl As Control, metodo As String, args As EventArgs)
+        GetType(Control).GetMethod(metodo, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(ctrl, {args})
+    End Sub
+
+    Private Shared Sub ClicMesa(plano As FrmPlanoSalonV15, numero As Integer, Optional boton As MouseButtons = MouseButtons.Left)
+        Evento(Tile(plano, numero), "OnMouseUp", New MouseEventArgs(boton, 1, 5, 5, 0))
+    End Sub
+
+    <Fact>
+    Public Sub Pedido_de_mesa_3_va_a_cocina_ocupa_la_mesa_y_se_cobra_dividido()
+        Preparar()
+        Dim shell As New VentanaPrincipalV15()
+        Try
+            shell.Show()
+            ClicMesa(Embebido(Of FrmPlanoSalonV15)(shell), 3)
+            Dim venta = Embebido(Of FrmVentaV15)(shell)
+            Assert.Equal(3, venta.MesaNumero)
+            ' Hamburguesa x2 por el buscador; Gaseosa con doble clic en su tarjeta.
+            Dim buscar = Campo(Of TextBox)(venta, "TxtBuscar")
+            buscar.Text = "Hambur"
+            Llamar(venta, "TxtBuscar_KeyDown", buscar, New KeyEventArgs(Keys.Enter))
+            Campo(Of NumericUpDown)(venta, "NudCantidad").Value = 2
+            Llamar(venta, "Cinta_KeyDown", buscar, New KeyEventArgs(Keys.Enter))
+            buscar.Text = ""
+            Dim tarjeta = Controles(venta).First(Function(c) TypeOf c.Tag Is VentaV15Service.ProductoItem AndAlso CType(c.Tag, VentaV15Service.ProductoItem).Nombre = "Gaseosa")
+            Evento(tarjeta, "OnClick", EventArgs.Empty)
+            Evento(tarjeta, "OnDoubleClick", EventArgs.Empty)
+
+            Dim desde = DateTime.Now
+            Campo(Of Button)(venta, "BtnComandaOrden").PerformClick()
+            Dim comanda = String.Join(vbLf, Entorno.Impresos(desde))
+            Assert.Contains("Orden Mesa: 3", comanda)
+            Assert.Contains("Hamburguesa", CStr(Valor("SELECT lineas_json FROM comanda_log WHERE mesa_numero = 3")))
+
+            Boton(venta, "Cancelar").PerformClick()
+            Dim plano = Embebido(Of FrmPlanoSalonV15)(shell)
+            Dim mesa3 = CType(Tile(plano, 3).Tag, SalonMesasService.MesaTile)
+            Assert.Equal({"ocupada", "34000"}, {mesa3.Estado, mesa3.Total.ToString("0")})
+            Assert.Contains(Format(34000D, "$ #,##0"), Controles(Tile(plano, 3)).Select(Function(c) c.Text))
+
+            ClicMesa(plano, 3)
+            venta = Embebido(Of FrmVentaV15)(shell)
+            Dim metodo = Campo(Of ComboBox)(venta, "CmbMetodo")
+            metodo.SelectedItem = metodo.Items.OfType(Of VentaV15Service.MetodoPago).First(Function(m) m.Tipo = "multiple")
+            Campo(Of TextBox)(venta, "TxtMultiEfectivo").Text = "20000"
+            Campo(Of TextBox)(venta, "TxtMultiTransfer").Text = "14000"
+            Boton(venta, "Confirmar venta   F2").PerformClick()
+            Embebido(Of FrmPlanoSalonV15)(shell)
+
+            Assert.Equal("libre", Valor("SELECT estado FROM salon_mesas WHERE numero = 3"))
+            Dim v = Sql("SELECT id, total, medio_pago, mesa_numero FROM ventas").Rows
+            Assert.Equal(1, v.Count)
+            Assert.Equal({34000D, 3D}, {CDec(v(0)("total")), CDec(v(0)("mesa_numero"))})
+            Assert.Equal(2L, Valor("SELECT COUNT(*) FROM venta_detalle WHERE venta_id = " & v(0)("id").ToString()))
+            Assert.Equal("Efectivo=20000;Transferencia=14000", Valor("SELECT group_concat(medio || '=' || CAST(monto AS INTEGER), ';') FROM (SELECT medio, monto FROM venta_pagos ORDER BY medio)"))
+            Assert.Equal("Carne=36;Pan=48", Valor("SELECT group_concat(nombre || '=' || CAST(inventario AS INTEGER), ';') FROM (SELECT nombre, inventario FROM insumos ORDER BY nombre)"))
+        Finally
+            shell.Close() : shell.Dispose()
+            Entorno.Cerrar()
+        End Try
+    End Sub
+
+    ' Responde los modales que aparezcan: cada uno con caja de texto (InputBox) recibe el siguiente texto y OK;
+    ' los demas (MessageBox) Si.
+    Private Shared Function Responder(ParamArray textos As String()) As Timer
+        Entorno.RespuestaDialogos = DialogResult.None
+        Dim cola As New Queue(Of String)(textos)
+        Dim t As New Timer With {.Interval = 100}
+        AddHandler t.Tick, Sub()
+                               For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal).ToList()
+                                   Dim caja = Controles(f).OfType(Of TextBox).FirstOrDefault()
+                                   Entorno.Dialogos.Add(f.Text)
+                                   If caja IsNot Nothing AndAlso cola.Count > 0 Then
+                                       caja.Text = cola.Dequeue()
+                                       f.DialogResult = DialogResult.OK
+                                   Else
+                                       f.DialogResult = If(caja Is Nothing, DialogResult.Yes, DialogResult.Cancel)
+                                   End If
+                               Next
+                           End Sub
+        t.Start()
+        Return t
+    End Function
+
+    ' Abre el menu contextual de la mesa (clic derecho) y elige la opcion que empieza por "opcion".
+    Private Shared Sub MenuMesa(plano As FrmPlanoSalonV15, numero As Integer, opcion As String)
+        ClicMesa(plano, numero, MouseButtons.Right)
+        Dim barras = CType(GetType(ToolStripManager).GetField("toolstrips", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), IEnumerable)
+        Dim menu = barras.Cast(Of WeakReference).Select(Function(w) TryCast(w.Target, ContextMenuStrip)).Last(Function(m) m IsNot Nothing AndAlso m.Visible)
+        menu.Items.Cast(Of ToolStripItem).First(Function(i) i.Text.StartsWith(opcion)).PerformClick()
+        menu.Close()
+        Esperar(Function() False, 1)
+    End Sub
+
+    Private Shared Function Mesas(plano As FrmPlanoSalonV15) As List(Of SalonMesasService.MesaTile)
+        Return Controles(plano).Select(Function(c) TryCast(c.Tag, SalonMesasService.MesaTile)).Where(Function(m) m IsNot Nothing).
+            GroupBy(Function(m) m.Numero).Select(Function(g) g.First()).ToList()
+    End Function
+
+    Private Shared Sub AgregarConTarjeta(venta As FrmVentaV15, nombre As String)
+        Dim tarjeta = Controles(venta).First(Function(c) TypeOf c.Tag Is VentaV15Service.ProductoItem AndAlso CType(c.Tag, VentaV15Service.ProductoItem).Nombre = nombre)
+        Evento(tarjeta, "OnClick", EventArgs.Empty)
+        Evento(tarjeta, "OnDoubleClick", EventArgs.Empty)
+    End Sub
+
+    <Fact>
+    Public Sub Plano_muestra_las_mesas_de_la_configuracion_y_reserva_cobra_y_libera()
+        Preparar()
+        Dim shell As New VentanaPrincipalV15()
+        Dim respuestas As Timer = Nothing
+        Try
+            shell.Show()
+            Embebido(Of FrmPlanoSalonV15)(shell)
+            Campo(Of Button)(shell, "BtnConfigDesarrollo").PerformClick()
+            Dim cfg = Embebido(Of FrmConfigDesarrolloV15)(shell)
+            Campo(Of NumericUpDown)(cfg, "NudCantidadMesas").Value = 8
+            Campo(Of Button)(cfg, "BtnGuardar").PerformClick()
+            Campo(Of Button)(shell, "BtnHome").PerformClick()
+            Dim plano = Embebido(Of FrmPlanoSalonV15)(shell)
+            Assert.Equal(Enumerable.Range(1, 8), Mesas(plano).Select(Function(m) m.Numero))
+
+            respuestas = Responder("8:30 pm", "Flia. Perez")
+            MenuMesa(plano, 5, "Reservar")
+            Dim m5 = Mesas(plano).First(Function(m) m.Numero = 5)
+            Assert.Equal({"reservada", "8:30 pm", "Flia. Perez"}, {m5.Estado, m5.ReservaHora, m5.ReservaNombre})
+
+            ' Abrir la mesa 2: el pedido guardado la ocupa; luego por cobrar y liberar (confirmado).
+            ClicMesa(plano, 2)
+            Dim venta = Embebido(Of FrmVentaV15)(shell)
+            AgregarConTarjeta(venta, "Gaseosa")
+            Boton(venta, "Cancelar").PerformClick()
+            plano = Embebido(Of FrmPlanoSalonV15)(shell)
+            Assert.Equal("ocupada", Mesas(plano).First(Function(m) m.Numero = 2).Estado)
+            MenuMesa(plano, 2, "Marcar")
+            Assert.Equal("por_cobrar", Mesas(plano).First(Function(m) m.Numero = 2).Estado)
+            MenuMesa(plano, 2, "Liberar")
+            Assert.Equal("libre", Mesas(plano).First(Function(m) m.Numero = 2).Estado)
+            MenuMesa(plano, 5, "Cancelar reserva")
+            Assert.Equal("libre", Valor("SELECT estado FROM salon_mesas WHERE numero = 5"))
+        Finally
+            If respuestas IsNot Nothing Then respuestas.Stop()
+            Entorno.RespuestaDialogos = DialogResult.OK
+            shell.Close() : shell.Dispose()
+            Entorno.Cerrar()
+        End Try
+    End Sub
+
+    ' Venta de caja suelta (sin shell), con la base V1.5 ya poblada desde el legado.
+    Private Shared Function AbrirCaja() As FrmVentaV15
+        V15DataServiceFactory.GetService()
+        Dim venta As New FrmVentaV15()
+        venta.Show()
+        AgregarConTarjeta(venta, "Hamburguesa")
+        Return venta
+    End Function
+
+    Private Shared Sub ElegirMetodo(venta As FrmVentaV15, tipo As String)
+        Dim metodo = Campo(Of ComboBox)(venta, "CmbMetodo")
+        metodo.SelectedItem = metodo.Items.OfType(Of VentaV15Service.MetodoPago).First(Function(m) m.Tipo = tipo)
+    End Sub
+
+    <Fact>
+    Public Sub Credito_sin_cliente_se_rechaza_y_con_cliente_queda_como_deuda()
+        Preparar()
+        Dim venta As FrmVentaV15 = Nothing
+        Try
+            venta = AbrirCaja()
+            ElegirMetodo(venta, "credito")
+            Boton(venta, "Confirmar venta   F2").PerformClick()
+            Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("selecciona el cliente"))
+            Assert.Equal(0L, Valor("SELECT COUNT(*) FROM ventas"))
+
+            V15DataServiceFactory.GetService().ExecuteNonQuery("INSERT INTO clientes (nombre, telefono) VALUES ('Carla', '3001234567')")
+            Dim telefono = Campo(Of TextBox)(venta, "TxtTelefono")
+            telefono.Text = "3001234567"
+            Llamar(venta, "BuscarClientePorTelefonoVenta")
+            Boton(venta, "Confirmar venta   F2").PerformClick()
+            Dim v = Sql("SELECT estado, total, cliente_id, (SELECT COUNT(*) FROM venta_pagos) AS pagos FROM ventas").Rows
+            Assert.Equal(1, v.Count)
+            Assert.Equal({"Credito", "15000", "0"}, {CStr(v(0)("estado")), CDec(v(0)("total")).ToString("0"), v(0)("pagos").ToString()})
+            Assert.Equal(15000D, CDec(Valor("SELECT saldo_pendiente FROM cliente_credito_view WHERE nombre = 'Carla'")))
+        Finally
+            If venta IsNot Nothing Then venta.Close()
+            Entorno.Cerrar()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Pago_dividido_que_no_cuadra_se_rechaza_sin_registrar()
+        Preparar()
+        Dim venta As FrmVentaV15 = Nothing
+        Try
+            venta = AbrirCaja()
+            ElegirMetodo(venta, "multiple")
+            Campo(Of TextBox)(venta, "TxtMultiEfectivo").Text = "10000"
+            Campo(Of TextBox)(venta, "TxtMultiTransfer").Text = "4000"
+            Boton(venta, "Confirmar venta   F2").PerformClick()
+            Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("El split no cuadra"))
+            Assert.Equal(0L, Valor("SELECT COUNT(*) FROM ventas"))
+        Finally
+            If venta IsNot Nothing Then venta.Close()
+            Entorno.Cerrar()
+        End Try
+    End Sub
+
+End Class
