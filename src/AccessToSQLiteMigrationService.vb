@@ -53,69 +53,11 @@ Public Class AccessToSQLiteMigrationService
                         End Function)
     End Function
 
+    ' Las tablas de Datos.accdb tienen otro nombre y otras columnas en callavia.db: se copian con el
+    ' mapeo de CallaviaFullMigrationService, que conserva los IDs y resuelve las recetas por nombre.
     Private Sub MigrateTable(tableName As String, oleConn As OleDbConnection, sqlConn As SQLiteConnection)
-        Dim targetColumns As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
-        Using cmdInfo As New SQLiteCommand($"PRAGMA table_info([{tableName}])", sqlConn)
-            Using r = cmdInfo.ExecuteReader()
-                While r.Read() : targetColumns.Add(r("name").ToString()) : End While
-            End Using
-        End Using
-        If targetColumns.Count = 0 Then Return
-
-        Dim dtSource As New DataTable()
-        Using da As New OleDbDataAdapter($"SELECT * FROM [{tableName}]", oleConn)
-            da.Fill(dtSource)
-        End Using
-        If dtSource.Rows.Count = 0 Then Return
-
-        Dim commonCols As New List(Of String)()
-        For Each col As DataColumn In dtSource.Columns
-            If Not col.ColumnName.Equals("ID", StringComparison.OrdinalIgnoreCase) AndAlso
-               targetColumns.Contains(col.ColumnName) Then commonCols.Add(col.ColumnName)
-        Next
-        If commonCols.Count = 0 Then Return
-
-        Using tx = sqlConn.BeginTransaction()
-            Try
-                Using cmdDel As New SQLiteCommand($"DELETE FROM [{tableName}]", sqlConn, tx)
-                    cmdDel.ExecuteNonQuery()
-                End Using
-
-                Dim columnsListString = String.Join(",", commonCols.Select(Function(c) $"[{c}]"))
-                Dim parameterNames = String.Join(",", commonCols.Select(Function(c) $"@p_{c}"))
-                Dim insertSql = $"INSERT INTO [{tableName}] ({columnsListString}) VALUES ({parameterNames})"
-
-                Using cmdIns As New SQLiteCommand(insertSql, sqlConn, tx)
-                    For Each colName In commonCols
-                        cmdIns.Parameters.Add(New SQLiteParameter($"@p_{colName}", DbType.String))
-                    Next
-
-                    Dim recordsCopied As Integer = 0
-                    For Each row As DataRow In dtSource.Rows
-                        For i = 0 To commonCols.Count - 1
-                            Dim colName = commonCols(i)
-                            Dim sourceColumn As DataColumn = dtSource.Columns(colName)
-                            Dim val = row(sourceColumn)
-                            cmdIns.Parameters(i).Value = ConvertAccessValueToSQLite(val, sourceColumn.DataType)
-                        Next
-                        cmdIns.ExecuteNonQuery()
-                        recordsCopied += 1
-                    Next
-                    tx.Commit()
-                End Using
-            Catch ex As Exception
-                tx.Rollback()
-                Throw
-            End Try
-        End Using
+        Call New CallaviaFullMigrationService().MigrarTabla(oleConn, sqlConn, tableName)
     End Sub
-
-    Private Shared Function ConvertAccessValueToSQLite(val As Object, sourceType As Type) As Object
-        If val Is Nothing OrElse IsDBNull(val) Then Return DBNull.Value
-        If sourceType Is GetType(Boolean) Then Return If(CBool(val), 1, 0)
-        If sourceType Is GetType(Date) Then Return CDate(val).ToString("yyyy-MM-dd HH:mm:ss")
-        Return val
-    End Function
 
     ''' <summary>
     ''' Valida el esquema de la base

@@ -196,6 +196,14 @@ Public Class CallaviaFullMigrationService
     End Function
 
     ''' <summary>
+    ''' Una tabla de Access con el mismo mapeo que MigrateFromAccessFile (AccessToSQLiteMigrationService).
+    ''' </summary>
+    Friend Function MigrarTabla(oleConn As OleDbConnection, sqlConn As SQLiteConnection, tableName As String) As Integer
+        If tableName.Equals("Insumos_Asignados", StringComparison.OrdinalIgnoreCase) Then Return MigrateInsumoAsignados(oleConn, sqlConn)
+        Return MigrateTable(oleConn, sqlConn, tableName)
+    End Function
+
+    ''' <summary>
     ''' Migra una tabla usando mapeo explícito de columnas según el esquema SQLite.
     ''' Resuelve nombres legacy de Access a nombres nuevos de SQLite.
     ''' </summary>

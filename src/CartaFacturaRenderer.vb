@@ -66,6 +66,7 @@ Public Class CartaFacturaRenderer
 #Region "Manejador de pintado de página"
 
     Public Sub PrintPage(sender As Object, e As PrintPageEventArgs)
+        AjustarEscalaHoja(sender, e)
         Dim g As Graphics = e.Graphics
         ' AntiAlias smooths the rounded corners and lines; ClearTypeGridFit applies only to text.
         g.SmoothingMode = SmoothingMode.AntiAlias

@@ -288,8 +288,8 @@ Public Class DatabaseConnectionService
     End Function
 
     Private Function GetSQLiteConnectionString() As String
-        ' Ruta relativa a la aplicación para el archivo de BD
-        Dim dbPath As String = AppDomain.CurrentDomain.BaseDirectory & "Data\callavia.db"
+        ' La callavia.db de Ruta, la misma que usan V1.5 y los servicios de sincronizacion
+        Dim dbPath As String = IO.Path.Combine(Variables_Generales.Ruta.TrimEnd("\"c, "/"c), "callavia.db")
         Return $"Data Source={dbPath};Version=3;"
     End Function
 

@@ -618,6 +618,7 @@ Public Class FrmArqueo
     End Sub
 
     Private Sub HojaImpresion_PrintPage(sender As Object, e As Printing.PrintPageEventArgs) Handles HojaImpresion.PrintPage
+        AjustarEscalaHoja(sender, e)
         Try
             Dim SaldoInicial As String = Txt_Saldo_Inicial.Text
             Dim Ingresos As String = Txt_Ingresos.Text

@@ -1444,6 +1444,7 @@ Public Class FrmArqueoV15
     End Sub
 
     Private Sub HojaArqueo_PrintPage(sender As Object, e As PrintPageEventArgs) Handles HojaArqueo.PrintPage
+        AjustarEscalaHoja(sender, e)
         Try
             Dim c = _ultimoCalculo
             If c Is Nothing Then Exit Sub

@@ -302,8 +302,8 @@ Public Class FrmClientes
     End Sub
 
     Private Sub Cerrar_Click(sender As Object, e As EventArgs) Handles Cerrar.Click
-        Me.Dispose()
         Me.Close()
+        Me.Dispose()
     End Sub
 
     Private Sub Boton_Enter_KeyPress(sender As Object, e As KeyPressEventArgs) Handles Txt_Nombre.KeyPress, Txt_Telefono.KeyPress, Txt_Direccion.KeyPress, Txt_Anexo.KeyPress, Txt_Correo.KeyPress, Txt_Id.KeyPress

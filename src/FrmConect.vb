@@ -22,8 +22,8 @@ Public Class FrmConect
     End Sub
 
     Private Sub Cerrar_Click(sender As Object, e As EventArgs) Handles Cerrar.Click
-        Dispose()
         Close()
+        Dispose()
     End Sub
 
 

@@ -383,6 +383,15 @@ Public Class FrmConfiguracion
 
             ' Aplicar el tema usando CallaviaStyleManager
             CallaviaStyleManager.Instance.AplicarTema(temaSeleccionado)
+            ' Los colores de los formularios legado siguen al tema, como en Carga_Incial
+            If temaSeleccionado <> TypeDefinitions.CallaviaTema.Personalizado Then
+                Color_Form = CallaviaStyleManager.Instance.ObtenerColor(temaSeleccionado, TypeDefinitions.CallaviaElementType.Boton)
+                Color_Form_Oscuro = Color.FromArgb(CInt(Color_Form.R * 0.75), CInt(Color_Form.G * 0.75), CInt(Color_Form.B * 0.75))
+                Color_Fondo = Color.White
+                Color_Label = CallaviaStyleManager.ObtenerColorTextoContraste(Color_Form)
+                Ventana_Principal.Confirmado.BackColor = Color_Form
+                Ventana_Principal.Confirmado.ForeColor = Color_Label
+            End If
 
             ' Refrescar todos los formularios abiertos para aplicar el nuevo tema
             For Each form As Form In Application.OpenForms

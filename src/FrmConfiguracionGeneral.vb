@@ -464,8 +464,10 @@ Partial Public Class FrmConfiguracionGeneral
             Dim doc As New System.Drawing.Printing.PrintDocument()
             ' PaperSize is in hundredths of an inch: 850 × 1100 is 8.5 × 11 inches, US Letter.
             doc.DefaultPageSettings.PaperSize = New System.Drawing.Printing.PaperSize("Letter", 850, 1100)
-            ' Page drawing and page breaks are left to the renderer's PrintPage handler.
-            AddHandler doc.PrintPage, AddressOf renderer.PrintPage
+            ' Page drawing and page breaks are left to the renderer's PrintPage handler. Each job (the
+            ' preview and a print started from it) gets a new renderer, so it starts at the first item.
+            AddHandler doc.BeginPrint, Sub(s, ev) renderer = New CartaFacturaRenderer(factura)
+            AddHandler doc.PrintPage, Sub(s, ev) renderer.PrintPage(s, ev)
 
             Dim dlg As New PrintPreviewDialog()
             dlg.Document = doc

@@ -780,6 +780,7 @@ Public Class FrmCreditos
         End If
     End Sub
     Private Sub HojaImpresion_PrintPage(sender As Object, e As PrintPageEventArgs) Handles HojaImpresion.PrintPage
+        AjustarEscalaHoja(sender, e)
 
         Try
             ' Carta format hands the whole page to CartaFacturaRenderer and skips the ticket

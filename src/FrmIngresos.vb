@@ -774,6 +774,7 @@ Public Class FrmIngresos
     End Sub
 
     Private Sub HojaImpresion_PrintPage(sender As Object, e As PrintPageEventArgs) Handles HojaImpresion.PrintPage
+        AjustarEscalaHoja(sender, e)
 
         Try
             ' Si está en formato Carta, usar el renderer v15
@@ -852,7 +853,7 @@ Public Class FrmIngresos
 
             End If
 
-            Totales = CStr(Facturas.Rows(Facturas.CurrentRow.Index).Cells("Total").Value)
+            Totales = Format(CDec(Facturas.Rows(Facturas.CurrentRow.Index).Cells("Total").Value), "$#,##0")
 
             '// Se imprime el logo, con una posicion y tamaño determinado por parametros
             '// Los limites corresponden a: posicion Derecha, posicion inferior, tamaño horizontal, tamaño vertical
@@ -928,10 +929,10 @@ Public Class FrmIngresos
                 nombre_Producto = CStr(Detalle_Factura.Rows(fila).Cells("Producto").Value)
                 cantidades = CInt(Detalle_Factura.Rows(fila).Cells("Cantidad").Value)
                 precios = CStr(Detalle_Factura.Rows(fila).Cells("Precio").Value)
-                Totales = CStr(Detalle_Factura.Rows(fila).Cells("Total").Value)
+                ' La linea lleva su propio total; Totales queda con el de la factura para "Total=".
+                Dim Total_Linea As String = Format(CDec(Detalle_Factura.Rows(fila).Cells("Total").Value), "$#,##0")
 
                 precios = Format(CDec(precios), "$#,##0")
-                Totales = Format(CDec(Totales), "$#,##0")
 
 
                 ' todo el texto del lado izquierdo
@@ -946,7 +947,7 @@ Public Class FrmIngresos
 
                 '// Se escriben los datos de la filia en el printdocument.e.graphics
                 '// parametros: Valor, tipografia, color, posicionx, posiciony
-                e.Graphics.DrawString(cantidades & "x" & precios & "=" & Totales, fuente, Brushes.Black, 10, posicion_texto + 15)
+                e.Graphics.DrawString(cantidades & "x" & precios & "=" & Total_Linea, fuente, Brushes.Black, 10, posicion_texto + 15)
 
                 '// Se construye una posicion a partir de una anterior sumandole un valor cantidad
                 posicion_texto = posicion_texto + 30

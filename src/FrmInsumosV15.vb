@@ -797,7 +797,8 @@ Public Class FrmInsumosV15
                 End If
 
                 ' Actualizar tabla relacionada si el nombre cambió
-                If nombreApropiado <> nombreAnterior AndAlso Not String.IsNullOrEmpty(nombreAnterior) Then
+                ' SQLite recetas refer to the insumo by ID, so only Access needs the rename carried over.
+                If nombreApropiado <> nombreAnterior AndAlso Not String.IsNullOrEmpty(nombreAnterior) AndAlso Not TryEsSQLite() Then
                     DataService.ExecuteNonQuery($"UPDATE Insumos_Asignados SET Insumo = '{nombreApropiado.Replace("'", "''")}' WHERE Insumo = '{nombreAnterior.Replace("'", "''")}'")
                 End If
             End If
@@ -837,7 +838,9 @@ Public Class FrmInsumosV15
         DataService.ExecuteNonQuery("DELETE FROM Insumos WHERE Id = " & itemId)
 
         ' Eliminar las asignaciones relacionadas
-        If Not String.IsNullOrEmpty(nombreInsumo) Then
+        If TryEsSQLite() Then
+            DataService.ExecuteNonQuery("DELETE FROM recetas WHERE insumo_id NOT IN (SELECT id FROM insumos)")
+        ElseIf Not String.IsNullOrEmpty(nombreInsumo) Then
             DataService.ExecuteNonQuery($"DELETE FROM Insumos_Asignados WHERE Insumo = '{nombreInsumo.Replace("'", "''")}'")
         End If
     End Sub
@@ -861,7 +864,15 @@ Public Class FrmInsumosV15
                 "SET Costo = (SELECT COALESCE(SUM(Total), 0) FROM Insumos_Asignados WHERE Producto = Productos.Producto) " &
                 "WHERE Inventario_Directo = " & inventarioDirectoValue
 
-            DataService.ExecuteNonQuery(sqlRecalcularCosto)
+            If TryEsSQLite() Then
+                ' On SQLite the assignments are recetas, costed by RecipeService.
+                Dim recetas As New RecipeService(DirectCast(DataService, SQLiteV15DataService).ConnectionString)
+                For Each fila As DataRow In DataService.ExecuteQuery("SELECT id FROM productos WHERE inventario_directo = 0").Rows
+                    recetas.UpdateProductCost(CLng(fila("id")))
+                Next
+            Else
+                DataService.ExecuteNonQuery(sqlRecalcularCosto)
+            End If
         Catch ex As Exception
             _logger?.LogError("DespuesDeGuardarExitoso recalculo costos", ex)
         End Try
@@ -886,8 +897,19 @@ Public Class FrmInsumosV15
             If ListaItems.CurrentRow IsNot Nothing AndAlso ListaItems.CurrentRow.Cells("Insumo") IsNot Nothing Then
                 Dim nombreInsumo As String = If(ListaItems.CurrentRow.Cells("Insumo").Value?.ToString(), "")
                 If Not String.IsNullOrEmpty(nombreInsumo) Then
-                    Dim movCount = DataService.ExecuteScalar(
+                    Dim movCount As Object
+                    If TryEsSQLite() Then
+                        ' SQLite movements refer to the insumo by ID.
+                        Using cn As New System.Data.SQLite.SQLiteConnection(DirectCast(DataService, SQLiteV15DataService).ConnectionString),
+                              cmd As New System.Data.SQLite.SQLiteCommand("SELECT COUNT(*) FROM movimientos_inventario WHERE insumo_id = @id", cn)
+                            cn.Open()
+                            cmd.Parameters.AddWithValue("@id", ListaItems.CurrentRow.Cells("ID").Value)
+                            movCount = cmd.ExecuteScalar()
+                        End Using
+                    Else
+                        movCount = DataService.ExecuteScalar(
                         $"SELECT COUNT(*) FROM Movimientos_Inventario WHERE Insumo = '{nombreInsumo.Replace("'", "''")}'")
+                    End If
                     If movCount IsNot Nothing AndAlso Not IsDBNull(movCount) AndAlso CInt(movCount) > 0 Then
                         MessageBox.Show(
                             $"No se puede eliminar '{nombreInsumo}' porque tiene {CInt(movCount)} movimiento(s) de inventario asociado(s)." & vbCrLf & vbCrLf &

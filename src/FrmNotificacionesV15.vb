@@ -116,7 +116,9 @@ Partial Public Class FrmNotificacionesV15
             Return
         End If
 
+        InicializarFormularioBase()
         CargarAlertas()
+        MostrarFormularioBase()
     End Sub
 
     Private Sub CargarAlertas()

@@ -587,6 +587,8 @@ Public Class FrmProductosV15
                     DataService.ExecuteNonQuery(insertInsumo)
                     Dim insertAsignado As String = "INSERT INTO Insumos_Asignados (Producto, Insumo, Cantidad, Costo, Total) VALUES ('" &
                         nombreProducto.Replace("'", "''") & "','" & nombreProducto.Replace("'", "''") & "', 1 ,'" & costo & "','" & costo & "')"
+                    ' On SQLite the assignment is a recetas row between the two new IDs.
+                    If TryEsSQLite() Then insertAsignado = "INSERT INTO recetas (producto_id, insumo_id, cantidad) SELECT (SELECT MAX(id) FROM productos), (SELECT MAX(id) FROM insumos), 1"
                     DataService.ExecuteNonQuery(insertAsignado)
                 End If
             ElseIf _mode = UiMode.Edit Then
@@ -607,9 +609,9 @@ Public Class FrmProductosV15
                 DataService.ExecuteNonQuery(update)
                 ' Name comparisons here follow Option Compare Text and are case-insensitive. A
                 ' rename that only changes letter case, such as "pan" to "Pan", does not cascade.
-                If nombreProducto <> nombreOriginal AndAlso Not String.IsNullOrEmpty(nombreOriginal) Then
+                If nombreProducto <> nombreOriginal AndAlso Not String.IsNullOrEmpty(nombreOriginal) AndAlso Not TryEsSQLite() Then
                     ' Insumos_Asignados and Mesa refer to products by name, not ID. A rename is
-                    ' carried over by matching the old name.
+                    ' carried over by matching the old name (SQLite recetas refer to the ID).
                     DataService.ExecuteNonQuery("UPDATE Insumos_Asignados SET Producto = '" &
                         nombreProducto.Replace("'", "''") & "' WHERE Producto = '" & nombreOriginal.Replace("'", "''") & "'")
                     DataService.ExecuteNonQuery("UPDATE Mesa SET Producto = '" &
@@ -646,10 +648,12 @@ Public Class FrmProductosV15
         ' only Productos and its category links are deleted.
         DataService.ExecuteNonQuery("DELETE FROM Productos WHERE ID = " & itemId)
         If Not String.IsNullOrEmpty(nombreProducto) Then
-            ' Eliminar insumo asignado (componente) del producto
-            DataService.ExecuteNonQuery("DELETE FROM Insumos_Asignados WHERE Producto = '" & nombreProducto.Replace("'", "''") & "'")
-            ' Eliminar la linea del producto en la mesa, porque no debe mostrarse sin info del producto
-            DataService.ExecuteNonQuery("DELETE FROM Mesa WHERE Producto = '" & nombreProducto.Replace("'", "''") & "'")
+            If Not TryEsSQLite() Then
+                ' Eliminar insumo asignado (componente) del producto
+                DataService.ExecuteNonQuery("DELETE FROM Insumos_Asignados WHERE Producto = '" & nombreProducto.Replace("'", "''") & "'")
+                ' Eliminar la linea del producto en la mesa, porque no debe mostrarse sin info del producto
+                DataService.ExecuteNonQuery("DELETE FROM Mesa WHERE Producto = '" & nombreProducto.Replace("'", "''") & "'")
+            End If
             ' Only these spellings of a true flag remove the matching Insumo row.
             If invDirectoStr = "True" OrElse invDirectoStr = "Verdadero" OrElse invDirectoStr = "1" Then
                 DataService.ExecuteNonQuery("DELETE FROM Insumos WHERE Insumo = '" & nombreProducto.Replace("'", "''") & "'")
@@ -659,6 +663,8 @@ Public Class FrmProductosV15
         If TryEsSQLite() Then
             Try
                 DataService.ExecuteNonQuery($"DELETE FROM producto_categorias WHERE producto_id = {itemId}")
+                ' Recetas left without their product (or its direct insumo).
+                DataService.ExecuteNonQuery("DELETE FROM recetas WHERE producto_id NOT IN (SELECT id FROM productos) OR insumo_id NOT IN (SELECT id FROM insumos)")
             Catch
             End Try
         End If

@@ -380,8 +380,8 @@ Public Class FrmSeparar
     End Sub
     Private Sub Cerrar_Click(sender As Object, e As EventArgs) Handles Cerrar.Click
 
-        Dispose()
         Close()
+        Dispose()
 
     End Sub
     Private Sub Boton_Enter(sender As Object, e As KeyPressEventArgs) Handles Txt_Total_Separar.KeyPress

@@ -1070,7 +1070,8 @@ Public Class FrmUsuarios
     ''' </summary>
     Private Async Function EnsureDatabaseExists() As Task
         Try
-            Dim dbPath As String = System.IO.Path.Combine(Application.StartupPath, "Data", "callavia.db")
+            ' La callavia.db de Ruta, la misma que usan V1.5 y los servicios de sincronizacion
+            Dim dbPath As String = System.IO.Path.Combine(Variables_Generales.Ruta.TrimEnd("\"c, "/"c), "callavia.db")
 
             ' Si la base de datos SQLite ya existe, no hacer nada
             If System.IO.File.Exists(dbPath) Then
@@ -1424,6 +1425,7 @@ Public Class FrmUsuarios
 
             ' Crear nuevo usuario directamente en SQLite
             Dim newUser As New User(username, "Usuario", role) With {
+                .PasswordHash = txtPassword.Text,
                 .IsActive = isActive,
                 .CreatedAt = DateTime.Now
             }
@@ -1455,6 +1457,25 @@ Public Class FrmUsuarios
         End Try
     End Function
 
+    ' Columnas Si/No de Usuarios que lee el inicio de sesión (Usuario_Permisos), por código de permiso
+    Private Shared ReadOnly PermissionColumns As New Dictionary(Of String, String) From {
+        {"MOD_PRODUCTOS", "Modificar_Productos"}, {"MOD_DAÑOS", "Modificar_Daños"}, {"MOD_FACTURAS", "Modificar_Facturas"},
+        {"MOD_EGRESOS", "Modificar_Egresos"}, {"HIST_FACTURAS", "Historial_Facturas"}, {"HIST_EGRESOS", "Historial_Egresos"},
+        {"HIST_ARQUEO", "Historial_Arqueo"}, {"AJUST_INVENTARIO", "Ajustes_Inventario"}, {"AJUST_VENTAS", "Ajustes_Ventas"},
+        {"AJUST_ARQUEO", "Ajustes_Arqueo"}, {"MOD_ARQUEOS", "Modificar_Arqueos"}, {"VIS_TOTALES", "Visualizar_Totales"},
+        {"VIS_COSTOS", "Visualizar_Costos"}, {"EGR_INVENTARIADOS", "Egresos_Inventariados"}, {"VIS_ARQUEO", "Visualizar_Arqueo"},
+        {"MOD_REFRIGERIOS", "Modificar_Refrigerios"}, {"MOD_ASIGNACIONES", "Modificar_Asignaciones"}}
+
+    Private Async Function SavePermissionsAsync(username As String, permissions As List(Of String)) As Task
+        Dim parameters As New Dictionary(Of String, Object)
+        For Each kvp In PermissionColumns
+            parameters.Add("@p" & parameters.Count, If(permissions.Contains(kvp.Key), "Si", "No"))
+        Next
+        parameters.Add("@Username", username)
+        Dim updateSQL As String = "UPDATE Usuarios SET " & String.Join(", ", PermissionColumns.Values.Select(Function(c, i) c & " = @p" & i)) & " WHERE Nombre = @Username"
+        Await DependencyContainer.Instance.Resolve(Of DatabaseConnectionService)().ExecuteCommandWithFallbackAsync(updateSQL, parameters)
+    End Function
+
     Private Async Function SaveUserAsync() As Task
         Try
             If Not ValidateForm() Then Return
@@ -1467,6 +1488,7 @@ Public Class FrmUsuarios
                 ' Usuario existente en modo edición - obtener permisos actuales
                 Dim currentPermissions As List(Of String) = GetCurrentSelectedPermissions()
                 Dim databasePermissions As List(Of String) = ConvertSystemPermissionsToDatabaseFormat(currentPermissions)
+                Await SavePermissionsAsync(_currentUser.Username, currentPermissions)
             End If
 
             ' Verificamos si es un usuario nuevo o existente
@@ -1476,6 +1498,7 @@ Public Class FrmUsuarios
             Else
                 ' CREAR NUEVO USUARIO CON SQLITE
                 Await CreateUserAsync() ' Solo crea el usuario, no aplica permisos
+                Await SavePermissionsAsync(txtUsername.Text.Trim(), New List(Of String)) ' Inicia sin permisos (todos "No")
             End If
 
             ' Recargar usuarios
@@ -1523,6 +1546,7 @@ Public Class FrmUsuarios
         Try
             ClearForm()
             SetFormMode(True)
+            _isEditMode = False ' Creación: no hay usuario existente que actualizar
             ShowUserDetails() ' Muestra el panel de detalles en modo creación
             If txtUsername IsNot Nothing Then txtUsername.Focus()
             UpdateStatus("Modo creación - Complete los datos del nuevo usuario", Color.Blue)

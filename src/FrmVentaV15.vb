@@ -1270,6 +1270,7 @@ Public Class FrmVentaV15
     End Sub
 
     Private Sub ComandaPrintPage(sender As Object, e As PrintPageEventArgs)
+        AjustarEscalaHoja(sender, e)
         Try
             Dim y As Integer = 20
             Dim fTituloPedido As Font = New Font("Arial", 12, FontStyle.Bold)
@@ -1373,6 +1374,7 @@ Public Class FrmVentaV15
     End Sub
 
     Private Sub FacturaPrintPage(sender As Object, e As PrintPageEventArgs)
+        AjustarEscalaHoja(sender, e)
         Try
             Const anchoTicket As Integer = 280 ' ancho del ticket térmico en puntos
             Dim y As Integer = 8

@@ -218,6 +218,7 @@ Partial Public Class FrmVentas
     End Sub
 
     Private Sub HojaImpresion_PrintPage(sender As Object, e As PrintPageEventArgs) Handles HojaImpresion.PrintPage
+        AjustarEscalaHoja(sender, e)
         Try
             If Formato_Impresion = "Carta" Then
                 ImprimirFacturaCarta(e)

@@ -113,6 +113,7 @@ Partial Class FrmVentas
     End Sub
 
     Private Sub HojaImpresion2_PrintPage(sender As Object, e As PrintPageEventArgs) Handles HojaImpresion2.PrintPage
+        AjustarEscalaHoja(sender, e)
         Try
             Dim cantidad As Double
             Dim producto, hora As String
@@ -323,6 +324,7 @@ Partial Class FrmVentas
     End Sub
 
     Private Sub Hoja_Impresion3_PrintPage(sender As Object, e As PrintPageEventArgs) Handles HojaImpresion3.PrintPage
+        AjustarEscalaHoja(sender, e)
         Try
             Dim filas As Integer = Ordenes.RowCount
             Dim cantidad As Double

@@ -90,11 +90,11 @@ Partial Public Class FrmVentas
                         Id_Comanda = CInt(Comanda_Tabla.Rows(0).Item(0).ToString)
                         Dim B_Suma = 0
 
-                        ' If any row already has an Estado, the table already holds an order, and
-                        ' its Id_Comanda is reused. Otherwise the next number is MAX + 1, for
-                        ' example 41 becomes 42.
+                        ' If any row already has an Estado and an Id_Comanda (it was printed), the
+                        ' table already holds an order, and its Id_Comanda is reused. Otherwise the
+                        ' next number is MAX + 1, for example 41 becomes 42.
                         For Each Fila_Encontrada As DataGridViewRow In Ordenes.Rows
-                            If Not IsDBNull(Fila_Encontrada.Cells("Estado").Value) Then
+                            If Not IsDBNull(Fila_Encontrada.Cells("Estado").Value) AndAlso Not IsDBNull(Fila_Encontrada.Cells("Id_Comanda").Value) Then
                                 B_Suma = 1
                                 Id_Comanda = CInt(Fila_Encontrada.Cells("Id_Comanda").Value)
                                 Exit For

@@ -45,9 +45,10 @@ Partial Public Class FrmVentas
         Respuesta(3) = Nothing
         Respuesta(4) = Nothing
         Temporal = Nothing
+        ' Close before Dispose: a modal form disposed first leaves its owner disabled under Mono.
+        Me.Close()
         Me.Dispose()
         GC.Collect()  'LIBERAR MEMORIA RAM
-        Me.Close()
     End Sub
 
     Private Sub Orden_Online_Click(sender As Object, e As EventArgs) Handles Orden_Online.Click

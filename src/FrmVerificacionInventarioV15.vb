@@ -638,6 +638,8 @@ Public Class FrmVerificacionInventarioV15
 
             ' Cargar configuracion local V1.2 (grupos, usuarios, asignaciones, tipo conteo)
             CargarConfigV12Local()
+            ' Con negocio configurado, la del Panel la reemplaza en segundo plano.
+            If Not String.IsNullOrWhiteSpace(BusinessIdActualV12()) Then CargarConfigV12EnBackground()
         Catch ex As Exception
             MessageBox.Show("Error inicializando Verificacion Inventario V1.5: " & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
@@ -1508,6 +1510,7 @@ Public Class FrmVerificacionInventarioV15
     End Sub
 
     Private Sub ImprimirReportePagina(sender As Object, e As System.Drawing.Printing.PrintPageEventArgs)
+        AjustarEscalaHoja(sender, e)
         Dim g As System.Drawing.Graphics = e.Graphics
         Dim x As Integer = e.MarginBounds.Left
         Dim w As Integer = e.MarginBounds.Width
@@ -2495,6 +2498,8 @@ Public Class FrmVerificacionInventarioV15
             DataService.ExecuteNonQuery($"INSERT OR IGNORE INTO verificacion_config (id, tipo_conteo) VALUES (1, {idx})")
             DataService.ExecuteNonQuery($"UPDATE verificacion_config SET tipo_conteo = {idx} WHERE id = 1")
             _configV12.TipoConteo = tipo
+            ' Tambien en el Panel (sin negocio configurado el cliente no envia nada).
+            Dim envioPanel As Task(Of Boolean) = VerificacionConfigV12ApiClient.Instance.PatchVerificacionConfigAsync(BusinessIdActualV12(), tipo)
             MessageBox.Show($"Tipo de conteo actualizado: {tipo}.", "Configuracion verificacion v1.2",
                             MessageBoxButtons.OK, MessageBoxIcon.Information)
         Catch ex As Exception
@@ -2540,6 +2545,10 @@ Public Class FrmVerificacionInventarioV15
                     Dim gRStr = If(kv.Value.Item2.HasValue, kv.Value.Item2.Value.ToString(), "NULL")
                     DataService.ExecuteNonQuery($"UPDATE usuarios SET grupo_conteo_id = {gTStr}, grupo_conteo_reemplazo_id = {gRStr} WHERE id = {uid}")
                     actualizadas += 1
+                Else
+                    ' Colaborador del Panel (uid de CargarConfigV12Async): se guarda alla.
+                    Dim envioPanel As Task(Of Boolean) = VerificacionConfigV12ApiClient.Instance.PatchUsuarioGrupoConteoAsync(kv.Key, kv.Value.Item1, kv.Value.Item2)
+                    actualizadas += 1
                 End If
             Next
             ' 2) Limpiar BD de usuarios que YA NO estan en el grid (fila eliminada).
@@ -2551,6 +2560,9 @@ Public Class FrmVerificacionInventarioV15
                     Dim uid As Integer
                     If Integer.TryParse(u.Id, uid) Then
                         DataService.ExecuteNonQuery($"UPDATE usuarios SET grupo_conteo_id = NULL, grupo_conteo_reemplazo_id = NULL WHERE id = {uid}")
+                        actualizadas += 1
+                    Else
+                        Dim envioPanel As Task(Of Boolean) = VerificacionConfigV12ApiClient.Instance.PatchUsuarioGrupoConteoAsync(u.Id, Nothing, Nothing)
                         actualizadas += 1
                     End If
                 End If

@@ -402,6 +402,7 @@ Partial Public Class FrmVerificacion_Inventario
     End Sub
 
     Private Sub HojaImpresion_PrintPage(sender As Object, e As Printing.PrintPageEventArgs) Handles HojaImpresion.PrintPage
+        AjustarEscalaHoja(sender, e)
 
         Try
             ' Variable para almacenar el número de filas.

@@ -158,6 +158,17 @@ Public Module FuncionesImpresion
     End Function
 
     ''' <summary>
+    ''' Mono entrega la hoja de la impresora en puntos (1/72") y no en centésimas de pulgada como
+    ''' .NET (la vista previa sí usa centésimas): cada página impresa se escala al empezar.
+    ''' </summary>
+    Public Sub AjustarEscalaHoja(sender As Object, e As Printing.PrintPageEventArgs)
+        Dim doc = TryCast(sender, Printing.PrintDocument)
+        If doc IsNot Nothing AndAlso Type.GetType("Mono.Runtime") IsNot Nothing AndAlso Not doc.PrintController.IsPreview Then
+            e.Graphics.ScaleTransform(0.72F, 0.72F)
+        End If
+    End Sub
+
+    ''' <summary>
     ''' Inicializa el sistema de impresión
     ''' </summary>
     Public Sub InitializePrinting()
@@ -345,6 +356,7 @@ Public Module FuncionesImpresion
     ''' Evento Print_PrintPage
     ''' </summary>
     Private Sub PrintDocument_PrintPage(sender As Object, e As Printing.PrintPageEventArgs)
+        AjustarEscalaHoja(sender, e)
         Try
             Dim font As New Font("Courier New", 10)
             Dim brush As New SolidBrush(Color.Black)

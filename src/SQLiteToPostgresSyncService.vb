@@ -196,7 +196,9 @@ Public Class SQLiteToPostgresSyncService
         Try
             Dim dt As System.Data.DataTable
             Try
-                dt = svc.ExecuteQuery($"SELECT * FROM [{tableName}]")
+                ' The default set keeps the Access names; callavia.db holds those tables under the schema's names.
+                Dim mapa = Callavia.CallaviaSQLiteSchema.GetAccessToSQLiteTableMap()
+                dt = svc.ExecuteQuery($"SELECT * FROM [{If(mapa.ContainsKey(tableName), mapa(tableName), tableName)}]")
             Catch
                 ' A table that can't be queried counts as synced, so it never appears in
                 ' FailedTables and gets an 'ok' row in sync_control.

@@ -197,14 +197,17 @@ Public Class SQLiteV15DataService
 
                 ' Migrate recipe bridge and table tables (Access column names → SQLite column names)
                 ' Insumos_Asignados Access columns: ID, Producto, Insumo, Cantidad (text values, no FK IDs)
-                MigrateAccessTable(conn, Variables_Generales.Conexion_Datos,
-                    "Insumos_Asignados", "recetas",
-                    New System.ValueTuple(Of String, String)() {("ID", "id")},
-                    customSql:="INSERT INTO recetas (producto_id, insumo_id, cantidad) " &
-                               "SELECT p.id, i.id, CAST(a.[Cantidad] AS REAL) " &
-                               "FROM [{ACCESS_TABLE}] a " &
-                               "LEFT JOIN productos p ON p.nombre = a.[Producto] " &
-                               "LEFT JOIN insumos i ON i.nombre = a.[Insumo]")
+                ' recetas has no unique key, so the bridge only fills an empty table.
+                If SafeCount(conn, "recetas") = 0 Then
+                    MigrateAccessTable(conn, Variables_Generales.Conexion_Datos,
+                        "Insumos_Asignados", "recetas",
+                        New System.ValueTuple(Of String, String)() {("ID", "id")},
+                        customSql:="INSERT INTO recetas (producto_id, insumo_id, cantidad) " &
+                                   "SELECT p.id, i.id, CAST(a.[Cantidad] AS REAL) " &
+                                   "FROM [{ACCESS_TABLE}] a " &
+                                   "LEFT JOIN productos p ON p.nombre = a.[Producto] " &
+                                   "LEFT JOIN insumos i ON i.nombre = a.[Insumo]")
+                End If
                 MigrateAccessTable(conn, Variables_Generales.Conexion_Datos,
                     "Mesa", "mesas",
                     New System.ValueTuple(Of String, String)() {

@@ -173,6 +173,9 @@ Public NotInheritable Class VentaV15Service
     Public Shared Function NivelesHabilitados() As Integer
         Try
             Dim n As Integer
+            ' Con los precios multiples de V1.5 activos manda Mod_CantidadPrecios, como en FrmProductosV15.
+            If String.Equals(ConfigurationService.Instance.GetConfigValue("Mod_PreciosMultiples", "False"), "True", StringComparison.OrdinalIgnoreCase) AndAlso
+               Integer.TryParse(ConfigurationService.Instance.GetConfigValue("Mod_CantidadPrecios", "1"), n) Then Return Math.Max(1, Math.Min(3, n))
             If Variables_Generales.Tabla_Configuracion IsNot Nothing AndAlso
                Variables_Generales.Tabla_Configuracion.Rows.Count > 0 AndAlso
                Integer.TryParse(Variables_Generales.Tabla_Configuracion.Rows(0)("Cantidad_Precios").ToString(), n) Then

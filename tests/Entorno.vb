@@ -155,10 +155,14 @@ Public Module Entorno
     End Function
 
     ' El MessageBox de Mono dibuja su texto sin controles: se lee de sus campos.
+    Private Function Textos(c As Control) As IEnumerable(Of String)
+        Return c.Controls.Cast(Of Control).SelectMany(Function(h) {h.Text}.Concat(Textos(h)))
+    End Function
+
     Private Function TextoDe(f As Form) As String
         Dim campos = f.GetType().GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
             Where(Function(c) c.FieldType Is GetType(String)).Select(Function(c) CStr(c.GetValue(f)))
-        Return String.Join(" ", campos.Concat(f.Controls.Cast(Of Control).Select(Function(c) c.Text)))
+        Return String.Join(" ", campos.Concat(Textos(f)))
     End Function
 
 End Module

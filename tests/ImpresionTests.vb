@@ -6,6 +6,11 @@ Public Class ImpresionTests
         Entorno.Preparar()
         Carga_Configuracion()
         Permisos_Usuario()
+        ' Los datos del negocio que Carga_Incial lee de PRINCIPAL.
+        Nombre_Empresa = "Callavia Pruebas" : Nit_Empresa = "900123" : Telefono = "3001112233"
+        Ciudad_Empresa = "Bogota" : Direccion_Empresa = "Calle 1"
+        Color_Fondo = Color.White : Color_Form = Color.SteelBlue : Color_Form_Oscuro = Color.MidnightBlue : Color_Label = Color.White
+        Callavia.My.MyProject.Forms.Ventana_Principal.Logo.Image = New Bitmap(180, 150)
         Impresora_Factura = impresora
         Impresora_Orden = impresora
         Impresora_Orden_2 = ""
@@ -64,12 +69,12 @@ Public Class ImpresionTests
             Dim frm = MesaConPedido("Mesa03")
             Dim desde = DateTime.Now
             frm.Registrar.PerformClick()
-            Dim texto = String.Join(vbLf, Entorno.Impresos(desde)).Replace(",", ".")
-            Assert.True(texto.Contains("Hamburguesa"), texto & String.Join(vbLf, Entorno.Dialogos))
-            Assert.Contains("Limonada", texto)
-            Assert.Contains("$24.000", texto)
-            Assert.Contains("TOTAL  $28.500", texto)
-            Assert.Contains("$1.500", texto)
+            Dim texto = Text.RegularExpressions.Regex.Replace(String.Join(vbLf, Entorno.Impresos(desde)).Replace(",", "."), " +", " ")
+            Assert.True(texto.Contains("Hamburguesa $12.000 $24.000"), texto & String.Join(vbLf, Entorno.Dialogos))
+            Assert.Contains("Limonada $4.500 $4.500", texto)
+            Assert.Contains("Callavia Pruebas", texto)
+            Assert.Contains("TOTAL $28.500", texto)
+            Assert.Contains("Cambio: $1.500", texto)
         Finally
             Entorno.Cerrar()
         End Try
@@ -112,6 +117,145 @@ Public Class ImpresionTests
             Assert.Equal("28500", Valor("Registros", "SELECT SUM(Total) FROM Ingresos"))
             Assert.Equal("0", Valor("Datos", "SELECT COUNT(*) FROM Mesa WHERE Mesa = 'Mesa04'"))
         Finally
+            Entorno.Cerrar()
+        End Try
+    End Sub
+
+    ' Una factura de dos lineas como la escribe FrmVentas.Registrar.
+    Private Shared Sub Factura(id As Integer, estado As String, cliente As String)
+        For Each l In {({"Almuerzo", "2", "12000"}), ({"Jugo", "1", "5000"})}
+            Ejecutar("Registros", "INSERT INTO INGRESOS (ID, FECHA, PRODUCTO, CANTIDAD, PRECIO, TOTAL, HORA, Estado, Cliente, ID_Cliente, Usuario) VALUES ('" &
+                id & "','" & Date.Today.ToShortDateString & "','" & l(0) & "','" & l(1) & "','" & l(2) & "','" & CInt(l(1)) * CInt(l(2)) & "','" & Now.ToShortTimeString & "','" & estado & "','" & cliente & "','','Administrador')")
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub Copia_de_factura_desde_ingresos_lleva_lineas_y_total()
+        Preparar()
+        Try
+            Factura(7, "Activa", "")
+            Dim frm = Callavia.My.MyProject.Forms.FrmIngresos
+            frm.Show()
+            frm.Rdb_Dia.Checked = True
+            frm.Rdb_Factura.Checked = True
+            Dim desde = DateTime.Now
+            frm.Imprimir.PerformClick()
+            Dim texto = String.Join(vbLf, Entorno.Impresos(desde)).Replace(",", ".")
+            Assert.True(texto.Contains("-Almuerzo") AndAlso texto.Contains("2x$12.000=$24.000"), texto & String.Join(vbLf, Entorno.Dialogos))
+            Assert.Contains("1x$5.000=$5.000", texto)
+            Assert.Contains("Total= $29.000", texto)
+            frm.Close()
+        Finally
+            Entorno.Cerrar()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Comprobante_de_abono_lleva_abonos_y_saldo()
+        Preparar()
+        Try
+            Factura(8, "Credito", "Ana Ruiz")
+            Ejecutar("Registros", "INSERT INTO Creditos (ID, Fecha, Cantidad, Total, Estado, Hora, Cliente) VALUES ('8','" & Date.Today.ToShortDateString & "','1','9000','Abono','" & Now.ToShortTimeString & "','Ana Ruiz')")
+            Dim frm = Callavia.My.MyProject.Forms.FrmCreditos
+            frm.Show()
+            frm.Creditos.CurrentCell = Nothing
+            frm.Creditos.CurrentCell = frm.Creditos.Rows(0).Cells("ID")
+            Dim desde = DateTime.Now
+            frm.Imprimir.PerformClick()
+            Dim texto = Text.RegularExpressions.Regex.Replace(String.Join(vbLf, Entorno.Impresos(desde)).Replace(",", "."), " +", " ")
+            Assert.True(texto.Contains("COMPROBANTE DE ABONO") AndAlso texto.Contains("Ana Ruiz"), texto & frm.Txt_ID.Text & String.Join(vbLf, Entorno.Dialogos))
+            Assert.Contains("$9.000 Abono", texto)
+            Assert.Contains("Total Factura: $29.000", texto)
+            Assert.Contains("Saldo pendiente: $20.000", texto)
+            frm.Close()
+        Finally
+            Entorno.Cerrar()
+        End Try
+    End Sub
+
+    ' La vista previa de la factura Carta de FrmConfiguracionGeneral y la impresion desde ella (su boton Imprimir).
+    <Fact>
+    Public Sub Vista_previa_carta_imprime_los_productos_de_ejemplo()
+        Preparar()
+        Try
+            Dim desde = DateTime.Now
+            Using frm As New FrmConfiguracionGeneral()
+                frm.Show()
+                Entorno.AlMostrar(If(New PrintPreviewDialog().Name, "")) = Sub(f)
+                                                                       Dim vista = CType(f, PrintPreviewDialog)
+                                                                       vista.Document.PrinterSettings.PrinterName = Entorno.ImpresoraPdf
+                                                                       vista.Document.Print()
+                                                                       vista.Close()
+                                                                   End Sub
+                Dim boton = CType(GetType(FrmConfiguracionGeneral).GetProperty("BtnImpresionPreview", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frm), Button)
+                Disparar(boton, "OnClick", EventArgs.Empty)
+            End Using
+            Dim texto = Text.RegularExpressions.Regex.Replace(String.Join(vbLf, Entorno.Impresos(desde)).Replace(",", "."), " +", " ")
+            Assert.True(texto.Contains("Producto de ejemplo 1"), texto & String.Join(vbLf, Entorno.Dialogos))
+            Assert.Contains("Producto de ejemplo 5", texto)
+            Assert.Contains("Callavia Pruebas", texto)
+            Assert.Contains("TOTAL $", texto)
+        Finally
+            Entorno.Cerrar()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Reporte_del_conteo_fisico_lleva_los_ajustes()
+        Preparar()
+        Try
+            Entorno.RespuestaDialogos = DialogResult.Yes
+            Ejecutar("Datos", "INSERT INTO Insumos (Insumo, Inventario, Costo) VALUES ('Harina', 10, 500)")
+            Ejecutar("Datos", "INSERT INTO Insumos (Insumo, Inventario, Costo) VALUES ('Azucar', 4, 300)")
+            Using frm As New FrmVerificacion_Inventario()
+                frm.Show()
+                For Each fila As DataGridViewRow In frm.Inventario.Rows
+                    If CStr(fila.Cells("Insumo").Value) = "Harina" Then fila.Cells("Verificacion").Value = 8
+                    If CStr(fila.Cells("Insumo").Value) = "Azucar" Then fila.Cells("Verificacion").Value = 5
+                Next
+                frm.Confirmar.PerformClick()
+                Dim desde = DateTime.Now
+                frm.Imprimir.PerformClick()
+                Dim texto = String.Join(vbLf, Entorno.Impresos(desde))
+                Assert.True(texto.Contains("Reporte Inventario") AndAlso texto.Contains("Harina: -2"), texto & String.Join(vbLf, Entorno.Dialogos))
+                Assert.Contains("Azucar: 1", texto)
+            End Using
+        Finally
+            Entorno.RespuestaDialogos = DialogResult.OK
+            Entorno.Cerrar()
+        End Try
+    End Sub
+
+    ' El reporte de una sesion de conteo V1.5 (vista previa e impresion desde ella).
+    <Fact>
+    Public Sub Reporte_de_conteo_v15_lleva_sistema_fisico_y_diferencia()
+        PrepararV15()
+        Try
+            Dim hoy = Date.Today.ToString("yyyy-MM-dd")
+            Dim ds = V15DataServiceFactory.GetService()
+            ds.ExecuteNonQuery("INSERT INTO verificacion_inventario (insumo_id, nombre_insumo, inventario_sistema, inventario_fisico, ajuste_entrada, ajuste_dano, tipo, fecha, hora) VALUES (1, 'Harina', 10, 7, 0, -3, 'Verificacion', '" & hoy & "', '10:15:00')")
+            ds.ExecuteNonQuery("INSERT INTO verificacion_inventario (insumo_id, nombre_insumo, inventario_sistema, inventario_fisico, ajuste_entrada, ajuste_dano, tipo, fecha, hora) VALUES (2, 'Azucar', 4, 6, 2, 0, 'Verificacion', '" & hoy & "', '10:15:00')")
+            Limite_Impresion = 40
+            Using frm As New FrmVerificacionInventarioV15()
+                frm.Show()
+                Dim fecha = CType(GetType(FrmVerificacionInventarioV15).GetProperty("Dtp_FechaReporte", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frm), DateTimePicker)
+                fecha.Value = Date.Today.AddDays(-1)
+                fecha.Value = Date.Today
+                Llamar(frm, "BtnReporteCompleto_Click", frm, EventArgs.Empty)
+                Dim desde = DateTime.Now
+                Entorno.AlMostrar(If(New PrintPreviewDialog().Name, "")) = Sub(f)
+                                                                               Dim vista = CType(f, PrintPreviewDialog)
+                                                                               vista.Document.PrinterSettings.PrinterName = Entorno.ImpresoraPdf
+                                                                               vista.Document.Print()
+                                                                               vista.Close()
+                                                                           End Sub
+                Llamar(frm, "BtnReporteImprimir_Click", frm, EventArgs.Empty)
+                Dim texto = Text.RegularExpressions.Regex.Replace(String.Join(vbLf, Entorno.Impresos(desde)), " +", " ")
+                Assert.True(texto.Contains("Harina Sist: 10 Fis: 7 Dif: -3"), texto & String.Join(vbLf, Entorno.Dialogos))
+                Assert.Contains("Azucar Sist: 4 Fis: 6 Dif: 2", texto)
+            End Using
+        Finally
+            Limite_Impresion = 21
             Entorno.Cerrar()
         End Try
     End Sub

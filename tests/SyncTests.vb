@@ -115,7 +115,7 @@ Public Class SyncTests
     <Fact>
     Public Sub Inbox_sin_servidor_espacia_los_sondeos_y_se_pone_al_dia_al_volver()
         Dim d = Preparar()
-        d("inbox") = JArray.Parse("[{""businessId"":""biz_1"",""entidad"":""egreso"",""sync_id"":""eg-9"",""created_at"":""2025-01-01T10:00:00Z"",""payload"":{""concepto"":""Gas"",""total"":9000}}]")
+        d("inbox") = JArray.Parse("[{""businessId"":""biz_1"",""entidad"":""egreso"",""sync_id"":""eg-9"",""created_at"":""2000-01-01T00:00:00Z"",""payload"":{""concepto"":""Gas"",""total"":9000}}]")
         Dim sync = RemoteInboxSyncService.Instance
         sync.PollIntervalMs = 300
         Try
@@ -131,6 +131,183 @@ Public Class SyncTests
             sync.Stop()
             Entorno.Cerrar()
         End Try
+    End Sub
+
+    ' Filas que el servidor guardo por tabla.
+    Private Shared Function Subidas(api As Entorno.ApiLocal) As Dictionary(Of String, Integer)
+        Return JObject.Parse(File.ReadAllText(api.Archivo))("sync").GroupBy(Function(x) CStr(x("table"))).ToDictionary(Function(g) g.Key, Function(g) g.Count())
+    End Function
+
+    Private Shared Sub Ejecutar(ParamArray sql As String())
+        Using c = Db()
+            For Each s In sql
+                Using cmd As New SQLiteCommand(s, c) : cmd.ExecuteNonQuery() : End Using
+            Next
+        End Using
+    End Sub
+
+    <Theory>
+    <InlineData("Si")>
+    <InlineData("No")>
+    Public Sub Subida_guarda_en_el_servidor_las_filas_que_informa(financiero As String)
+        Dim d = Preparar()
+        d("insumosConfig") = JArray.Parse("[{""businessId"":""biz_1"",""sync_uuid"":""uuid-pan"",""cantidad_por_unidad"":12,""unidad_conteo"":""paquete""}]")
+        ConfigurationService.Instance.SetConfigValue("Sync_Financiero_Habilitado", financiero, "String", "")
+        V15DataServiceFactory.GetService()
+        Ejecutar("INSERT INTO productos (nombre, precio) VALUES ('Perro', 9000), ('Jugo', 4000)",
+                 "INSERT INTO insumos (nombre, costo, sync_uuid) VALUES ('Pan', 500, 'uuid-pan')",
+                 "INSERT INTO recetas (producto_id, insumo_id, cantidad) VALUES (1, 1, 1)",
+                 "INSERT INTO categorias (nombre) VALUES ('Comidas')",
+                 "INSERT INTO egresos (fecha, concepto, total) VALUES (date('now'), 'Hielo', 3000), ('2001-01-01', 'Viejo', 1)",
+                 "INSERT INTO arqueos (fecha, saldo_inicial, total_ingresos, total_egresos, saldo_final) VALUES (date('now'), 100000, 13000, 3000, 110000)",
+                 "INSERT INTO arqueo_detalle (arqueo_id, medio, monto) VALUES (1, 'efectivo', 13000)",
+                 "INSERT INTO ventas (fecha, total, estado, legacy_access_id) VALUES (date('now'), 13000, 'Activa', 7)")
+        Entorno.RespuestaDialogos = DialogResult.Yes
+        Using api = Entorno.IniciarApi(d.ToString())
+            Try
+                Dim frm As New FrmConfigDesarrolloV15()
+                Llamar(frm, "BtnSyncPostgres_Click", Nothing, EventArgs.Empty)
+                Assert.True(Esperar(Function() Entorno.Dialogos.Any(Function(x) x.StartsWith("Sync Exitoso")), 30), String.Join(vbLf, Entorno.Dialogos))
+                Dim informe = Entorno.Dialogos.First(Function(x) x.StartsWith("Sync Exitoso"))
+                Dim filas = Subidas(api)
+                Dim esperadas As New Dictionary(Of String, Integer) From {{"Productos", 2}, {"Insumos", 1}, {"Insumos_Asignados", 1}, {"Grupos_Productos", 1}}
+                If financiero = "Si" Then
+                    esperadas.Add("venta_pagos", 1) : esperadas.Add("arqueo", 1) : esperadas.Add("egresos", 1)
+                Else
+                    Assert.Contains("FINANCIERO OMITIDO", informe)
+                End If
+                Assert.Equal(esperadas.OrderBy(Function(x) x.Key), filas.OrderBy(Function(x) x.Key))
+                Assert.Contains("Tablas: 5", informe)
+                Assert.Contains("Filas: " & filas.Values.Sum(), informe)
+                Assert.Equal(12L, CLng(Escalar("SELECT cantidad_por_unidad FROM insumos WHERE sync_uuid = 'uuid-pan'")))
+                frm.Dispose()
+            Finally
+                Entorno.RespuestaDialogos = DialogResult.OK
+                Entorno.Cerrar()
+            End Try
+        End Using
+    End Sub
+
+    Private Shared Sub Legado(base As String, ParamArray sql As String())
+        For Each texto In sql
+            Instruccion = texto
+            Fun_Ejecutar_Consulta(base)
+        Next
+    End Sub
+
+    Private Shared Function Lista(sql As String) As String
+        Using c = Db(), cmd As New SQLiteCommand("SELECT group_concat(v, ',') FROM (" & sql & ")", c)
+            Return Convert.ToString(cmd.ExecuteScalar())
+        End Using
+    End Function
+
+    ' Catalogo del legado con ids salteados: lo que cada migracion debe conservar.
+    Private Shared Sub CatalogoLegado()
+        Legado("Datos",
+               "INSERT INTO Productos (ID, Producto, Precio, Inventario_Directo, Inventario, Costo) VALUES (5, 'Perro', 9000, False, 0, 0)",
+               "INSERT INTO Productos (ID, Producto, Precio, Inventario_Directo, Inventario, Costo) VALUES (9, 'Jugo', 4000, False, 0, 0)",
+               "INSERT INTO Insumos (ID, Insumo, Inventario_Directo, Inventario, Costo) VALUES (3, 'Pan', False, 20, 500)",
+               "INSERT INTO Insumos (ID, Insumo, Inventario_Directo, Inventario, Costo) VALUES (8, 'Salchicha', False, 10, 1500)",
+               "INSERT INTO Insumos_Asignados (Producto, Insumo, Cantidad, Costo, Total) VALUES ('Perro', 'Pan', 1, 500, 500)",
+               "INSERT INTO Grupos_Productos (ID, Grupo) VALUES (4, 'Comidas')",
+               "INSERT INTO Usuarios (ID, Nombre, Contraseña, Rol, Activo) VALUES (6, 'Ana', '1234', 'Administrador', 'Si')")
+    End Sub
+
+    Private Const CatalogoMigrado As String = "5:Perro,9:Jugo | 3:Pan,8:Salchicha | 4:Comidas | Perro/Pan"
+
+    Private Shared Function Catalogo() As String
+        Return String.Join(" | ", Lista("SELECT id || ':' || nombre AS v FROM productos ORDER BY id"), Lista("SELECT id || ':' || nombre AS v FROM insumos ORDER BY id"),
+            Lista("SELECT id || ':' || nombre AS v FROM categorias ORDER BY id"),
+            Lista("SELECT p.nombre || '/' || i.nombre AS v FROM recetas r JOIN productos p ON p.id = r.producto_id JOIN insumos i ON i.id = r.insumo_id"))
+    End Function
+
+    <Fact>
+    Public Sub Migracion_del_legado_conserva_filas_e_ids_y_repetirla_no_agrega_nada()
+        Preparar()
+        CatalogoLegado()
+        Legado("Registros",
+               "INSERT INTO Ingresos (ID, Fecha, Producto, Cantidad, Precio, Total, Hora, Estado, Usuario) VALUES (20, #2025-03-01#, 'Perro', 2, 9000, 18000, #10:00:00#, 'Activa', 'Ana')",
+               "INSERT INTO Ingresos (ID, Fecha, Producto, Cantidad, Precio, Total, Hora, Estado, Usuario) VALUES (20, #2025-03-01#, 'Jugo', 1, 4000, 4000, #10:00:00#, 'Activa', 'Ana')",
+               "INSERT INTO Egresos (ID, Fecha, Concepto, Total, Metodo, Hora) VALUES (11, #2025-03-01#, 'Hielo', 3000, 'Caja', #11:00:00#)",
+               "INSERT INTO Egresos (ID, Fecha, Concepto, Total, Metodo, Hora) VALUES (12, #2025-03-02#, 'Gas', 9000, 'Caja', #11:00:00#)",
+               "INSERT INTO Arqueo (ID, Fecha, Saldo_Inicial, Ingresos, Egresos, Saldo, Diferencia, Usuario, Hora, Caja) VALUES (4, #2025-03-01#, 100000, 22000, 3000, 119000, 0, 'Ana', #22:00:00#, 'Ana')",
+               "INSERT INTO Rubros (ID, Concepto, Codigo) VALUES (2, 'Servicios', 'Gasto')")
+        Entorno.RespuestaDialogos = DialogResult.Yes
+        Try
+            Dim frm As New FrmConfigDesarrolloV15()
+            Dim estado = ""
+            For vez = 1 To 2
+                Entorno.Dialogos.Clear()
+                Llamar(frm, "BtnMigrarLegacy_Click", Nothing, EventArgs.Empty)
+                Assert.True(Esperar(Function() Entorno.Dialogos.Any(Function(x) x.StartsWith("Migracion legacy completada")), 60), String.Join(vbLf, Entorno.Dialogos))
+                Dim ahora = String.Join(" | ", Catalogo(), Lista("SELECT nombre AS v FROM usuarios ORDER BY id"),
+                    Lista("SELECT v.legacy_access_id || ':' || COUNT(d.id) AS v FROM ventas v JOIN venta_detalle d ON d.venta_id = v.id GROUP BY v.id"),
+                    Lista("SELECT legacy_access_id AS v FROM egresos ORDER BY id"), Lista("SELECT legacy_access_id AS v FROM arqueos"),
+                    Lista("SELECT legacy_access_id AS v FROM rubros_egreso"))
+                If vez = 2 Then Assert.Equal(estado, ahora)
+                estado = ahora
+            Next
+            Assert.Equal(CatalogoMigrado & " | Ana | 20:2 | 11,12 | 4 | 2", estado)
+            ' Cada producto del legado recibe su cedula (sync_uuid) en Access y la lleva igual a SQLite.
+            Instruccion = "SELECT sync_uuid FROM Productos ORDER BY ID"
+            Dim cedulas = Fun_Cargar_Datos_Multiples("Datos").Rows.Cast(Of DataRow).Select(Function(r) Convert.ToString(r(0))).ToList()
+            Assert.True(cedulas.All(Function(c) c.Length >= 32), String.Join(",", cedulas))
+            Assert.Equal(String.Join(",", cedulas), Lista("SELECT sync_uuid AS v FROM productos ORDER BY id"))
+            frm.Dispose()
+        Finally
+            Entorno.RespuestaDialogos = DialogResult.OK
+            Entorno.Cerrar()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Migracion_basica_de_Datos_conserva_el_catalogo_y_repetirla_no_agrega_nada()
+        Preparar()
+        CatalogoLegado()
+        ' Con registros en SQLite la migracion completa automatica no vuelve a correr detras.
+        Legado("Registros", "INSERT INTO Egresos (ID, Fecha, Concepto, Total, Metodo, Hora) VALUES (11, #2025-03-01#, 'Hielo', 3000, 'Caja', #11:00:00#)")
+        Entorno.RespuestaDialogos = DialogResult.Yes
+        Try
+            Dim frm As New FrmConfiguracionGeneral()
+            For vez = 1 To 2
+                Entorno.Dialogos.Clear()
+                Llamar(frm, "BtnDevMigrar_Click", Nothing, EventArgs.Empty)
+                Assert.True(Esperar(Function() Entorno.Dialogos.Any(Function(x) x.StartsWith("Éxito")), 60), String.Join(vbLf, Entorno.Dialogos))
+                Assert.Equal(CatalogoMigrado, Catalogo())
+            Next
+            frm.Dispose()
+        Finally
+            Entorno.RespuestaDialogos = DialogResult.OK
+            Entorno.Cerrar()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Pedido_del_panel_entra_una_vez_y_avisa_una_vez()
+        Dim d = Preparar()
+        d("sync") = JArray.Parse("[{""table"":""ordenes"",""businessId"":""biz_1"",""rowId"":""ord-1"",""data"":{""id"":""ord-1"",""mesa"":4,""usuario_panel"":""Luis"",""detalle"":[{""producto_id"":1,""nombre_producto"":""Perro"",""cantidad"":2,""precio"":9000}]}}]")
+        Dim pedidos = RemoteOrderService.Instance
+        Dim avisos As New List(Of String)
+        Dim alPedido As RemoteOrderService.NewOrderReceivedEventHandler = Sub(p) avisos.Add(p.UsuarioPanel & ":" & p.Total)
+        AddHandler pedidos.NewOrderReceived, alPedido
+        pedidos.PollIntervalMs = 300
+        Dim shell As New VentanaPrincipalV15()
+        Using api = Entorno.IniciarApi(d.ToString())
+            Try
+                ' El shell arranca el sondeo de pedidos remotos con la configuracion del negocio.
+                shell.Show()
+                Assert.True(Esperar(Function() avisos.Count > 0, 30), String.Join(vbLf, Entorno.Dialogos))
+                Esperar(Function() False, 2)
+                Assert.Equal({"Luis:18000"}, avisos.ToArray())
+                Assert.Equal("4:Luis:ord-1", Lista("SELECT mesa_numero || ':' || usuario_panel || ':' || sync_id AS v FROM pedidos"))
+                Assert.Equal("Perro x2", Lista("SELECT nombre_producto || ' x' || CAST(cantidad AS INTEGER) AS v FROM pedido_detalle"))
+            Finally
+                RemoveHandler pedidos.NewOrderReceived, alPedido
+                shell.Close() : shell.Dispose()
+                pedidos.Stop()
+                Entorno.Cerrar()
+            End Try
+        End Using
     End Sub
 
 End Class

@@ -9,12 +9,15 @@ Public Class V15InventarioTests
     Private Shared Sub Preparar()
         Entorno.Preparar()
         V15DataServiceFactory.Reset()
+        V15DataServiceFactory.GetService()
         Entorno.RespuestaDialogos = DialogResult.Yes
         Usuario = "Ana"
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        ' Cerrar (no solo desechar) suelta el escucha local del conteo.
         For Each f In Application.OpenForms.Cast(Of Form).ToList()
+            f.Close()
             f.Dispose()
         Next
         Entorno.RespuestaDialogos = DialogResult.OK
@@ -103,6 +106,250 @@ Public Class V15InventarioTests
         Assert.Equal(1.0, Valor($"SELECT cantidad FROM recetas WHERE producto_id = {p("id")} AND insumo_id = {i("id")}"))
         Assert.Equal(2L, Valor($"SELECT categoria_id FROM producto_categorias WHERE producto_id = {p("id")}"))
         Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("Producto agregado correctamente"))
+    End Sub
+
+    ' Pan lleva media de harina y un cuarto de azucar; el grupo es obligatorio para guardar un insumo.
+    Private Shared Sub Receta()
+        Sql("INSERT INTO categorias (id, nombre, rol) VALUES (5, 'Secos', 'grupo');
+             INSERT INTO insumos (id, nombre, costo, inventario, grupo, grupo_id) VALUES (1, 'Harina', 2000, 10, 'Secos', 5), (2, 'Azucar', 1000, 4, 'Secos', 5);
+             INSERT INTO productos (id, nombre, precio, inventario_directo, costo) VALUES (1, 'Pan', 1000, 0, 0);
+             INSERT INTO recetas (producto_id, insumo_id, cantidad) VALUES (1, 1, 0.5), (1, 2, 0.25)")
+    End Sub
+
+    ' J44: cambiar el costo de un insumo recalcula el costo de los productos que lo usan.
+    <Fact>
+    Public Sub Costo_nuevo_del_insumo_llega_al_costo_del_producto()
+        Preparar()
+        Receta()
+        Dim frm = Forma(New FrmInsumosV15())
+        Seleccionar(frm, "Insumo", "Harina")
+        Clic(frm, "OnGuardarClick")
+        Campo(Of TextBox)(frm, "Txt_Costo").Text = "3000"
+        Clic(frm, "OnGuardarClick")
+        Assert.Equal(3000.0, Valor("SELECT costo FROM insumos WHERE id = 1"))
+        Assert.Equal(1750.0, Valor("SELECT costo FROM productos WHERE id = 1"))
+    End Sub
+
+    <Fact>
+    Public Sub Insumo_con_movimientos_no_se_elimina_y_sin_ellos_se_elimina_con_su_receta()
+        Preparar()
+        Receta()
+        Sql("INSERT INTO movimientos_inventario (insumo_id, tipo, cantidad, fecha) VALUES (1, 'Entrada', 5, date('now'))")
+        Dim frm = Forma(New FrmInsumosV15())
+        Seleccionar(frm, "Insumo", "Harina")
+        Clic(frm, "OnEliminarClick")
+        Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("No se puede eliminar 'Harina'"))
+        Assert.Equal(1L, Valor("SELECT COUNT(*) FROM insumos WHERE id = 1"))
+        Seleccionar(frm, "Insumo", "Azucar")
+        Clic(frm, "OnEliminarClick")
+        Assert.Equal(0L, Valor("SELECT COUNT(*) FROM insumos WHERE id = 2"))
+        Assert.Equal(0L, Valor("SELECT COUNT(*) FROM recetas WHERE insumo_id = 2"))
+        Assert.Equal(1L, Valor("SELECT COUNT(*) FROM recetas WHERE insumo_id = 1"))
+    End Sub
+
+    ' J45: articulo de alquiler creado, corregido y eliminado.
+    <Fact>
+    Public Sub Articulo_de_alquiler_se_crea_corrige_y_elimina()
+        Preparar()
+        Dim frm = Forma(New FrmArticulosAlquilerV15())
+        Clic(frm, "OnNuevoClick")
+        Campo(Of TextBox)(frm, "Txt_Codigo").Text = "A1"
+        Campo(Of TextBox)(frm, "Txt_Nombre").Text = "silla plegable"
+        Campo(Of TextBox)(frm, "Txt_CantidadTotal").Text = "10"
+        Campo(Of TextBox)(frm, "Txt_Disponible").Text = "10"
+        Campo(Of TextBox)(frm, "Txt_CostoAlquiler").Text = "5000"
+        Campo(Of ComboBox)(frm, "Cmb_Periodo").SelectedItem = "Por semana"
+        Clic(frm, "OnGuardarClick")
+        Seleccionar(frm, "Nombre", "Silla Plegable")
+        Clic(frm, "OnGuardarClick")
+        Campo(Of TextBox)(frm, "Txt_Disponible").Text = "7"
+        Clic(frm, "OnGuardarClick")
+        Dim a = Sql("SELECT codigo, cantidad_total, disponible, costo_alquiler, periodo, activo FROM articulos_alquiler").Rows(0)
+        Assert.Equal(New Object() {"A1", 10.0, 7.0, 5000.0, "Por semana", "Si"}, a.ItemArray)
+        Seleccionar(frm, "Nombre", "Silla Plegable")
+        Clic(frm, "OnEliminarClick")
+        Assert.Equal(0L, Valor("SELECT COUNT(*) FROM articulos_alquiler"))
+    End Sub
+
+    Private Shared Sub Mover(frm As FrmMovInventarioV15, insumo As String, tipo As String, cantidad As String)
+        Campo(Of ComboBox)(frm, "CmbInsumo").Text = insumo
+        Campo(Of ComboBox)(frm, "CmbTipo").SelectedItem = tipo
+        Campo(Of TextBox)(frm, "NumCantidad").Text = cantidad
+        Clic(frm, "OnGuardarClick")
+    End Sub
+
+    Private Shared Function Filas(g As DataGridView) As List(Of String)
+        Return g.Rows.Cast(Of DataGridViewRow).Select(Function(r) String.Join("|", r.Cells.Cast(Of DataGridViewCell).Select(Function(c) Convert.ToString(c.Value)))).ToList()
+    End Function
+
+    ' J47 + J46: una entrada y un dano cambian la existencia, se corrigen y borran revirtiendo su efecto, y el hub
+    ' los muestra en el historial del insumo y en los danos del mes.
+    <Fact>
+    Public Sub Entrada_y_dano_mueven_la_existencia_y_salen_en_el_historial_del_hub()
+        Preparar()
+        Receta()
+        Dim mov = Forma(New FrmMovInventarioV15())
+        Clic(mov, "OnNuevoClick")
+        Mover(mov, "Harina", "Entrada", "5")
+        Clic(mov, "OnNuevoClick")
+        Mover(mov, "Harina", "Daño", "2")
+        Assert.Equal(13.0, Valor("SELECT inventario FROM insumos WHERE id = 1"))
+        ' Corregir la entrada a 8 revierte los 5 y aplica los 8; borrar el dano devuelve sus 2.
+        Seleccionar(mov, "tipo", "Entrada")
+        Clic(mov, "OnGuardarClick")
+        Campo(Of TextBox)(mov, "NumCantidad").Text = "8"
+        Clic(mov, "OnGuardarClick")
+        Assert.Equal(16.0, Valor("SELECT inventario FROM insumos WHERE id = 1"))
+        Clic(mov, "OnNuevoClick")
+        Mover(mov, "Azucar", "Daño", "1")
+        Seleccionar(mov, "insumo", "Azucar")
+        Clic(mov, "OnEliminarClick")
+        Assert.Equal(4.0, Valor("SELECT inventario FROM insumos WHERE id = 2"))
+        Assert.Equal(2L, Valor("SELECT COUNT(*) FROM movimientos_inventario"))
+
+        Dim hub = Forma(New FrmInventarioHubV15())
+        Seleccionar(hub, "Insumo", "Harina")
+        Dim kardex = Filas(Campo(Of DataGridView)(hub, "Grid_Kardex"))
+        Assert.Contains(kardex, Function(f) f.Contains("Entrada") AndAlso f.Contains("|8|"))
+        Assert.Contains(kardex, Function(f) f.Contains("Daño") AndAlso f.Contains("|-2|"))
+        Dim danos = Filas(Campo(Of DataGridView)(hub, "Grid_Danos"))
+        Assert.Equal(1, danos.Count)
+        Assert.Contains("Harina", danos(0))
+    End Sub
+
+    ' Bombea mensajes hasta que se cumpla la condicion (acotado).
+    Private Shared Function Esperar(condicion As Func(Of Boolean), Optional segundos As Integer = 20) As Boolean
+        Dim limite = DateTime.Now.AddSeconds(segundos)
+        Do Until condicion()
+            If DateTime.Now > limite Then Return False
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop
+        Return True
+    End Function
+
+    Private Shared Function Celda(g As DataGridView, columnaClave As String, clave As String, columna As String) As String
+        Dim fila = g.Rows.Cast(Of DataGridViewRow).FirstOrDefault(Function(r) Convert.ToString(r.Cells(columnaClave).Value) = clave)
+        Return If(fila Is Nothing, Nothing, Convert.ToString(fila.Cells(columna).Value))
+    End Function
+
+    ' Confirma el conteo en curso y abre el reporte del dia.
+    Private Shared Function ConfirmarYReportar(frm As FrmVerificacionInventarioV15) As DataGridView
+        Clic(frm, "BtnConfirmar_Click")
+        Dim fecha = Campo(Of DateTimePicker)(frm, "Dtp_FechaReporte")
+        fecha.Value = Date.Today.AddDays(-1)
+        fecha.Value = Date.Today
+        Return Campo(Of DataGridView)(frm, "Grid_ReporteDiario")
+    End Function
+
+    ' J48: un conteo enviado al escucha local (localhost:5959) llena la grilla; confirmarlo escribe los ajustes, la
+    ' existencia y la sesion que lista el reporte del dia.
+    <Fact>
+    Public Sub Conteo_recibido_por_el_escucha_local_se_confirma_con_sus_ajustes()
+        Preparar()
+        Receta()
+        Dim frm = Forma(New FrmVerificacionInventarioV15())
+        Dim envio = Task.Run(Function()
+                                 Using c As New Net.WebClient()
+                                     c.Headers(Net.HttpRequestHeader.ContentType) = "application/json"
+                                     Return c.UploadString("http://localhost:5959/inventario/descarga/", "{""insumos"":[{""id"":1,""cantidad_fisica"":7},{""id"":2,""cantidad_fisica"":6}]}")
+                                 End Using
+                             End Function)
+        Assert.True(Esperar(Function() envio.IsCompleted))
+        Assert.Contains("""received"":2", envio.Result)
+        Dim g = Grilla(frm)
+        Assert.Equal("7", Celda(g, "Insumo", "Harina", "Cantidad_Fisica"))
+        Assert.Equal("6", Celda(g, "Insumo", "Azucar", "Cantidad_Fisica"))
+        Dim reporte = ConfirmarYReportar(frm)
+        Assert.Equal(7.0, Valor("SELECT inventario FROM insumos WHERE id = 1"))
+        Assert.Equal(6.0, Valor("SELECT inventario FROM insumos WHERE id = 2"))
+        Assert.Equal("Ajuste-Daño|-3|Verificacion: Merma", Valor("SELECT tipo || '|' || cantidad || '|' || nota FROM movimientos_inventario WHERE insumo_id = 1").ToString().Replace(".0|", "|"))
+        Assert.Equal("Ajuste-Entrada|2|Verificacion: Sobrante", Valor("SELECT tipo || '|' || cantidad || '|' || nota FROM movimientos_inventario WHERE insumo_id = 2").ToString().Replace(".0|", "|"))
+        Assert.Equal(1, reporte.Rows.Count)
+        Assert.Equal({"2", "3", "2"}, {"Entradas", "Danos", "Items"}.Select(Function(c) Convert.ToString(reporte.Rows(0).Cells(c).Value)).ToArray())
+        ' El detalle de la sesion (solo ajustes) vuelve a la grilla.
+        Clic(frm, "BtnReporteAjustes_Click")
+        Assert.Equal("-3", Celda(g, "Insumo", "Harina", "Diferencia"))
+    End Sub
+
+    ' J48: las sesiones de conteo guardadas en el panel (sustituto del API) se descargan por dia, se aplican (gana la
+    ' mas reciente) y se confirman.
+    <Fact>
+    Public Sub Conteos_del_panel_se_descargan_aplican_y_confirman()
+        Preparar()
+        Receta()
+        For Each kv In {({"Business_Id", "biz_1"}), ({"API_Url_Produccion", "http://127.0.0.1:5258"})}
+            ConfigurationService.Instance.SetConfigValue(kv(0), kv(1), "String", "")
+        Next
+        Nombre_Empresa = "Negocio Uno"
+        Dim hora = Function(h As Integer) Date.Today.AddHours(h).ToUniversalTime().ToString("yyyy-MM-ddTHH:mm:ssZ")
+        Dim datos = "{""businesses"":[{""businessId"":""biz_1"",""webToken"":""tok_1"",""displayName"":""Negocio Uno""}],""sync"":[" &
+            "{""table"":""verificacion_inventario"",""businessId"":""biz_1"",""rowId"":""s1"",""data"":{""fecha"":""" & hora(9) & """,""usuario"":""Beto"",""items"":[{""insumo"":""Harina"",""contado"":8}]}}," &
+            "{""table"":""verificacion_inventario"",""businessId"":""biz_1"",""rowId"":""s2"",""data"":{""fecha"":""" & hora(11) & """,""usuario"":""Caro"",""items"":[{""insumo"":""harina"",""contado"":9},{""insumo"":""Azucar"",""contado"":4}]}}]}"
+        Using api = Entorno.IniciarApi(datos)
+            Dim frm = Forma(New FrmVerificacionInventarioV15())
+            Dim panel = Campo(Of DataGridView)(frm, "Grid_ConteosPanel")
+            Clic(frm, "BtnDescargar_Click")
+            Assert.True(Esperar(Function() panel.Rows.Count > 0), String.Join(vbLf, Entorno.Dialogos))
+            Assert.Equal({Date.Today.ToString("yyyy-MM-dd"), "2", "Beto, Caro", "2"}, {"Fecha", "Sesiones", "Colaboradores", "Insumos contados"}.Select(Function(c) Convert.ToString(panel.Rows(0).Cells(c).Value)).ToArray())
+            Clic(frm, "BtnAplicarConteo_Click")
+            Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("gana Caro"))
+            Assert.Equal("9", Celda(Grilla(frm), "Insumo", "Harina", "Cantidad_Fisica"))
+            Dim reporte = ConfirmarYReportar(frm)
+            Assert.Equal(9.0, Valor("SELECT inventario FROM insumos WHERE id = 1"))
+            Assert.Equal(4.0, Valor("SELECT inventario FROM insumos WHERE id = 2"))
+            Assert.Equal(1L, Valor("SELECT COUNT(*) FROM movimientos_inventario"))
+            Assert.Equal("2", Convert.ToString(reporte.Rows(0).Cells("Items").Value))
+        End Using
+    End Sub
+
+    ' J48: tipo de conteo y grupo de conteo por usuario, sin negocio configurado: quedan en la base local y vuelven
+    ' al abrir de nuevo.
+    <Fact>
+    Public Sub Tipo_de_conteo_y_grupos_por_usuario_se_guardan_localmente()
+        Preparar()
+        Sql("INSERT INTO categorias (id, nombre, rol) VALUES (5, 'Secos', 'grupo'); INSERT INTO usuarios (id, nombre) VALUES (1, 'Ana')")
+        Dim frm = Forma(New FrmVerificacionInventarioV15())
+        Campo(Of ComboBox)(frm, "_cmbTipoConteoV12").SelectedIndex = 1
+        Clic(frm, "BtnGuardarTipoConteo_Click")
+        Dim asig = Campo(Of DataGridView)(frm, "_gridAsignacionesV12")
+        Dim i = asig.Rows.Add()
+        asig.Rows(i).Cells("Usuario").Value = "1"
+        asig.Rows(i).Cells("GrupoTitular").Value = 5
+        Clic(frm, "BtnGuardarAsignacionesV12_Click")
+        Assert.Equal(1L, Valor("SELECT tipo_conteo FROM verificacion_config WHERE id = 1"))
+        Assert.Equal(5L, Valor("SELECT grupo_conteo_id FROM usuarios WHERE id = 1"))
+        frm.Close()
+        Dim otra = Forma(New FrmVerificacionInventarioV15())
+        Assert.Equal(1, Campo(Of ComboBox)(otra, "_cmbTipoConteoV12").SelectedIndex)
+        Assert.Equal("1", Convert.ToString(Campo(Of DataGridView)(otra, "_gridAsignacionesV12").Rows(0).Cells("Usuario").Value))
+    End Sub
+
+    ' J48: con negocio configurado la configuracion del conteo viene del panel (sustituto del API) y se guarda alla.
+    <Fact>
+    Public Sub Configuracion_del_conteo_se_trae_del_panel_y_se_guarda_alla()
+        Preparar()
+        For Each kv In {({"Business_Id", "biz_1"}), ({"API_Url_Produccion", "http://127.0.0.1:5258"})}
+            ConfigurationService.Instance.SetConfigValue(kv(0), kv(1), "String", "")
+        Next
+        Nombre_Empresa = "Negocio Uno"
+        Dim datos = "{""businesses"":[{""businessId"":""biz_1"",""displayName"":""Negocio Uno"",""tipoConteo"":""parcial_aleatorio""}]," &
+            """categorias"":[{""id"":7,""nombre"":""Frescos"",""rol"":""grupo"",""businessId"":""biz_1""}]," &
+            """colaboradores"":[{""id"":""col-1"",""businessId"":""biz_1"",""nombre_completo"":""Caro"",""grupoConteoId"":7}]}"
+        Using api = Entorno.IniciarApi(datos)
+            Dim frm = Forma(New FrmVerificacionInventarioV15())
+            Dim tipo = Campo(Of ComboBox)(frm, "_cmbTipoConteoV12")
+            Dim asig = Campo(Of DataGridView)(frm, "_gridAsignacionesV12")
+            Assert.True(Esperar(Function() tipo.SelectedIndex = 2 AndAlso asig.Rows.Count > 1), $"{tipo.SelectedIndex} {asig.Rows.Count} {CallaviaApiAuthHelper.LastAuthDiagnostic} {File.ReadAllText(api.Archivo)} {String.Join(vbLf, Entorno.Dialogos)}")
+            Assert.Equal("col-1|7", asig.Rows(0).Cells("Usuario").Value.ToString() & "|" & asig.Rows(0).Cells("GrupoTitular").Value.ToString())
+            tipo.SelectedIndex = 0
+            Clic(frm, "BtnGuardarTipoConteo_Click")
+            asig.Rows(0).Cells("GrupoReemplazo").Value = 7
+            Clic(frm, "BtnGuardarAsignacionesV12_Click")
+            Dim enPanel = Function(ruta As String) Newtonsoft.Json.Linq.JObject.Parse(File.ReadAllText(api.Archivo)).SelectToken(ruta)?.ToString()
+            Assert.True(Esperar(Function() enPanel("businesses[0].tipoConteo") = "total" AndAlso enPanel("colaboradores[0].grupoConteoReemplazoId") = "7"),
+                        File.ReadAllText(api.Archivo))
+        End Using
     End Sub
 
 End Class

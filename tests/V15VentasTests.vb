@@ -15,7 +15,7 @@ Public Class V15VentasTests
         Impresora_Factura = Entorno.ImpresoraPdf
         For Each texto In {"INSERT INTO Usuarios (Nombre, Contraseña, Rol, Activo) VALUES ('Ana', '1234', 'Administrador', 'Si')",
                          "INSERT INTO Usuarios (Nombre, Contraseña, Rol, Activo) VALUES ('Beto', '9999', 'Mesero', 'Si')",
-                         "INSERT INTO Productos (Producto, Precio, Inventario_Directo, Inventario, Costo, Codigo) VALUES ('Hamburguesa', 15000, False, 0, 0, '770001')",
+                         "INSERT INTO Productos (Producto, Precio, Precio_2, Inventario_Directo, Inventario, Costo, Codigo) VALUES ('Hamburguesa', 15000, 17000, False, 0, 0, '770001')",
                          "INSERT INTO Productos (Producto, Precio, Inventario_Directo, Inventario, Costo, Codigo) VALUES ('Gaseosa', 4000, False, 0, 0, '770002')",
                          "INSERT INTO Insumos (Insumo, Inventario_Directo, Inventario, Costo) VALUES ('Pan', False, 50, 500)",
                          "INSERT INTO Insumos (Insumo, Inventario_Directo, Inventario, Costo) VALUES ('Carne', False, 40, 3000)",
@@ -170,7 +170,12 @@ Public Class V15VentasTests
         Dim shell As New VentanaPrincipalV15()
         Try
             shell.Show()
-            ClicMesa(Embebido(Of FrmPlanoSalonV15)(shell), 3)
+            Dim plano = Embebido(Of FrmPlanoSalonV15)(shell)
+            ' La comanda sale por la impresora de la seccion de cada producto (sin impresora de orden general).
+            Impresora_Orden = ""
+            V15DataServiceFactory.GetService().ExecuteNonQuery($"INSERT INTO categorias (id, nombre, rol, impresora) VALUES (70, 'Cocina', 'seccion', '{Entorno.ImpresoraPdf}')")
+            V15DataServiceFactory.GetService().ExecuteNonQuery("UPDATE productos SET seccion_id = 70")
+            ClicMesa(plano, 3)
             Dim venta = Embebido(Of FrmVentaV15)(shell)
             Assert.Equal(3, venta.MesaNumero)
             ' Hamburguesa x2 por el buscador; Gaseosa con doble clic en su tarjeta.
@@ -188,10 +193,11 @@ Public Class V15VentasTests
             Campo(Of Button)(venta, "BtnComandaOrden").PerformClick()
             Dim comanda = String.Join(vbLf, Entorno.Impresos(desde))
             Assert.Contains("Orden Mesa: 3", comanda)
-            Assert.Contains("Hamburguesa", CStr(Valor("SELECT lineas_json FROM comanda_log WHERE mesa_numero = 3")))
+            Assert.Contains("2 x Hamburguesa", comanda)
+            Assert.Contains("1 x Gaseosa", comanda)
 
             Boton(venta, "Cancelar").PerformClick()
-            Dim plano = Embebido(Of FrmPlanoSalonV15)(shell)
+            plano = Embebido(Of FrmPlanoSalonV15)(shell)
             Dim mesa3 = CType(Tile(plano, 3).Tag, SalonMesasService.MesaTile)
             Assert.Equal({"ocupada", "34000"}, {mesa3.Estado, mesa3.Total.ToString("0")})
             Assert.Contains(Format(34000D, "$ #,##0"), Controles(Tile(plano, 3)).Select(Function(c) c.Text))
@@ -206,6 +212,7 @@ Public Class V15VentasTests
             Embebido(Of FrmPlanoSalonV15)(shell)
 
             Assert.Equal("libre", Valor("SELECT estado FROM salon_mesas WHERE numero = 3"))
+            Assert.Equal("cobrada", Valor("SELECT estado FROM comanda_log WHERE mesa_numero = 3"))
             Dim v = Sql("SELECT id, total, medio_pago, mesa_numero FROM ventas").Rows
             Assert.Equal(1, v.Count)
             Assert.Equal({34000D, 3D}, {CDec(v(0)("total")), CDec(v(0)("mesa_numero"))})
@@ -356,6 +363,62 @@ Public Class V15VentasTests
             Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("El split no cuadra"))
             Assert.Equal(0L, Valor("SELECT COUNT(*) FROM ventas"))
         Finally
+            If venta IsNot Nothing Then venta.Close()
+            Entorno.Cerrar()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Niveles_de_precio_de_la_configuracion_V15_llegan_al_POS()
+        Preparar()
+        Modo_Instalador = "TD"
+        Dim venta As FrmVentaV15 = Nothing
+        Try
+            V15DataServiceFactory.GetService()
+            Using cfg As New FrmConfigDesarrolloV15()
+                cfg.Show()
+                Campo(Of CheckBox)(cfg, "ChkPreciosMultiples").Checked = True
+                Campo(Of NumericUpDown)(cfg, "NudCantidadPrecios").Value = 2
+                Campo(Of Button)(cfg, "BtnGuardar").PerformClick()
+            End Using
+            venta = New FrmVentaV15()
+            venta.Show()
+            Dim nivel = Campo(Of ComboBox)(venta, "CmbNivel")
+            Assert.True(nivel.Visible)
+            nivel.SelectedIndex = 1
+            Dim barras = Campo(Of TextBox)(venta, "TxtBarcode")
+            barras.Text = "770001"
+            Llamar(venta, "TxtBarcode_KeyDown", barras, New KeyEventArgs(Keys.Enter))
+            Assert.Equal("$ 17.000", Campo(Of Label)(venta, "LblTotalVal").Text)
+        Finally
+            If venta IsNot Nothing Then venta.Close()
+            Modo_Instalador = "CM"
+            Entorno.Cerrar()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Eliminar_un_pedido_ya_enviado_a_cocina_exige_motivo_y_libera_la_mesa()
+        Preparar()
+        Dim venta As FrmVentaV15 = Nothing
+        Dim respuestas As Timer = Nothing
+        Try
+            SalonMesasService.EnsureMesas()
+            venta = New FrmVentaV15(4)
+            venta.Show()
+            AgregarConTarjeta(venta, "Gaseosa")
+            Campo(Of Button)(venta, "BtnComandaOrden").PerformClick()
+            Assert.Equal("ocupada", Valor("SELECT estado FROM salon_mesas WHERE numero = 4"))
+            respuestas = Responder("abc", "se fue el cliente")
+            Boton(venta, "Eliminar todo").PerformClick()
+            Assert.Equal("abierta", Valor("SELECT estado FROM comanda_log WHERE mesa_numero = 4"))
+            Assert.Equal("Ítems: 1", Campo(Of Label)(venta, "LblItems").Text)
+            Boton(venta, "Eliminar todo").PerformClick()
+            Assert.Equal({"eliminada", "se fue el cliente"}, Sql("SELECT estado, eliminado_motivo FROM comanda_log WHERE mesa_numero = 4").Rows(0).ItemArray.Cast(Of String))
+            Assert.Equal({"libre", "cancelado"}, {Valor("SELECT estado FROM salon_mesas WHERE numero = 4"), Valor("SELECT estado FROM pedidos WHERE mesa_numero = 4")})
+        Finally
+            If respuestas IsNot Nothing Then respuestas.Stop()
+            Entorno.RespuestaDialogos = DialogResult.OK
             If venta IsNot Nothing Then venta.Close()
             Entorno.Cerrar()
         End Try

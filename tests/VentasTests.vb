@@ -8,13 +8,15 @@ Public Class VentasTests
         Entorno.Preparar()
         Carga_Configuracion()
         Permisos_Usuario()
-        Llenar_Cmb_Productos()
         Impresora_Factura = Entorno.ImpresoraPdf
         Impresora_Orden = Entorno.ImpresoraPdf
         Impresora_Orden_2 = ""
         Formato_Impresion = "POS"
         Pc_Auxiliar = "Principal"
         Domicilio = "No"
+        ' Lo que Carga_Incial lee del negocio (PRINCIPAL y el logo) y la factura imprime.
+        Nombre_Empresa = "Callavia Pruebas" : Nit_Empresa = "" : Telefono = "" : Ciudad_Empresa = "" : Direccion_Empresa = ""
+        Principal().Logo.Image = New Bitmap(180, 150)
         For i = 0 To 50 : Orden(i) = "No" : Next
         Ejecutar("Datos", "INSERT INTO Productos (Producto, Precio, Inventario_Directo, Grupo) VALUES ('Hamburguesa', 12000, False, '')")
         Ejecutar("Datos", "INSERT INTO Productos (Producto, Precio, Inventario_Directo, Grupo) VALUES ('Gaseosa', 3000, True, '')")
@@ -87,16 +89,16 @@ Public Class VentasTests
             Comprobacion_Restricciones()
             Dim vp = Principal()
             vp.ActiveControl = vp.Mesa05
-            vp.Mesa05.PerformClick()
+            Disparar(vp.Mesa05, "OnClick", EventArgs.Empty)
             Assert.Empty(Entorno.Dialogos)
 
             Ejecutar("Registros", $"INSERT INTO Arqueo (ID, Fecha, Saldo, Usuario) VALUES (1, '{Today.AddDays(-1).ToShortDateString}', 0, 'Admin')")
             Ejecutar("Registros", $"INSERT INTO Arqueo (ID, Fecha, Saldo, Usuario) VALUES (2, '{Today.AddDays(-2).ToShortDateString}', 0, 'Admin')")
             Comprobacion_Restricciones()
-            vp.Mesa05.PerformClick()
+            Disparar(vp.Mesa05, "OnClick", EventArgs.Empty)
             Assert.True(Entorno.Dialogos.Any(Function(d) d.StartsWith("Mesa 05")), Diagnostico())
             vp.ActiveControl = vp.Mesa00
-            vp.Mesa00.PerformClick()
+            Disparar(vp.Mesa00, "OnClick", EventArgs.Empty)
             Assert.True(Entorno.Dialogos.Any(Function(d) d.StartsWith("Caja")), Diagnostico())
         Finally
             Entorno.Cerrar()
@@ -162,11 +164,11 @@ Public Class VentasTests
             frm.Solo_Orden.PerformClick()
             Assert.Equal("14000", Valor("Registros", "SELECT SUM(Total) FROM Ingresos"))
             Assert.Equal(1, vp.Lista_Domicilios.Rows.Count)
-            Assert.Equal("14000", CStr(vp.Lista_Domicilios.Rows(0).Cells(1).Value))
+            Assert.Equal("$14.000", CStr(vp.Lista_Domicilios.Rows(0).Cells(1).Value).Replace(",", "."))
 
             vp.Lista_Domicilios.CurrentCell = vp.Lista_Domicilios.Rows(0).Cells(0)
             Dim desde = DateTime.Now
-            vp.Confirmado.PerformClick()
+            Disparar(vp.Confirmado, "OnClick", EventArgs.Empty)
             Assert.Equal(0, vp.Lista_Domicilios.Rows.Count)
             Assert.NotEmpty(Entorno.Impresos(desde))
         Finally
@@ -205,6 +207,7 @@ Public Class VentasTests
         End Try
     End Sub
 
+    ' El cliente creado en FrmClientes pasa a la venta, a Ingresos y a la factura tipo carta.
     <Fact>
     Public Sub J11_Cliente_nuevo_queda_en_la_venta()
         Preparar()
@@ -224,9 +227,13 @@ Public Class VentasTests
             frm.Cliente_Nuevo.PerformClick()
             Assert.Equal("Ana Ruiz", frm.Txt_Cliente.Text)
             Assert.Equal("Calle 5-Casa 2", frm.Direccion.Text)
+            Formato_Impresion = "Carta"
             PagarCon("Efectivo", "")
+            Dim desde = DateTime.Now
             frm.Registrar.PerformClick()
             Assert.Equal("Ana Ruiz|1001", Valor("Registros", "SELECT Cliente, ID_Cliente FROM Ingresos"))
+            Dim factura = String.Join(vbLf, Entorno.Impresos(desde, 2))
+            Assert.True(factura.Contains("Ana Ruiz") AndAlso factura.Contains("Gaseosa"), factura & Diagnostico())
         Finally
             Entorno.Cerrar()
         End Try
@@ -275,14 +282,14 @@ Public Class VentasTests
             Dim desde = DateTime.Now
             frm.Registrar.PerformClick()
             Assert.Equal("3000", Valor("Registros", "SELECT SUM(Total) FROM Ingresos WHERE Estado = 'Transferencia'"))
-            Assert.Single(Entorno.Impresos(desde))
+            Assert.Equal(2, Entorno.Impresos(desde, 2).Count)
         Finally
             Entorno.Cerrar()
         End Try
     End Sub
 
-    ' Registrar sin lineas no hace nada; con efectivo insuficiente FrmCambio no deja seguir, y al cerrarlo la
-    ' mesa sigue igual.
+    ' Registrar sin lineas no hace nada; sin existencias (con Restriccion_Inventario) la linea no entra; con
+    ' efectivo insuficiente FrmCambio no deja seguir, y al cerrarlo la mesa sigue igual.
     <Fact>
     Public Sub J11_Registrar_rechaza_orden_vacia_y_pago_incompleto()
         Preparar()
@@ -291,6 +298,12 @@ Public Class VentasTests
             frm.Registrar.PerformClick()
             Assert.Empty(Entorno.Dialogos)
             Assert.Equal("0", Valor("Datos", "SELECT ID FROM Principal"))
+
+            Ejecutar("Datos", "UPDATE Configuracion SET Restriccion_Inventario = 'Si'")
+            Carga_Configuracion()
+            Agregar(frm, "Gaseosa", "21")
+            Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("no cuenta con existencias"))
+            Assert.Equal(0, frm.Ordenes.Rows.Count)
 
             Agregar(frm, "Hamburguesa", "1")
             Entorno.AlMostrar("FrmCambio") = Sub(f)

@@ -15,3 +15,5 @@ CREATE TABLE Movimientos_Internos (ID INTEGER PRIMARY KEY AUTOINCREMENT, Fecha D
 CREATE TABLE Callavia_Asesorias (Fecha DATETIME, Empresa TEXT(255) COLLATE NOCASE, Hora_Inicio DATETIME, Hora_Final DATETIME, P_Arqueo DOUBLE, P_Diferencia DOUBLE, P_Inventario DOUBLE, P_Daños DOUBLE, Puntaje DOUBLE, Asesor TEXT(255) COLLATE NOCASE, Version TEXT(255) COLLATE NOCASE);
 -- Arqueo.ID numbers itself when the insert gives none, like the Access counter it was, yet takes repeated IDs.
 CREATE TRIGGER Arqueo_ID AFTER INSERT ON Arqueo WHEN NEW.ID IS NULL BEGIN UPDATE Arqueo SET ID = (SELECT IFNULL(MAX(ID), 0) + 1 FROM Arqueo) WHERE rowid = NEW.rowid; END;
+-- Creditos.Producto is the payment's own number (an Access counter): no insert gives it, FrmCreditos finds a payment by it.
+CREATE TRIGGER Creditos_Producto AFTER INSERT ON Creditos WHEN NEW.Producto IS NULL BEGIN UPDATE Creditos SET Producto = NEW.rowid WHERE rowid = NEW.rowid; END;

@@ -1,0 +1,470 @@
+Imports System.Data.SQLite
+Imports System.IO
+Imports System.Reflection
+Imports Newtonsoft.Json.Linq
+
+' V1.5: gestion (usuarios, clientes, categorias, capacitacion, notificaciones), financiero (egresos, ingresos,
+' creditos, rubros, arqueo), pedidos desde el panel y configuracion.
+Public Class V15GestionTests
+    Implements IDisposable
+
+    Private Const Url As String = "http://127.0.0.1:5258"
+
+    Private Shared Sub Preparar()
+        Entorno.Preparar()
+        V15DataServiceFactory.Reset()
+        V15DataServiceFactory.GetService()
+        Entorno.RespuestaDialogos = DialogResult.Yes
+        Usuario = "Ana"
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        For Each f In Application.OpenForms.Cast(Of Form).ToList()
+            f.Dispose()
+        Next
+        Entorno.RespuestaDialogos = DialogResult.OK
+        Entorno.Cerrar()
+    End Sub
+
+    ' Un reinicio del programa: los formularios se cierran y el servicio de datos se abre de nuevo.
+    Private Shared Sub Reiniciar()
+        For Each f In Application.OpenForms.Cast(Of Form).ToList()
+            f.Dispose()
+        Next
+        V15DataServiceFactory.Reset()
+    End Sub
+
+    Private Shared Function Sql(consulta As String) As DataTable
+        Using c As New SQLiteConnection("Data Source=" & Path.Combine(Ruta.TrimEnd("\"c), "callavia.db") & ";Version=3;")
+            c.Open()
+            Dim t As New DataTable()
+            Using cmd As New SQLiteCommand(consulta, c), r = cmd.ExecuteReader()
+                t.Load(r)
+            End Using
+            Return t
+        End Using
+    End Function
+
+    Private Shared Function Valor(consulta As String) As Object
+        Dim t = Sql(consulta)
+        Return If(t.Rows.Count = 0, Nothing, t.Rows(0)(0))
+    End Function
+
+    Private Shared Function Campo(Of T)(obj As Object, nombre As String) As T
+        Dim tipo = obj.GetType()
+        Do Until tipo Is Nothing
+            Dim f = If(tipo.GetField(nombre, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.DeclaredOnly),
+                       tipo.GetField("_" & nombre, BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.DeclaredOnly))
+            If f IsNot Nothing Then Return CType(f.GetValue(obj), T)
+            tipo = tipo.BaseType
+        Loop
+        Throw New MissingFieldException(nombre)
+    End Function
+
+    Private Shared Function Llamar(obj As Object, metodo As String, ParamArray args As Object()) As Object
+        Dim tipo = obj.GetType()
+        Do Until tipo Is Nothing
+            Dim m = tipo.GetMethod(metodo, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.DeclaredOnly)
+            If m IsNot Nothing Then Return m.Invoke(obj, args)
+            tipo = tipo.BaseType
+        Loop
+        Throw New MissingMethodException(metodo)
+    End Function
+
+    Private Shared Sub Clic(frm As Object, manejador As String)
+        Llamar(frm, manejador, Nothing, EventArgs.Empty)
+        Application.DoEvents()
+    End Sub
+
+    Private Shared Function Forma(Of T As Form)(f As T) As T
+        f.Show()
+        Application.DoEvents()
+        Return f
+    End Function
+
+    Private Shared Function Grilla(f As Form) As DataGridView
+        Return Campo(Of DataGridView)(f, "ListaItems")
+    End Function
+
+    Private Shared Function Columna(g As DataGridView, nombre As String) As String()
+        Return g.Rows.Cast(Of DataGridViewRow).Select(Function(r) Convert.ToString(r.Cells(nombre).Value)).ToArray()
+    End Function
+
+    Private Shared Sub Seleccionar(f As Form, columna As String, valor As String)
+        Dim g = Grilla(f)
+        Dim fila = g.Rows.Cast(Of DataGridViewRow).FirstOrDefault(Function(r) Convert.ToString(r.Cells(columna).Value) = valor)
+        Assert.True(fila IsNot Nothing, $"{valor} no esta en {columna}: " & String.Join(",", g.Columns.Cast(Of DataGridViewColumn).Select(Function(c) c.Name)) & " / " &
+                    String.Join("|", g.Rows.Cast(Of DataGridViewRow).SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell)).Select(Function(c) Convert.ToString(c.Value))))
+        g.CurrentCell = fila.Cells.Cast(Of DataGridViewCell).First(Function(c) c.Visible)
+        Application.DoEvents()
+    End Sub
+
+    Private Shared Function Esperar(condicion As Func(Of Boolean), Optional segundos As Integer = 15) As Boolean
+        Dim limite = DateTime.Now.AddSeconds(segundos)
+        Do Until condicion()
+            If DateTime.Now > limite Then Return False
+            Application.DoEvents()
+            Threading.Thread.Sleep(50)
+        Loop
+        Return True
+    End Function
+
+    Private Shared Function Controles(raiz As Control) As IEnumerable(Of Control)
+        Return raiz.Controls.Cast(Of Control).SelectMany(Function(c) {c}.Concat(Controles(c)))
+    End Function
+
+    ' J50: un usuario nuevo con su rol y un permiso quitado queda tras reiniciar; se edita y se borra.
+    <Fact>
+    Public Sub Usuarios_crea_edita_y_borra_y_la_clave_debe_coincidir()
+        Preparar()
+        Dim frm = Forma(New FrmUsuariosV15())
+        Clic(frm, "OnNuevoClick")
+        Campo(Of TextBox)(frm, "TxtNombre").Text = "pedro"
+        Campo(Of ComboBox)(frm, "CmbRol").SelectedItem = "Caja"
+        Campo(Of TextBox)(frm, "TxtPwdNueva").Text = "4321"
+        Campo(Of TextBox)(frm, "TxtPwdConfirmar").Text = "4322"
+        Clic(frm, "OnGuardarClick")
+        Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("no coincide"))
+        Assert.Equal(0L, Valor("SELECT COUNT(*) FROM usuarios"))
+        Campo(Of TextBox)(frm, "TxtPwdConfirmar").Text = "4321"
+        Campo(Of Dictionary(Of String, CheckBox))(frm, "_permChecks")("Visualizar_Arqueo").Checked = False
+        Clic(frm, "OnGuardarClick")
+        Reiniciar()
+        frm = Forma(New FrmUsuariosV15())
+        Assert.Equal({"Pedro"}, Columna(Grilla(frm), "Nombre"))
+        Dim u = Sql("SELECT rol, contraseña, activo, Visualizar_Arqueo, Visualizar_Totales FROM usuarios").Rows(0)
+        Assert.Equal({"Caja", "4321", "Si", "No", "Si"}, u.ItemArray.Select(Function(x) Convert.ToString(x)).ToArray())
+        Seleccionar(frm, "Nombre", "Pedro")
+        Clic(frm, "OnGuardarClick")
+        Campo(Of ComboBox)(frm, "CmbEstado").SelectedItem = "Inactivo"
+        Clic(frm, "OnGuardarClick")
+        Assert.Equal("No", Valor("SELECT activo FROM usuarios"))
+        Seleccionar(frm, "Nombre", "Pedro")
+        Clic(frm, "OnEliminarClick")
+        Assert.Equal(0L, Valor("SELECT COUNT(*) FROM usuarios"))
+        Assert.Empty(Grilla(frm).Rows)
+    End Sub
+
+    ' J51: el cliente nuevo queda tras reiniciar, el duplicado se rechaza, el POS lo elige y borrarlo lo oculta.
+    <Fact>
+    Public Sub Clientes_crea_rechaza_duplicado_se_elige_para_la_venta_y_se_borra()
+        Preparar()
+        Dim frm = Forma(New FrmClientesV15())
+        For vez = 1 To 2
+            Clic(frm, "OnNuevoClick")
+            Campo(Of TextBox)(frm, "TxtNombre").Text = "maria lopez"
+            Campo(Of TextBox)(frm, "TxtTelefono").Text = "3001234567"
+            Clic(frm, "OnGuardarClick")
+        Next
+        Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("Ya existe un cliente activo"))
+        Assert.Equal(1L, Valor("SELECT COUNT(*) FROM clientes"))
+        Clic(frm, "OnCancelarClick")
+        Reiniciar()
+        Dim dlg As New FrmClientesV15(True)
+        Dim elegido As VentaV15Service.ClienteItem = Nothing
+        Entorno.AlMostrar("FrmClientesV15") = Sub(f)
+                                                   Seleccionar(f, "Nombre", "Maria Lopez")
+                                                   Clic(f, "OnAgregarAVentaClick")
+                                               End Sub
+        Assert.Equal(DialogResult.OK, dlg.ShowDialog())
+        Assert.Equal({"Maria Lopez", "3001234567"}, {dlg.ClienteSeleccionado.Nombre, dlg.ClienteSeleccionado.Telefono})
+        frm = Forma(New FrmClientesV15())
+        Seleccionar(frm, "Nombre", "Maria Lopez")
+        Clic(frm, "OnGuardarClick")
+        Campo(Of TextBox)(frm, "TxtDireccion").Text = "calle 5"
+        Clic(frm, "OnGuardarClick")
+        Assert.Equal("Calle 5", Valor("SELECT direccion FROM clientes"))
+        Seleccionar(frm, "Nombre", "Maria Lopez")
+        Clic(frm, "OnEliminarClick")
+        Assert.Equal(0L, Valor("SELECT activo FROM clientes"))
+        Assert.Empty(Grilla(frm).Rows)
+    End Sub
+
+    ' J52: una seccion pide impresora; un grupo nuevo queda tras reiniciar, se renombra y al borrarlo se suelta de sus insumos.
+    <Fact>
+    Public Sub Categorias_seccion_pide_impresora_y_el_grupo_borrado_se_suelta_de_sus_insumos()
+        Preparar()
+        Dim frm = Forma(New FrmGestion_CategoriasV15())
+        Clic(frm, "OnNuevoClick")
+        Campo(Of TextBox)(frm, "_txtNombre").Text = "Cocina"
+        Clic(frm, "OnGuardarClick")
+        Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("La impresora es obligatoria"))
+        Clic(frm, "OnCancelarClick")
+        Campo(Of TabControl)(frm, "_tabRoles").SelectedIndex = 2
+        Application.DoEvents()
+        Clic(frm, "OnNuevoClick")
+        Campo(Of TextBox)(frm, "_txtNombre").Text = "Secos"
+        Clic(frm, "OnGuardarClick")
+        Dim id = CLng(Valor("SELECT id FROM categorias WHERE nombre = 'Secos' AND rol = 'grupo' AND activo = 1"))
+        Sql($"INSERT INTO insumos (nombre, grupo_id) VALUES ('Harina', {id})")
+        Reiniciar()
+        frm = Forma(New FrmGestion_CategoriasV15())
+        Campo(Of TabControl)(frm, "_tabRoles").SelectedIndex = 2
+        Application.DoEvents()
+        Assert.Contains("Secos", Columna(Grilla(frm), "Nombre"))
+        Seleccionar(frm, "Nombre", "Secos")
+        Clic(frm, "OnGuardarClick")
+        Campo(Of TextBox)(frm, "_txtNombre").Text = "Secos y granos"
+        Clic(frm, "OnGuardarClick")
+        Assert.Equal("Secos y granos", Valor($"SELECT nombre FROM categorias WHERE id = {id}"))
+        Seleccionar(frm, "Nombre", "Secos y granos")
+        Clic(frm, "OnEliminarClick")
+        Assert.Equal(0L, Valor($"SELECT activo FROM categorias WHERE id = {id}"))
+        Assert.IsType(Of DBNull)(Valor("SELECT grupo_id FROM insumos"))
+    End Sub
+
+    ' J58: un rubro nuevo queda tras reiniciar, se edita su tipo y se borra.
+    <Fact>
+    Public Sub Rubros_crea_edita_y_borra()
+        Preparar()
+        Dim frm = Forma(New FrmRubrosV15())
+        Clic(frm, "OnNuevoClick")
+        Campo(Of TextBox)(frm, "TxtConcepto").Text = "servicios publicos"
+        Campo(Of ComboBox)(frm, "CmbTipo").Text = "Fijo"
+        Clic(frm, "OnGuardarClick")
+        Reiniciar()
+        frm = Forma(New FrmRubrosV15())
+        Assert.Equal({"Servicios Publicos"}, Columna(Grilla(frm), "Concepto"))
+        Seleccionar(frm, "Concepto", "Servicios Publicos")
+        Clic(frm, "OnGuardarClick")
+        Campo(Of ComboBox)(frm, "CmbTipo").Text = "Variable"
+        Clic(frm, "OnGuardarClick")
+        Assert.Equal("Variable", Valor("SELECT tipo FROM rubros_egreso"))
+        Seleccionar(frm, "Concepto", "Servicios Publicos")
+        Clic(frm, "OnEliminarClick")
+        Assert.Equal(0L, Valor("SELECT COUNT(*) FROM rubros_egreso"))
+    End Sub
+
+    ' Responde los modales: cada InputBox recibe el siguiente texto y OK; los demas (MessageBox) Si.
+    Private Shared Function Responder(ParamArray textos As String()) As Timer
+        Entorno.RespuestaDialogos = DialogResult.None
+        Dim cola As New Queue(Of String)(textos)
+        Dim t As New Timer With {.Interval = 100}
+        AddHandler t.Tick, Sub()
+                               For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal).ToList()
+                                   Dim caja = Controles(f).OfType(Of TextBox).FirstOrDefault()
+                                   If caja IsNot Nothing AndAlso cola.Count > 0 Then
+                                       caja.Text = cola.Dequeue()
+                                       f.DialogResult = DialogResult.OK
+                                   Else
+                                       f.DialogResult = If(caja Is Nothing, DialogResult.Yes, DialogResult.Cancel)
+                                   End If
+                               Next
+                           End Sub
+        t.Start()
+        Return t
+    End Function
+
+    Private Shared Function Permisos(rol As String, Optional id As Integer = 1) As DataTable
+        Dim t As New DataTable()
+        t.Columns.Add("ID", GetType(Integer)) : t.Columns.Add("Nombre") : t.Columns.Add("Rol")
+        t.Rows.Add(id, "Ana", rol)
+        Return t
+    End Function
+
+    Private Shared Function Hoy(Optional dias As Integer = 0) As String
+        Return DateTime.Today.AddDays(dias).ToString("yyyy-MM-dd")
+    End Function
+
+    ' J54: el cajero no ve el boton; el propietario abre la bandeja y ve el doble arqueo del dia en su caja.
+    <Fact>
+    Public Sub Notificaciones_solo_para_el_propietario_muestran_el_arqueo_repetido()
+        Preparar()
+        Sql($"INSERT INTO arqueos (fecha, hora, caja, usuario_id) VALUES ('{Hoy()}', '20:00', 'Caja 1', 1), ('{Hoy()}', '21:30', 'Caja 1', 1), ('{Hoy(-1)}', '21:00', 'Caja 1', 1)")
+        Sql("INSERT INTO usuarios (id, nombre) VALUES (1, 'Ana')")
+        Usuario_Permisos = Permisos("Caja")
+        Dim shell As New VentanaPrincipalV15()
+        Try
+            shell.Show()
+            Application.DoEvents()
+            Clic(shell, "BtnGestion_Click")
+            Dim boton = Campo(Of Button)(shell, "BtnGesNotificaciones")
+            Assert.False(boton.Visible)
+            Usuario_Permisos = Permisos("Propietario")
+            Llamar(shell, "ActualizarUsuarioHeader")
+            Application.DoEvents()
+            Assert.True(boton.Visible)
+            Clic(shell, "BtnGesNotificaciones_Click")
+            Dim frm = Controles(shell).OfType(Of FrmNotificacionesV15).First()
+            Assert.True(Esperar(Function() Grilla(frm).Rows.Count > 0 AndAlso Grilla(frm).Visible))
+            Assert.Equal({"2 arqueos en Caja 1"}, Columna(Grilla(frm), "Alerta"))
+            Assert.Contains("Ana", Columna(Grilla(frm), "Detalle")(0))
+        Finally
+            shell.Close() : shell.Dispose()
+            Usuario_Permisos = Nothing
+        End Try
+    End Sub
+
+    ' J55: un egreso de caja abre el cajon, lleva dos items que cuadran, queda tras reiniciar, se edita y se borra.
+    <Fact>
+    Public Sub Egresos_de_caja_abren_el_cajon_llevan_items_y_se_editan_y_borran()
+        Preparar()
+        Impresora_Factura = Entorno.ImpresoraPdf
+        Sql("INSERT INTO rubros_egreso (nombre, tipo) VALUES ('Plaza', 'Variable')")
+        Dim frm = Forma(New FrmEgresosV15())
+        Clic(frm, "OnNuevoClick")
+        Campo(Of TextBox)(frm, "TxtTotal").Text = "30000"
+        Clic(frm, "OnGuardarClick")
+        Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("Ingrese el concepto"))
+        Campo(Of ComboBox)(frm, "CmbConcepto").Text = "Plaza"
+        Campo(Of ComboBox)(frm, "CmbMetodo").SelectedItem = "Caja"
+        Dim desde = DateTime.Now
+        Clic(frm, "OnGuardarClick")
+        Assert.Single(Entorno.Impresos(desde))
+        Dim e = Sql("SELECT id, concepto, total, metodo_pago, fecha FROM egresos").Rows(0)
+        Assert.Equal({"Plaza", "30000", "Caja", Hoy()}, {e("concepto"), e("total"), e("metodo_pago"), e("fecha")}.Select(Function(x) Convert.ToString(x)).ToArray())
+        ' Items: 2 x 10000 + 1 x 10000 cuadran con el total.
+        Seleccionar(frm, "concepto", "Plaza")
+        Clic(frm, "OnGuardarClick")
+        Dim items = Campo(Of System.ComponentModel.BindingList(Of EgresoItemDto))(frm, "_items")
+        For Each it In {({"Tomate", 2}), ({"Cebolla", 1})}
+            Clic(frm, "BtnAgregarItem_Click")
+            Dim fila = items.Count - 1
+            items(fila).Concepto = CStr(it(0)) : items(fila).Cantidad = CInt(it(1)) : items(fila).ValorUnitario = 10000D
+            Llamar(frm, "DgvItems_CellEndEdit", Nothing, New DataGridViewCellEventArgs(1, fila))
+        Next
+        Assert.StartsWith("Cuadra", Campo(Of Label)(frm, "lblBadge").Text)
+        Assert.Equal(30000.0, Valor($"SELECT SUM(subtotal) FROM egreso_items WHERE egreso_id = {e("id")}"))
+        Campo(Of TextBox)(frm, "TxtTotal").Text = "35000"
+        Clic(frm, "OnGuardarClick")
+        Reiniciar()
+        frm = Forma(New FrmEgresosV15())
+        Assert.True(False, String.Join("|", Sql("SELECT * FROM egresos").Rows(0).ItemArray) & Grilla(frm).Rows.Count)
+        Assert.Equal({"35000"}, Columna(Grilla(frm), "total").Select(Function(x) CDec(x).ToString("0")).ToArray())
+        Seleccionar(frm, "concepto", "Plaza")
+        Assert.StartsWith("Difiere", Campo(Of Label)(frm, "lblBadge").Text)
+        Clic(frm, "OnEliminarClick")
+        Assert.Equal(0L, Valor("SELECT COUNT(*) FROM egresos"))
+    End Sub
+
+    ' Una venta en efectivo de hoy por 20000 (con su pago).
+    Private Shared Sub VentaEfectivo(total As Integer, Optional estado As String = "Activa", Optional clienteId As Integer = 0, Optional dias As Integer = 0)
+        Sql($"INSERT INTO ventas (fecha, hora, subtotal, total, medio_pago, estado, cliente_id, numero_factura) VALUES ('{Hoy(dias)}', '10:00', {total}, {total}, 'Efectivo', '{estado}', {If(clienteId = 0, "NULL", clienteId.ToString())}, (SELECT COALESCE(MAX(numero_factura), 0) + 1 FROM ventas))")
+        If estado = "Activa" Then Sql($"INSERT INTO venta_pagos (venta_id, medio, monto, fecha) VALUES ((SELECT MAX(id) FROM ventas), 'Efectivo', {total}, '{Hoy(dias)}')")
+    End Sub
+
+    Private Shared Function Arqueo() As FrmArqueoV15
+        Return Forma(New FrmArqueoV15())
+    End Function
+
+    Private Shared Function Texto(frm As Form, nombre As String) As String
+        Return Campo(Of Label)(frm, nombre).Text
+    End Function
+
+    ' J56: cambiar el medio de pago pide motivo, queda en el historial y el arqueo lo pasa a transferencias; anular y reactivar.
+    <Fact>
+    Public Sub Ingresos_cambia_el_medio_con_historial_que_llega_al_arqueo_y_anula_y_reactiva()
+        Preparar()
+        VentaEfectivo(20000)
+        Usuario_Permisos = Permisos("Administrador")
+        Dim frm = Forma(New FrmIngresosV15())
+        Seleccionar(frm, "id", "1")
+        Campo(Of ComboBox)(frm, "CmbMedioPago").SelectedItem = "Transferencia"
+        Dim r = Responder("ok", "Cliente pago por transferencia")
+        Try
+            Clic(frm, "BtnEditarMetodo_Click")
+            Assert.Equal("Efectivo", Valor("SELECT medio FROM venta_pagos"))
+            Clic(frm, "BtnEditarMetodo_Click")
+            Assert.Equal("Transferencia", Valor("SELECT medio FROM venta_pagos"))
+            Dim historial = Campo(Of DataGridView)(frm, "dgvHistorial")
+            Assert.Equal(1, historial.Rows.Count)
+            Assert.Contains("Cliente pago por transferencia", String.Join("|", historial.Rows(0).Cells.Cast(Of DataGridViewCell).Select(Function(c) Convert.ToString(c.Value))))
+            Dim arq = Arqueo()
+            Assert.Equal(0D, Campo(Of Decimal)(arq, "_tIngresos"))
+            Assert.Equal(20000D, Campo(Of Decimal)(arq, "_tTransfer"))
+            arq.Dispose()
+            Entorno.Dialogos.Clear()
+        Finally
+            r.Stop()
+        End Try
+        r = Responder("Devolucion del cliente", "Error al anular la venta")
+        Try
+            Clic(frm, "BtnAnularVenta_Click")
+            Assert.Equal("anulada", Valor("SELECT estado FROM ventas"))
+            Clic(frm, "BtnActivarVenta_Click")
+            Assert.Equal("Activa", Valor("SELECT estado FROM ventas"))
+            Assert.Contains("[ANULADA", CStr(Valor("SELECT nota FROM ventas")))
+        Finally
+            r.Stop()
+            Usuario_Permisos = Nothing
+        End Try
+    End Sub
+
+    ' J57: dos facturas a credito de 20000 y 30000; un abono de 25000 paga la primera y abona la segunda (FIFO), otro de
+    ' 15000 deja 10000; anular ese abono devuelve el saldo y la factura se anula con su motivo.
+    <Fact>
+    Public Sub Creditos_abono_en_dos_partes_fifo_y_anulaciones_ajustan_el_saldo()
+        Preparar()
+        Impresora_Factura = Entorno.ImpresoraPdf
+        Sql("INSERT INTO clientes (id, nombre, telefono) VALUES (7, 'Juan Perez', '3100000000')")
+        VentaEfectivo(20000, "Credito", 7, -2)
+        VentaEfectivo(30000, "Credito", 7, -1)
+        Dim frm = Forma(New FrmCreditosV15())
+        Dim saldo = Function() CDec(Valor("SELECT saldo_pendiente FROM cliente_credito_view WHERE cliente_id = 7"))
+        Seleccionar(frm, "Nombre", "Juan Perez")
+        For Each monto In {"60000", "25000", "15000"}
+            Campo(Of ComboBox)(frm, "CmbMetodo").SelectedItem = "Efectivo"
+            Campo(Of TextBox)(frm, "TxtMonto").Text = monto
+            Clic(frm, "BtnRegistrarAbono_Click")
+        Next
+        Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("excede el saldo pendiente"))
+        Assert.Equal(10000D, saldo())
+        Assert.Equal("1=20000;2=5000;2=15000", Valor("SELECT group_concat(venta_id || '=' || CAST(monto AS INTEGER), ';') FROM (SELECT venta_id, monto FROM credito_abono ORDER BY id)"))
+        Dim abonos = Campo(Of DataGridView)(frm, "dgvAbonosRegistrados")
+        Dim r = Responder("Abono mal digitado", "Factura duplicada")
+        Try
+            Dim ultimo = abonos.Rows.Cast(Of DataGridViewRow).First(Function(x) CDec(x.Cells("colMonto").Value) = 15000D)
+            abonos.CurrentCell = ultimo.Cells("colMonto")
+            Clic(frm, "BtnAnularAbono_Click")
+            Assert.Equal(25000D, saldo())
+            Seleccionar(frm, "Nombre", "Juan Perez")
+            Clic(frm, "BtnAnularCredito_Click")
+            Assert.Equal("anulada", Valor("SELECT estado FROM ventas WHERE id = 2"))
+        Finally
+            r.Stop()
+        End Try
+    End Sub
+
+    ' J59: saldo inicial sugerido, ventas, abono y egreso del dia; un conteo de 1000 menos da FALTANTE, se guarda, se ve tras
+    ' reiniciar y se borra.
+    <Fact>
+    Public Sub Arqueo_suma_el_dia_marca_faltante_y_se_guarda_ve_y_borra()
+        Preparar()
+        Sql($"INSERT INTO arqueos (fecha, caja, saldo_final, diferencia) VALUES ('{Hoy(-1)}', 'Caja 1', 100000, -2000)")
+        VentaEfectivo(50000)
+        Sql("INSERT INTO clientes (id, nombre) VALUES (7, 'Juan')")
+        VentaEfectivo(30000, "Credito", 7)
+        Sql("INSERT INTO credito_abono (cliente_id, venta_id, monto, metodo_pago) VALUES (7, 2, 10000, 'Efectivo')")
+        Sql($"INSERT INTO egresos (fecha, hora, concepto, total, metodo_pago) VALUES ('{Hoy()}', '11:00', 'Hielo', 5000, 'Caja'), ('{Hoy()}', '11:00', 'Arriendo', 900000, 'Externo')")
+        Dim frm = Arqueo()
+        Assert.Equal(98000D, Campo(Of Decimal)(frm, "_saldoInicial"))
+        Assert.Equal({60000D, 5000D, 30000D, 900000D}, {Campo(Of Decimal)(frm, "_tIngresos"), Campo(Of Decimal)(frm, "_tEgresos"), Campo(Of Decimal)(frm, "_tCreditos"), Campo(Of Decimal)(frm, "_tEgresosExt")})
+        Dim contar = Sub(grilla As String, denom As Integer, cant As Integer)
+                         Dim g = Campo(Of DataGridView)(frm, grilla)
+                         Dim fila = g.Rows.Cast(Of DataGridViewRow).First(Function(x) CInt(x.Tag) = denom)
+                         fila.Cells("cant").Value = cant
+                         Llamar(frm, "OnConteoCellEndEdit", g, New DataGridViewCellEventArgs(1, fila.Index))
+                     End Sub
+        contar("_gridBilletes", 100000, 2)
+        Assert.Equal("SOBRANTE", Texto(frm, "_lblSemaforoTitulo"))
+        contar("_gridBilletes", 100000, 0)
+        contar("_gridBilletes", 50000, 3)
+        contar("_gridMonedas", 1000, 2)
+        Assert.Equal("FALTANTE", Texto(frm, "_lblSemaforoTitulo"))
+        Assert.Equal(-1000D, Campo(Of ArqueoCalculo)(frm, "_ultimoCalculo").Diferencia)
+        Entorno.RespuestaDialogos = DialogResult.OK
+        Clic(frm, "OnConfirmarClick")
+        Dim a = Sql("SELECT saldo_inicial, total_ingresos, total_egresos, saldo_final, diferencia, caja FROM arqueos WHERE fecha = date('now', 'localtime')").Rows(0)
+        Assert.Equal({"98000", "60000", "5000", "153000", "-1000", "Caja 1"}, a.ItemArray.Select(Function(x) Convert.ToString(x)).ToArray())
+        Assert.Equal("1000=2;50000=3", Valor("SELECT group_concat(CAST(denominacion AS INTEGER) || '=' || cantidad, ';') FROM (SELECT * FROM arqueo_billetes ORDER BY denominacion)"))
+        Reiniciar()
+        frm = Arqueo()
+        Assert.True(Campo(Of Boolean)(frm, "_modoVista"))
+        Assert.Equal("FALTANTE", Texto(frm, "_lblSemaforoTitulo"))
+        Entorno.RespuestaDialogos = DialogResult.Yes
+        Clic(frm, "OnEliminarArqueoClick")
+        Assert.Equal(0L, Valor("SELECT COUNT(*) FROM arqueos WHERE fecha = date('now', 'localtime')"))
+        Assert.False(Campo(Of Boolean)(frm, "_modoVista"))
+    End Sub
+
+End Class
