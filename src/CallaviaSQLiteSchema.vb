@@ -596,7 +596,8 @@ WHERE f.cliente_id IS NOT NULL OR a.cliente_id IS NOT NULL"
             If Convert.ToInt64(cmd.ExecuteScalar()) > 0 Then Return
         End Using
         Dim semilla As String()() = {New String() {"Efectivo", "efectivo"}, New String() {"Transferencia", "transferencia"},
-                                     New String() {"Crédito", "credito"}, New String() {"Múltiple", "multiple"}}
+                                     New String() {"Crédito", "credito"}, New String() {"Múltiple", "multiple"},
+                                     New String() {"Banco", "transferencia"}, New String() {"Nequi", "transferencia"}, New String() {"Daviplata", "transferencia"}}
         For Each mp In semilla
             Using cmd As New SQLiteCommand("INSERT INTO metodos_pago (nombre, tipo, activo) VALUES (@n, @t, 1)", conn)
                 cmd.Parameters.AddWithValue("@n", mp(0))

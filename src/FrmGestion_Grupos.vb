@@ -79,7 +79,7 @@ Public Class FrmGestion_Grupos
         ' Row 0 is never reselected. The upper bound covers a shorter grid after refilling:
         ' deleting the last of 5 rows leaves index 4 with Rows.Count 4.
         If Posicion_Grid > 0 AndAlso Posicion_Grid < Grupos.Rows.Count Then
-            Grupos.Rows(Posicion_Grid).Cells("Id").Selected = True
+            Grupos.Rows(Posicion_Grid).Cells("ID").Selected = True
         End If
     End Sub
 

@@ -86,8 +86,7 @@ Partial Public Class Ventana_Principal
     End Sub
 
     Private Sub AboutToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles AboutToolStripMenuItem.Click
-        ' Outside a ClickOnce deployment this shows nothing, since CurrentDeployment is only read
-        ' inside this check.
+        ' CurrentDeployment is only read inside this check.
         If System.Deployment.Application.ApplicationDeployment.IsNetworkDeployed Then
             Dim Versión_software As String
             Dim Versión As Version
@@ -95,6 +94,10 @@ Partial Public Class Ventana_Principal
             Versión_software = Versión.Major & "." & Versión.Minor & "." & Versión.Build & "." & Versión.Revision()
             Versión = Nothing
             MsgBox("La Version de su software es: " + Versión_software + " ", MsgBoxStyle.Information + vbOKOnly, Nombre_Empresa)
+        Else
+            ' Sin ClickOnce (instalacion portable): la version que usa el actualizador, o la del programa
+            Dim Versión_portable As String = PortableModeHelper.VersionPortable()
+            MsgBox("La Version de su software es: " + If(Versión_portable <> "", Versión_portable, My.Application.Info.Version.ToString()) + " ", MsgBoxStyle.Information + vbOKOnly, Nombre_Empresa)
         End If
     End Sub
 

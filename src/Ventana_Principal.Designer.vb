@@ -437,6 +437,7 @@ Partial Class Ventana_Principal
         Me.ToolStripStatusLabel.Name = "ToolStripStatusLabel"
         Me.ToolStripStatusLabel.Text = "Estado"
         Me.Logo.BackColor = System.Drawing.Color.Transparent
+        Me.Logo.Image = CType(resources.GetObject("Logo.Image"), System.Drawing.Image)
         Me.Logo.SizeMode = System.Windows.Forms.PictureBoxSizeMode.Zoom
         Me.Logo.Location = New System.Drawing.Point(8, 52)
         Me.Logo.Name = "Logo"

@@ -260,7 +260,7 @@ Public NotInheritable Class VerificacionConfigV12ApiClient
                 End If
                 Using doc As JsonDocument = JsonDocument.Parse(body)
                     Dim dataEl As JsonElement = Nothing
-                    If Not doc.RootElement.TryGetProperty("data", dataEl) Then dataEl = doc.RootElement
+                    If doc.RootElement.ValueKind <> JsonValueKind.Object OrElse Not doc.RootElement.TryGetProperty("data", dataEl) Then dataEl = doc.RootElement
                     ' A non-array payload such as {"data":null} yields an empty list.
                     If dataEl.ValueKind <> JsonValueKind.Array Then Return lista
                     For Each el As JsonElement In dataEl.EnumerateArray()
@@ -302,7 +302,7 @@ Public NotInheritable Class VerificacionConfigV12ApiClient
                 End If
                 Using doc As JsonDocument = JsonDocument.Parse(body)
                     Dim dataEl As JsonElement = Nothing
-                    If Not doc.RootElement.TryGetProperty("data", dataEl) Then dataEl = doc.RootElement
+                    If doc.RootElement.ValueKind <> JsonValueKind.Object OrElse Not doc.RootElement.TryGetProperty("data", dataEl) Then dataEl = doc.RootElement
                     If dataEl.ValueKind <> JsonValueKind.Array Then Return lista
                     For Each el As JsonElement In dataEl.EnumerateArray()
                         If el.ValueKind <> JsonValueKind.Object Then Continue For

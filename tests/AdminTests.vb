@@ -158,6 +158,7 @@ Public Class AdminTests
     <Fact>
     Public Sub Grupo_de_productos_manda_su_orden_a_su_impresora()
         Preparar()
+        Entorno.RespuestaDialogos = DialogResult.Yes
         Impresora_Orden = ""
         Impresora_Orden_2 = Entorno.ImpresoraPdf
         For i = 0 To 50 : Orden(i) = "No" : Next
@@ -176,14 +177,25 @@ Public Class AdminTests
                                                      g.Txt_Grupo.Text = "Bebidas"
                                                      g.Cmb_Impresoras.Text = "Orden 2"
                                                      g.Confirmar.PerformClick()
+                                                     For Each otro In {"Postres", "Cafe"}
+                                                         g.Txt_Grupo.Text = otro
+                                                         g.Confirmar.PerformClick()
+                                                     Next
+                                                     g.Grupos.CurrentCell = g.Grupos.Rows(1).Cells("Grupo")
+                                                     g.Eliminar.PerformClick()
                                                      g.Cerrar.PerformClick()
                                                  End Sub
         conf.Gestion.PerformClick()
         Assert.Equal("Orden 2", Valor("Datos", "SELECT Impresora FROM Grupos_Productos WHERE Grupo = 'Bebidas'"))
+        Assert.Equal(0, CInt(Valor("Datos", "SELECT COUNT(*) FROM Grupos_Productos WHERE Grupo = 'Postres'")))
+        Assert.DoesNotContain(Entorno.Dialogos, Function(d) d.StartsWith("Error"))
+        ' Mono deja deshabilitado al dueño de un dialogo que se desecha en su propio manejador (Cerrar).
+        conf.Enabled = True
         conf.Cmb_Item.Text = "Limonada"
         conf.Cmb_Insumo.Text = "Bebidas"
         conf.Confirmar.PerformClick()
         Assert.Equal("Bebidas", Valor("Datos", "SELECT Grupo FROM Productos WHERE Producto = 'Limonada'"))
+        conf.Cerrar.PerformClick()
 
         Nombre_Mesa = "Mesa04"
         Casilla = Global.Callavia.My.MyProject.Forms.Ventana_Principal.Mesa04
@@ -199,6 +211,140 @@ Public Class AdminTests
         Mesa.Solo_Orden.PerformClick()
         Dim impreso = String.Join(vbLf, Entorno.Impresos(desde))
         Assert.True(impreso.Contains("Limonada") AndAlso Not impreso.Contains("Arepa"), impreso & String.Join(vbLf, Entorno.Dialogos))
+    End Sub
+
+    Private Shared Sub Ejecutar(base As String, sql As String)
+        Instruccion = sql
+        Fun_Ejecutar_Consulta(base)
+    End Sub
+
+    ' J29: el puntaje de uso sale de los datos del mes (ventas, arqueos, confirmaciones de inventario y
+    ' danos); el asesor entra con su clave y registra un equipo y el inicio de su visita en Firebase.
+    <Fact>
+    Public Sub Progreso_puntaje_de_los_datos_y_equipos_en_firebase()
+        Preparar()
+        Dim mes As New Date(Today.Year, Today.Month, 1)
+        For d = 0 To 3
+            Ejecutar("Registros", $"INSERT INTO Ingresos (ID, Fecha, Producto, Cantidad, Precio, Total, Estado) VALUES ({d + 1}, '{mes.AddDays(d).ToShortDateString}', 'Almuerzo', 1, 25000, 25000, 'Activa')")
+        Next
+        For d = 0 To 1
+            Ejecutar("Registros", $"INSERT INTO Arqueo (ID, Fecha, Diferencia) VALUES ({d + 1}, '{mes.AddDays(d).ToShortDateString}', 0)")
+            Ejecutar("Registros", $"INSERT INTO Verificacion_Inventario (Insumo, Tipo, Fecha) VALUES ('Pan', 'Confirmacion', '{mes.AddDays(d).ToShortDateString}')")
+        Next
+        Ejecutar("Datos", "INSERT INTO Insumos (Insumo, Costo, Inventario) VALUES ('Pan', 250, 10)")
+        Ejecutar("Registros", $"INSERT INTO Movimientos_Inventario (Fecha, Insumo, Cantidad, Tipo) VALUES ('{Today.ToShortDateString}', 'Pan', -2, 'Daño')")
+
+        Dim frm = Global.Callavia.My.MyProject.Forms.FrmProgreso
+        frm.Show()
+        ' 2 arqueos y 2 confirmaciones en 4 dias de venta (50% = 1,25 cada uno), sin diferencia (2,5) y
+        ' danos por $500 de $1.000 permitidos (1% de $100.000: 50% = 1,25).
+        Assert.Equal("50%", frm.Txt_Arqueo.Text)
+        Assert.Equal("50%", frm.Txt_Inventario.Text)
+        Assert.Equal("50%", frm.Txt_Daños.Text)
+        Assert.Equal(Format(6.25D, "##,##0.00"), frm.Txt_Puntaje.Text)
+
+        frm.Mostrar.PerformClick()
+        frm.Txt_Clave_Asesor.Text = "CLAVE_ASESOR_1"
+        frm.Asesor.PerformClick()
+        Assert.Equal("Carlos Mendoza", frm.Txt_Asesor.Text)
+        frm.Tbp_Progreso_Contenedor.SelectedTab = frm.Tbp_Equipos
+        For Each serial In {"SER-1", "SER-2"}
+            frm.Cmb_Tipo.Text = "Impresora"
+            frm.Cmb_Propietario.Text = "Propio"
+            frm.Cmb_Marca.Text = "Epson"
+            frm.Txt_Serial.Text = serial
+            frm.Agregar_Equipo.PerformClick()
+        Next
+        Assert.Equal({"SER-1", "SER-2"}, frm.Equipos.Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow).Select(Function(r) CStr(r.Cells("Serial").Value)).OrderBy(Function(x) x).ToArray())
+        frm.Tbp_Progreso_Contenedor.SelectedTab = frm.Tbp_Asesorias
+        frm.Confirmar_Hora.PerformClick()
+        Assert.NotEqual("", frm.Txt_Hora_Inicio.Text)
+        Dim movil = IO.File.ReadAllText(Ruta & "Firebase movil-rtdb.example.json")
+        Assert.Contains(frm.Txt_Hora_Inicio.Text, movil)
+    End Sub
+
+    ' J32: Ayuda Remota avisa si el programa no esta y corre el configurado; Actualizar Software responde
+    ' con la version publicada en el sustituto del API y Acerca de con la del programa.
+    <Fact>
+    Public Sub Ayuda_remota_actualizar_y_acerca_de()
+        Preparar()
+        Dim vp = Global.Callavia.My.MyProject.Forms.Ventana_Principal
+        vp.AyudaRemotaToolStripMenuItem.PerformClick()
+        Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("no está instalada"))
+        Dim marca = IO.Path.Combine(Ruta.TrimEnd("\"c), "ayuda.txt")
+        Dim programa = IO.Path.Combine(Ruta.TrimEnd("\"c), "AyudaRemota.sh")
+        IO.File.WriteAllText(programa, "#!/bin/sh" & vbLf & "echo corrio > '" & marca & "'" & vbLf)
+        Process.Start("chmod", "+x """ & programa & """").WaitForExit()
+        ConfigurationService.Instance.SetConfigValue("AyudaRemota_RutaLocal", programa, "String", "")
+        vp.AyudaRemotaToolStripMenuItem.PerformClick()
+        Esperar(Function() IO.File.Exists(marca))
+        Assert.True(IO.File.Exists(marca))
+
+        Using api = Entorno.IniciarApi("{""versiones"":{""callavia_desktop"":{""version"":""9.9.9.9"",""stable"":true}}}")
+            Entorno.Dialogos.Clear()
+            vp.ActualizarSoftwareToolStripMenuItem.PerformClick()
+            Esperar(Function() vp.ActualizarSoftwareToolStripMenuItem.Enabled AndAlso Entorno.Dialogos.Count > 0)
+            Assert.True(Entorno.Dialogos.Any(Function(d) d.Contains("Nueva versión disponible: 9.9.9.9")), String.Join(vbLf, Entorno.Dialogos))
+        End Using
+        Entorno.Dialogos.Clear()
+        vp.AboutToolStripMenuItem.PerformClick()
+        Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("La Version de su software es: " & GetType(Ventana_Principal).Assembly.GetName().Version.ToString()))
+    End Sub
+
+    ' J33: el cambio de entorno guarda API_MODE y muestra u oculta los menus de desarrollo; las ventanas hijas
+    ' se crean, se ordenan y se cierran todas.
+    <Fact>
+    Public Sub Entorno_y_ventanas_hijas()
+        Preparar()
+        Dim vp = Global.Callavia.My.MyProject.Forms.Ventana_Principal
+        vp.ChkModoDesarrollo.Checked = True
+        vp.ChkModoDesarrollo.Checked = False
+        Assert.Equal("Production", API_MODE)
+        Assert.Equal("Production", ConfigurationService.Instance.GetConfigValue("API_MODE", ""))
+        Assert.False(vp.UsuariosNewToolStripMenuItem.Available)
+        vp.UsuariosNewToolStripMenuItem.PerformClick()
+        Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("en mantenimiento"))
+        vp.ChkModoDesarrollo.Checked = True
+        Assert.Equal("Development", ConfigurationService.Instance.GetConfigValue("API_MODE", ""))
+        Assert.True(vp.UsuariosNewToolStripMenuItem.Available AndAlso vp.PanelDesarrolloToolStripMenuItem.Available)
+
+        vp.NewWindowToolStripMenuItem.PerformClick()
+        vp.NewWindowToolStripMenuItem.PerformClick()
+        Assert.Equal(2, vp.MdiChildren.Length)
+        vp.CascadeToolStripMenuItem.PerformClick()
+        Assert.NotEqual(vp.MdiChildren(0).Location, vp.MdiChildren(1).Location)
+        vp.TileVerticalToolStripMenuItem.PerformClick()
+        vp.TileHorizontalToolStripMenuItem.PerformClick()
+        vp.ArrangeIconsToolStripMenuItem.PerformClick()
+        vp.CloseAllToolStripMenuItem.PerformClick()
+        Assert.Empty(vp.MdiChildren)
+    End Sub
+
+    ' J34: el boton V1.5 abre V1.5; con Shell_V15 = "Si" el arranque va directo a V1.5 sin pedir sesion y con
+    ' "No" la pide.
+    <Fact>
+    Public Sub Boton_V15_y_arranque_directo()
+        Preparar()
+        Dim vp = Global.Callavia.My.MyProject.Forms.Ventana_Principal
+        Dim abierta As Boolean = False
+        Entorno.AlMostrar("VentanaPrincipalV15") = Sub(f)
+                                                       abierta = True
+                                                       f.Close()
+                                                   End Sub
+        GetType(Ventana_Principal).GetMethod("BtnAbrirV15_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(vp, {Nothing, EventArgs.Empty})
+        Assert.True(abierta, String.Join(vbLf, Entorno.Dialogos))
+
+        Ejecutar("Datos", "INSERT INTO Usuarios (Nombre, Contraseña, Rol, Activo) VALUES ('Ana', '1234', 'Propietario', 'Si')")
+        ConfigurationService.Instance.SetConfigValue("Shell_V15", "Si", "String", "")
+        Entorno.Dialogos.Clear()
+        Permisos_Usuario()
+        Assert.True(DirectBootV15)
+        Assert.DoesNotContain(Entorno.Dialogos, Function(d) d.StartsWith("Login Usuarios"))
+        ConfigurationService.Instance.SetConfigValue("Shell_V15", "No", "String", "")
+        Entorno.RespuestaDialogos = DialogResult.Cancel
+        Permisos_Usuario()
+        Assert.False(DirectBootV15)
+        Assert.Contains(Entorno.Dialogos, Function(d) d.StartsWith("Login Usuarios"))
     End Sub
 
     <Fact>

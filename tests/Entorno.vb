@@ -102,6 +102,9 @@ Public Module Entorno
         Dialogos.Clear()
         AlMostrar.Clear()
         If _vigia IsNot Nothing Then Return
+        ' Como My.Application (UnhandledException) en el programa: un error en un mensaje de ventana no cierra
+        ' la aplicacion; queda anotado.
+        AddHandler System.Windows.Forms.Application.ThreadException, Sub(s, e) Dialogos.Add("Error: " & e.Exception.ToString())
         _vigia = New Timer With {.Interval = 300}
         AddHandler _vigia.Tick, Sub()
                                     For Each f As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form).ToList()
@@ -126,8 +129,8 @@ Public Module Entorno
     End Sub
 
     ' Impresora de las pruebas: la cola de CUPS "Callavia_PDF" (cups-pdf) deja cada trabajo como un PDF en la
-    ' carpeta PDF del usuario (Out ${HOME}/PDF de cups-pdf.conf). Impresos espera (acotado) a que la cola quede
-    ' vacia con al menos "cuantos" PDF escritos desde "desde", y devuelve su texto (pdftotext), en orden.
+    ' carpeta PDF del usuario (Out ${HOME}/PDF de cups-pdf.conf). Impresos espera (acotado) a que las colas queden
+    ' vacias con al menos "cuantos" PDF escritos desde "desde", y devuelve su texto (pdftotext), en orden.
     Public Const ImpresoraPdf As String = "Callavia_PDF"
 
     Public Function Impresos(desde As DateTime, Optional cuantos As Integer = 1, Optional segundos As Integer = 20) As List(Of String)
@@ -136,7 +139,7 @@ Public Module Entorno
         Dim nuevos As New List(Of System.IO.FileInfo)
         Do
             If carpeta.Exists Then nuevos = carpeta.GetFiles("*.pdf").Where(Function(f) f.LastWriteTime >= desde).OrderBy(Function(f) f.LastWriteTime).ToList()
-            If nuevos.Count >= cuantos AndAlso Salida("lpstat", "-o " & ImpresoraPdf).Trim() = "" Then Exit Do
+            If nuevos.Count >= cuantos AndAlso Salida("lpstat", "-o").Trim() = "" Then Exit Do
             If DateTime.Now > limite Then Exit Do
             Threading.Thread.Sleep(250)
             carpeta.Refresh()

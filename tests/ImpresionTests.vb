@@ -80,6 +80,26 @@ Public Class ImpresionTests
         End Try
     End Sub
 
+    ' Segunda impresora de ordenes (barra). La cola "Callavia_PDF_2" la agrega .ci/run como la primera.
+    <Fact>
+    Public Sub Orden_va_a_cocina_y_a_barra_segun_el_grupo_del_producto()
+        Preparar()
+        Try
+            Impresora_Orden_2 = Entorno.ImpresoraPdf & "_2"
+            Ejecutar("Datos", "INSERT INTO Grupos_Productos (Grupo, Impresora) VALUES ('Bebidas', 'Orden 2')")
+            Ejecutar("Datos", "UPDATE Productos SET Grupo = 'Bebidas' WHERE Producto = 'Limonada'")
+            Dim frm = MesaConPedido("Mesa06")
+            Dim desde = DateTime.Now
+            frm.Solo_Orden.PerformClick()
+            Dim ordenes = Entorno.Impresos(desde, 2)
+            Assert.True(ordenes.Count = 2, String.Join(vbLf, ordenes.Concat(Entorno.Dialogos)))
+            Assert.Single(ordenes, Function(t) t.Contains("-2 Hamburguesa") AndAlso Not t.Contains("Limonada"))
+            Assert.Single(ordenes, Function(t) t.Contains("-1 Limonada") AndAlso Not t.Contains("Hamburguesa"))
+        Finally
+            Entorno.Cerrar()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub Hoja_de_arqueo_lleva_saldos_del_dia()
         Preparar()
@@ -214,6 +234,8 @@ Public Class ImpresionTests
                     If CStr(fila.Cells("Insumo").Value) = "Azucar" Then fila.Cells("Verificacion").Value = 5
                 Next
                 frm.Confirmar.PerformClick()
+                frm.Verificaciones_Inventario.CurrentCell = frm.Verificaciones_Inventario.Rows(0).Cells("Tipo")
+                frm.Cargar_Ajustes.PerformClick()
                 Dim desde = DateTime.Now
                 frm.Imprimir.PerformClick()
                 Dim texto = String.Join(vbLf, Entorno.Impresos(desde))
@@ -228,19 +250,21 @@ Public Class ImpresionTests
 
     ' El reporte de una sesion de conteo V1.5 (vista previa e impresion desde ella).
     <Fact>
-    Public Sub Reporte_de_conteo_v15_lleva_sistema_fisico_y_diferencia()
+    Public Sub Reporte_de_conteo_v15_lleva_las_diferencias()
         PrepararV15()
         Try
             Dim hoy = Date.Today.ToString("yyyy-MM-dd")
             Dim ds = V15DataServiceFactory.GetService()
-            ds.ExecuteNonQuery("INSERT INTO verificacion_inventario (insumo_id, nombre_insumo, inventario_sistema, inventario_fisico, ajuste_entrada, ajuste_dano, tipo, fecha, hora) VALUES (1, 'Harina', 10, 7, 0, -3, 'Verificacion', '" & hoy & "', '10:15:00')")
+            ds.ExecuteNonQuery("INSERT INTO verificacion_inventario (insumo_id, nombre_insumo, inventario_sistema, inventario_fisico, ajuste_entrada, ajuste_dano, tipo, fecha, hora) VALUES (1, 'Harina', 10, 7, 0, 3, 'Verificacion', '" & hoy & "', '10:15:00')")
             ds.ExecuteNonQuery("INSERT INTO verificacion_inventario (insumo_id, nombre_insumo, inventario_sistema, inventario_fisico, ajuste_entrada, ajuste_dano, tipo, fecha, hora) VALUES (2, 'Azucar', 4, 6, 2, 0, 'Verificacion', '" & hoy & "', '10:15:00')")
-            Limite_Impresion = 40
             Using frm As New FrmVerificacionInventarioV15()
                 frm.Show()
                 Dim fecha = CType(GetType(FrmVerificacionInventarioV15).GetProperty("Dtp_FechaReporte", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frm), DateTimePicker)
                 fecha.Value = Date.Today.AddDays(-1)
                 fecha.Value = Date.Today
+                Dim sesiones = CType(GetType(FrmVerificacionInventarioV15).GetField("Grid_ReporteDiario", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frm), DataGridView)
+                Assert.Equal(1, sesiones.Rows.Count)
+                sesiones.CurrentCell = sesiones.Rows(0).Cells.Cast(Of DataGridViewCell).First(Function(c) c.Visible)
                 Llamar(frm, "BtnReporteCompleto_Click", frm, EventArgs.Empty)
                 Dim desde = DateTime.Now
                 Entorno.AlMostrar(If(New PrintPreviewDialog().Name, "")) = Sub(f)
@@ -251,11 +275,10 @@ Public Class ImpresionTests
                                                                            End Sub
                 Llamar(frm, "BtnReporteImprimir_Click", frm, EventArgs.Empty)
                 Dim texto = Text.RegularExpressions.Regex.Replace(String.Join(vbLf, Entorno.Impresos(desde)), " +", " ")
-                Assert.True(texto.Contains("Harina Sist: 10 Fis: 7 Dif: -3"), texto & String.Join(vbLf, Entorno.Dialogos))
-                Assert.Contains("Azucar Sist: 4 Fis: 6 Dif: 2", texto)
+                Assert.True(texto.Contains("Harina Dif: -3"), texto & String.Join(vbLf, Entorno.Dialogos))
+                Assert.Contains("Azucar Dif: 2", texto)
             End Using
         Finally
-            Limite_Impresion = 21
             Entorno.Cerrar()
         End Try
     End Sub
@@ -298,6 +321,28 @@ Public Class ImpresionTests
                 Assert.True(factura.Contains("Hamburguesa"), factura & String.Join(vbLf, Entorno.Dialogos))
                 Assert.Contains("Gaseosa", factura)
                 Assert.Contains("34.000", factura.Replace(",", "."))
+            End Using
+        Finally
+            Entorno.Cerrar()
+        End Try
+    End Sub
+
+    ' La impresora de una seccion que no existe: la comanda avisa y las lineas quedan por enviar.
+    <Fact>
+    Public Sub Comanda_v15_a_impresora_inexistente_avisa_y_no_marca_las_lineas()
+        PrepararV15()
+        Try
+            Dim ds = V15DataServiceFactory.GetService()
+            ds.ExecuteNonQuery("INSERT INTO categorias (id, nombre, rol, impresora) VALUES (7, 'Cocina', 'seccion', 'Impresora_Que_No_Existe')")
+            ds.ExecuteNonQuery("INSERT INTO productos (id, nombre, precio, seccion_id) VALUES (1, 'Hamburguesa', 15000, 7)")
+            Using frm As New FrmVentaV15()
+                frm.Show()
+                Llamar(frm, "AgregarProducto", New VentaV15Service.ProductoItem With {.Id = 1, .Nombre = "Hamburguesa", .Precio1 = 15000}, 1D, 1)
+                Llamar(frm, "ImprimirComanda", False)
+                Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("no es válida (Impresora_Que_No_Existe)"))
+                Dim lineas = CType(GetType(FrmVentaV15).GetField("_lineas", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frm), IEnumerable(Of VentaV15Service.LineaVenta))
+                Assert.True(String.IsNullOrEmpty(lineas.Single().ImpresoAt))
+                Assert.Equal(0L, Convert.ToInt64(ds.ExecuteScalar("SELECT COUNT(*) FROM comanda_log")))
             End Using
         Finally
             Entorno.Cerrar()

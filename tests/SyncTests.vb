@@ -310,4 +310,73 @@ Public Class SyncTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub Enriquecimiento_de_clientes_completa_el_local_agrega_el_nuevo_y_no_repite()
+        Preparar()
+        Legado("Datos",
+               "INSERT INTO Clientes (ID, Nombre, Telefono, Direccion, Correo) VALUES ('C-1', 'Rosa Diaz', '3001', 'Calle 1', 'rosa@correo')",
+               "INSERT INTO Clientes (ID, Nombre, Telefono, Direccion) VALUES ('C-2', 'Pedro Paz', '', 'Calle 2')")
+        V15DataServiceFactory.GetService()
+        Ejecutar("DELETE FROM clientes", "INSERT INTO clientes (nombre, telefono, direccion) VALUES ('Rosa', '3001', 'Cra 9')")
+        Try
+            For vez = 1 To 2
+                Dim r = ClientesEnriquecimientoService.Enriquecer()
+                Assert.True(r.Ok, r.ErrorMsg)
+                Assert.Equal("Rosa:3001:C-1:Cra 9:rosa@correo,Pedro Paz::C-2:Calle 2:",
+                             Lista("SELECT nombre || ':' || telefono || ':' || identificacion || ':' || direccion || ':' || COALESCE(correo,'') AS v FROM clientes ORDER BY id"))
+            Next
+        Finally
+            Entorno.Cerrar()
+        End Try
+    End Sub
+
+    ' Sirve una imagen PNG en el puerto dado (el logo que el negocio tiene publicado).
+    Private Shared Function ServirLogo(puerto As Integer) As Net.HttpListener
+        Dim servidor As New Net.HttpListener()
+        servidor.Prefixes.Add($"http://127.0.0.1:{puerto}/")
+        servidor.Start()
+        Dim png As Byte()
+        Using bmp As New Bitmap(4, 4), ms As New MemoryStream()
+            bmp.Save(ms, Imaging.ImageFormat.Png)
+            png = ms.ToArray()
+        End Using
+        Threading.Tasks.Task.Run(Sub()
+                                     Do While servidor.IsListening
+                                         Try
+                                             Dim ctx = servidor.GetContext()
+                                             ctx.Response.ContentType = "image/png"
+                                             ctx.Response.OutputStream.Write(png, 0, png.Length)
+                                             ctx.Response.Close()
+                                         Catch
+                                         End Try
+                                     Loop
+                                 End Sub)
+        Return servidor
+    End Function
+
+    <Fact>
+    Public Sub Arranque_de_negocio_configurado_trae_el_logo_que_falta_y_deja_su_log()
+        Dim d = Preparar()
+        Dim logo = Path.Combine(Ruta.TrimEnd("\"c), "logo_negocio.png")
+        ConfigurationService.Instance.SetConfigValue("Logo_URL", "http://127.0.0.1:5261/logo.png", "String", "")
+        ConfigurationService.Instance.SetConfigValue("Logo_RutaLocal", logo, "String", "")
+        Dim log = Path.Combine(Ruta.TrimEnd("\"c), "Logs", "sync_logs.log")
+        Dim servidor = ServirLogo(5261)
+        Try
+            Using api = Entorno.IniciarApi(d.ToString())
+                Carga_Incial()
+                ' Al negar la licencia Carga_Incial cierra con Application.Exit, que deja una salida pendiente en la
+                ' cola de mensajes: un dialogo la consume para que no cierre el siguiente.
+                MessageBox.Show("")
+                Assert.True(Esperar(Function() File.Exists(log) AndAlso File.ReadAllText(log).Contains("BINARIO_DESCARGADO"), 20), String.Join(vbLf, Entorno.Dialogos))
+            End Using
+            Assert.Contains("VINCULACION_STARTUP", File.ReadAllText(log))
+            Assert.True(File.Exists(logo))
+            Assert.False(File.Exists(logo & ".pendiente"))
+        Finally
+            servidor.Stop()
+            Entorno.Cerrar()
+        End Try
+    End Sub
+
 End Class

@@ -76,7 +76,9 @@ Public Class V15GestionTests
         Application.DoEvents()
     End Sub
 
+    ' Del tamano que tiene embebido en el shell.
     Private Shared Function Forma(Of T As Form)(f As T) As T
+        f.Size = New Size(1366, 768)
         f.Show()
         Application.DoEvents()
         Return f
@@ -107,6 +109,10 @@ Public Class V15GestionTests
             Threading.Thread.Sleep(50)
         Loop
         Return True
+    End Function
+
+    Private Shared Function Padres(c As Control) As IEnumerable(Of Control)
+        Return If(c.Parent Is Nothing, {}, {c.Parent}.Concat(Padres(c.Parent)))
     End Function
 
     Private Shared Function Controles(raiz As Control) As IEnumerable(Of Control)
@@ -329,7 +335,6 @@ Public Class V15GestionTests
         Clic(frm, "OnGuardarClick")
         Reiniciar()
         frm = Forma(New FrmEgresosV15())
-        Assert.True(False, String.Join("|", Sql("SELECT * FROM egresos").Rows(0).ItemArray) & Grilla(frm).Rows.Count)
         Assert.Equal({"35000"}, Columna(Grilla(frm), "total").Select(Function(x) CDec(x).ToString("0")).ToArray())
         Seleccionar(frm, "concepto", "Plaza")
         Assert.StartsWith("Difiere", Campo(Of Label)(frm, "lblBadge").Text)
@@ -402,9 +407,15 @@ Public Class V15GestionTests
         Dim frm = Forma(New FrmCreditosV15())
         Dim saldo = Function() CDec(Valor("SELECT saldo_pendiente FROM cliente_credito_view WHERE cliente_id = 7"))
         Seleccionar(frm, "Nombre", "Juan Perez")
+        Dim tabs = Campo(Of TabControl)(frm, "tabDetalle")
+        tabs.SelectedTab = Padres(Campo(Of TextBox)(frm, "TxtMonto")).OfType(Of TabPage).First()
+        Application.DoEvents()
+        Console.WriteLine("DBGC " & String.Join(" < ", Padres(Campo(Of TextBox)(frm, "TxtMonto")).Select(Function(c) c.GetType().Name & c.Size.ToString() & c.ClientSize.ToString() & If(TypeOf c Is ScrollableControl, CType(c, ScrollableControl).AutoScroll.ToString(), ""))))
         For Each monto In {"60000", "25000", "15000"}
             Campo(Of ComboBox)(frm, "CmbMetodo").SelectedItem = "Efectivo"
-            Campo(Of TextBox)(frm, "TxtMonto").Text = monto
+            ' Como al teclear: por el ciclo de mensajes (en Mono el relleno de la pestana puede fallar al ajustar su barra).
+            frm.BeginInvoke(New Action(Sub() Campo(Of TextBox)(frm, "TxtMonto").Text = monto))
+            Application.DoEvents()
             Clic(frm, "BtnRegistrarAbono_Click")
         Next
         Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("excede el saldo pendiente"))
@@ -413,7 +424,8 @@ Public Class V15GestionTests
         Dim abonos = Campo(Of DataGridView)(frm, "dgvAbonosRegistrados")
         Dim r = Responder("Abono mal digitado", "Factura duplicada")
         Try
-            Dim ultimo = abonos.Rows.Cast(Of DataGridViewRow).First(Function(x) CDec(x.Cells("colMonto").Value) = 15000D)
+            Dim ultimo = abonos.Rows.Cast(Of DataGridViewRow).FirstOrDefault(Function(x) CDec(x.Cells("colMonto").Value) = 15000D)
+            Assert.True(ultimo IsNot Nothing, abonos.Rows.Count & " " & String.Join("|", abonos.Rows.Cast(Of DataGridViewRow).SelectMany(Function(x) x.Cells.Cast(Of DataGridViewCell)).Select(Function(c) Convert.ToString(c.Value))) & String.Join(vbLf, Entorno.Dialogos))
             abonos.CurrentCell = ultimo.Cells("colMonto")
             Clic(frm, "BtnAnularAbono_Click")
             Assert.Equal(25000D, saldo())

@@ -98,6 +98,10 @@ Public Class V15InventarioTests
         Campo(Of ComboBox)(frm, "_cmbSeccion").SelectedIndex = 0
         Campo(Of CheckedListBox)(frm, "_lstCategorias").SetItemChecked(0, True)
         Campo(Of ComboBox)(frm, "_cmbGrupo").SelectedIndex = 0
+        ' La foto que devuelve el dialogo de archivo queda en el Tag del cuadro hasta guardar.
+        Dim foto = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".png")
+        Using bmp As New Bitmap(4, 4) : bmp.Save(foto) : End Using
+        Campo(Of PictureBox)(frm, "pbProducto").Tag = foto
         Clic(frm, "OnGuardarClick")
         Dim p = Sql("SELECT id, precio, inventario_directo, inventario, costo, seccion_id, grupo_id FROM productos WHERE nombre = 'Gaseosa Cola'").Rows(0)
         Assert.Equal({4000.0, 1L, 24.0, 2500.0, 1L, 3L}, {p("precio"), p("inventario_directo"), p("inventario"), p("costo"), p("seccion_id"), p("grupo_id")})
@@ -106,6 +110,11 @@ Public Class V15InventarioTests
         Assert.Equal(1.0, Valor($"SELECT cantidad FROM recetas WHERE producto_id = {p("id")} AND insumo_id = {i("id")}"))
         Assert.Equal(2L, Valor($"SELECT categoria_id FROM producto_categorias WHERE producto_id = {p("id")}"))
         Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("Producto agregado correctamente"))
+        Assert.True(File.Exists(Path.Combine(Ruta.TrimEnd("\"c), "Imagenes", "Productos", p("id") & ".png")))
+        ' Borrar el producto se lleva su insumo directo y su receta.
+        Seleccionar(frm, "Producto", "Gaseosa Cola")
+        Clic(frm, "OnEliminarClick")
+        Assert.Equal(0L, Valor("SELECT (SELECT COUNT(*) FROM productos) + (SELECT COUNT(*) FROM insumos) + (SELECT COUNT(*) FROM recetas)"))
     End Sub
 
     ' Pan lleva media de harina y un cuarto de azucar; el grupo es obligatorio para guardar un insumo.
@@ -206,9 +215,19 @@ Public Class V15InventarioTests
         Clic(mov, "OnEliminarClick")
         Assert.Equal(4.0, Valor("SELECT inventario FROM insumos WHERE id = 2"))
         Assert.Equal(2L, Valor("SELECT COUNT(*) FROM movimientos_inventario"))
+        ' Un movimiento que trae el inbox del panel refresca la lista abierta.
+        RemoteInboxSyncService.Instance.Configure("http://127.0.0.1:9", "biz_1", "tok_1")
+        RemoteInboxSyncService.Instance.ProcessMovInventarioFromSync(New MovimientoInventarioSyncDto With {.SyncId = "mv-1", .InsumoNombre = "Azucar", .Tipo = "ENTRADA", .Cantidad = 3D})
+        Assert.True(Esperar(Function() Grilla(mov).Rows.Count = 3))
 
+        ' Una venta para llevar de 4 panes (media harina cada uno), sin descuento de empaque.
+        Sql("INSERT INTO ventas (id, fecha, tipo, estado, total) VALUES (1, date('now','localtime'), 'llevar', 'Activa', 4000);
+             INSERT INTO venta_detalle (venta_id, producto_id, cantidad) VALUES (1, 1, 4)")
         Dim hub = Forma(New FrmInventarioHubV15())
         Seleccionar(hub, "Insumo", "Harina")
+        Assert.Equal({"Pan|0,5|4|2,0"}, Filas(Campo(Of DataGridView)(hub, "Grid_Historial")))
+        Assert.Equal({"8,00", "2,00", "2,00"}, {"LblEntradasValor", "LblSalidasValor", "LblConsumoValor"}.Select(Function(l) Campo(Of Label)(hub, l).Text).ToArray())
+        Assert.Equal({Date.Today.ToString("yyyy-MM-dd") & "|1|0|1|0|OK"}, Filas(Campo(Of DataGridView)(hub, "Grid_Empaques")))
         Dim kardex = Filas(Campo(Of DataGridView)(hub, "Grid_Kardex"))
         Assert.Contains(kardex, Function(f) f.Contains("Entrada") AndAlso f.Contains("|8|"))
         Assert.Contains(kardex, Function(f) f.Contains("Daño") AndAlso f.Contains("|-2|"))
@@ -340,7 +359,7 @@ Public Class V15InventarioTests
             Dim frm = Forma(New FrmVerificacionInventarioV15())
             Dim tipo = Campo(Of ComboBox)(frm, "_cmbTipoConteoV12")
             Dim asig = Campo(Of DataGridView)(frm, "_gridAsignacionesV12")
-            Assert.True(Esperar(Function() tipo.SelectedIndex = 2 AndAlso asig.Rows.Count > 1), $"{tipo.SelectedIndex} {asig.Rows.Count} {CallaviaApiAuthHelper.LastAuthDiagnostic} {File.ReadAllText(api.Archivo)} {String.Join(vbLf, Entorno.Dialogos)}")
+            Assert.True(Esperar(Function() tipo.SelectedIndex = 2 AndAlso asig.Rows.Count > 1))
             Assert.Equal("col-1|7", asig.Rows(0).Cells("Usuario").Value.ToString() & "|" & asig.Rows(0).Cells("GrupoTitular").Value.ToString())
             tipo.SelectedIndex = 0
             Clic(frm, "BtnGuardarTipoConteo_Click")

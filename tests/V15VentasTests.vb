@@ -1,4 +1,3 @@
-Imports System.Data.SQLite
 Imports System.Reflection
 
 ' V1.5: el shell (primer arranque, sesion), el POS y el plano de salon.
@@ -185,9 +184,7 @@ Public Class V15VentasTests
             Campo(Of NumericUpDown)(venta, "NudCantidad").Value = 2
             Llamar(venta, "Cinta_KeyDown", buscar, New KeyEventArgs(Keys.Enter))
             buscar.Text = ""
-            Dim tarjeta = Controles(venta).First(Function(c) TypeOf c.Tag Is VentaV15Service.ProductoItem AndAlso CType(c.Tag, VentaV15Service.ProductoItem).Nombre = "Gaseosa")
-            Evento(tarjeta, "OnClick", EventArgs.Empty)
-            Evento(tarjeta, "OnDoubleClick", EventArgs.Empty)
+            AgregarConTarjeta(venta, "Gaseosa")
 
             Dim desde = DateTime.Now
             Campo(Of Button)(venta, "BtnComandaOrden").PerformClick()
