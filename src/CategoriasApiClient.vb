@@ -130,7 +130,7 @@ Public NotInheritable Class CategoriasApiClient
                     Dim data As New System.Text.Json.JsonElement()
                     ' Bodies may wrap the payload in a "data" envelope or return it bare. If
                     ' neither gives an array, the result is an empty list.
-                    If Not doc.RootElement.TryGetProperty("data", data) Then
+                    If doc.RootElement.ValueKind <> System.Text.Json.JsonValueKind.Object OrElse Not doc.RootElement.TryGetProperty("data", data) Then
                         data = doc.RootElement
                     End If
                     If data.ValueKind = System.Text.Json.JsonValueKind.Array Then

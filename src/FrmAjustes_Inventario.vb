@@ -205,8 +205,8 @@ Public Class FrmAjustes_Inventario
     End Sub
 
     Private Sub Cerrar_Click(sender As Object, e As EventArgs) Handles Cerrar.Click
-        Me.Dispose()
         Me.Close()
+        Me.Dispose()
     End Sub
 
     Private Sub Boton_Enter(sender As Object, e As System.Windows.Forms.KeyPressEventArgs) Handles Txt_Precio.KeyPress, Txt_Precio2.KeyPress, Nup_Mes.KeyPress, Nup_Año.KeyPress

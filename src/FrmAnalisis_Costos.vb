@@ -90,8 +90,8 @@ Public Class FrmAnalisis_Costos
 
 
     Private Sub Cerrar_Click(sender As Object, e As EventArgs) Handles Cerrar.Click
-        MyBase.Dispose()
         Me.Close()
+        MyBase.Dispose()
     End Sub
 
     Private Sub Boton_Enter(sender As Object, e As KeyPressEventArgs) Handles Txt_Costos.KeyPress

@@ -78,8 +78,8 @@ Public Class FrmApertura_Cajon
         Respuesta(1) = Nothing
         Respuesta(2) = Nothing
         Respuesta(3) = Nothing
-        Me.Dispose()
         Me.Close()
+        Me.Dispose()
 
     End Sub
 

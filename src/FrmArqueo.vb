@@ -913,8 +913,8 @@ Public Class FrmArqueo
     End Sub
 
     Private Sub Cerrar_Click(sender As Object, e As EventArgs) Handles Cerrar.Click
-        MyBase.Dispose()
         Me.Close()
+        MyBase.Dispose()
     End Sub
 
 #End Region

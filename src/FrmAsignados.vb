@@ -216,8 +216,8 @@ Public Class FrmAsignados
     End Sub
 
     Private Sub Cerrar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Cerrar.Click
-        Me.Dispose()
         Me.Close()
+        Me.Dispose()
     End Sub
 
     Private Sub Cmb_Producto_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Cmb_Insumo.KeyDown, Cmb_Producto.KeyDown

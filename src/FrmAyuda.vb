@@ -14,24 +14,8 @@ Public Class FrmAyuda
     End Sub
 
     Private Sub Confirmar_Click(sender As Object, e As EventArgs) Handles Ayuda.Click
-        Dim Ruta As String = New DirectoryInfo(Variables_Generales.Ruta).Parent.FullName
-        Dim NombreCarpeta As String
-        Dim Final As Integer
-
-        ' Takes the last 11 characters of Ruta; a length of 30 gives characters 20 to 30. The
-        ' match needs the trailing backslash, and Option Compare Text ignores case. A Ruta shorter
-        ' than 11 characters makes Mid throw.
-        NombreCarpeta = Mid(Variables_Generales.Ruta, Len(Variables_Generales.Ruta) - 10, 11)
-
-        If NombreCarpeta = "Sucursal 1\" Then
-            ' For a Sucursal 1 folder, the base goes up one more level.
-            Ruta = New DirectoryInfo(Ruta).Parent.FullName
-        End If
-
-        Ruta = Ruta + "\Instalador-" + Variables_Generales.Modo_Instalador + "\AyudaRemota.exe"
-
-        ' Shell returns once the process starts, without waiting for it to exit.
-        Final = Shell(Ruta, AppWinStyle.NormalFocus)
+        ' El mismo lanzador del menu Ayuda Remota: ruta configurada o Instalador-<Modo>, y aviso si no esta.
+        LanzarAyudaRemota()
     End Sub
 
     Private Sub Cerrar_Click(sender As Object, e As EventArgs) Handles Cerrar.Click

@@ -252,8 +252,8 @@ Public Class FrmConfiguracion
             ' The new table count only takes effect after a restart, so the form closes right
             ' after saving.
             MsgBox("Este cambio se vera reflejado cuando vuelva a abrir el software", MsgBoxStyle.Information, Nombre_Empresa)
-            Me.Dispose()
             Me.Close()
+            Me.Dispose()
         End If
     End Sub
 
@@ -298,8 +298,8 @@ Public Class FrmConfiguracion
     End Sub
 
     Private Sub Cerrar_Click(sender As Object, e As EventArgs) Handles Cerrar.Click
-        Me.Dispose()
         Me.Close()
+        Me.Dispose()
     End Sub
     Private Sub Boton_Enter(sender As Object, e As KeyPressEventArgs)
         Fun_Boton_Enter(sender, e, Nothing)

@@ -92,8 +92,8 @@ Public Class FrmConfiguracion_Avanzada
         End If
     End Sub
     Private Sub Cerrar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Cerrar.Click
-        Me.Dispose()
         Me.Close()
+        Me.Dispose()
     End Sub
     Private Sub Boton_Enter(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
         Fun_Boton_Enter(sender, e, Nothing)

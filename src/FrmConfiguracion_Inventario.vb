@@ -196,8 +196,8 @@ Public Class FrmConfiguracion_Inventario
     Private Sub Cerrar_Click(sender As Object, e As EventArgs) Handles Cerrar.Click
         Respuesta(0) = Nothing
         Temporal = Nothing
-        Me.Dispose()
         Me.Close()
+        Me.Dispose()
     End Sub
 
     ''' <summary>

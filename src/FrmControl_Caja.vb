@@ -20,8 +20,8 @@ Public Class FrmControl_Caja
 
     End Sub
     Private Sub Cerrar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Cerrar.Click
-        Me.Dispose()
         Me.Close()
+        Me.Dispose()
     End Sub
 
     ''' <summary>

@@ -130,8 +130,8 @@ Public Class FrmControl_Registros
     End Sub
 
     Private Sub Cerrar_Click(sender As Object, e As EventArgs) Handles Cerrar.Click
-        MyBase.Dispose()
         Me.Close()
+        MyBase.Dispose()
     End Sub
 
     Private Sub Boton_Enter(sender As Object, e As KeyPressEventArgs) Handles Txt_Total_Ordenes.KeyPress, Dtp_Fecha_Registros.KeyPress

@@ -1026,8 +1026,8 @@ Public Class FrmCreditos
         Return If(texto, "$0")
     End Function
     Private Sub Cerrar_Click(sender As Object, e As EventArgs) Handles Cerrar.Click
-        Me.Dispose()
         Me.Close()
+        Me.Dispose()
     End Sub
     Private Sub Boton_Enter(sender As Object, e As KeyPressEventArgs) Handles Txt_Entregado.KeyPress, Txt_ID.KeyPress, Txt_ID_Factura.KeyPress
         Funciones.Fun_Boton_Enter(sender, e, Nothing)

@@ -579,8 +579,8 @@ Public Class FrmEgresos
     End Sub
 
     Private Sub Cerrar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Cerrar.Click
-        MyBase.Dispose()
         Me.Close()
+        MyBase.Dispose()
     End Sub
 
     Private Sub Boton_Enter(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Txt_Cantidad.KeyPress, Txt_Total.KeyPress, Dtp_FechaPago.KeyPress, Dtp_Fecha.KeyPress, Nup_Mes.KeyPress, Nup_Año.KeyPress

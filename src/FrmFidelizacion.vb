@@ -219,8 +219,8 @@ Public Class FrmFidelizacion
 
     End Sub
     Private Sub Cerrar_Click(sender As Object, e As EventArgs) Handles Cerrar.Click
-        Dispose()
         Me.Close()
+        Dispose()
     End Sub
 
 

@@ -85,8 +85,8 @@ Public Class FrmGestion_Grupos
 
     '========================================== Boton Salir  ===================================================
     Private Sub Cerrar_Click(sender As Object, e As EventArgs) Handles Cerrar.Click
-        Dispose()
         Me.Close()
+        Dispose()
 
         ' Reloads Cmb_Insumo on the inventory screen so it lists the groups added or deleted in
         ' this window.

@@ -229,8 +229,8 @@ Public Class FrmHistorial_Insumos
     End Sub
 
     Private Sub Cerrar_Click(sender As Object, e As EventArgs) Handles Cerrar.Click
-        Me.Dispose()
         Me.Close()
+        Me.Dispose()
     End Sub
 
     Private Sub Boton_Enter(ByVal sender As Object, ByVal e As KeyPressEventArgs) Handles Txt_Entradas.KeyPress, Txt_Salidas.KeyPress, Txt_Inventario_Actual.KeyPress, Txt_Consumo.KeyPress, Txt_Inventario_Inicial.KeyPress

@@ -1016,8 +1016,8 @@ Public Class FrmIngresos
     End Sub
 
     Private Sub Cerrar_Click(sender As Object, e As EventArgs) Handles Cerrar.Click
-        Me.Dispose()
         Me.Close()
+        Me.Dispose()
     End Sub
     Private Sub Boton_Enter(sender As Object, e As KeyPressEventArgs) Handles Dtp_Fecha_Final.KeyPress, Dtp_Fecha_Inicial.KeyPress
         If e.KeyChar = Chr(13) Then

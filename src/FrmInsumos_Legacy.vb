@@ -249,8 +249,8 @@ Public Class FrmInsumos_Legacy
     Private Sub Cerrar_Click(sender As Object, e As EventArgs) Handles Cerrar.Click
         Actualizar_Costos()
 
-        Me.Dispose()
         Me.Close()
+        Me.Dispose()
     End Sub
 
     Private Sub Boton_Enter(sender As Object, e As KeyPressEventArgs) Handles Txt_Insumo.KeyPress, Txt_Costo.KeyPress, Txt_Cantidad.KeyPress, Dtp_Fecha.KeyPress

@@ -432,8 +432,8 @@ inta:            Next
 
     Private Sub Cerrar_Click(sender As Object, e As EventArgs) Handles Cerrar.Click
         Respuesta(0) = Nothing
-        Me.Dispose()
         Me.Close()
+        Me.Dispose()
     End Sub
 
     Private Sub Dep_Click(sender As Object, e As EventArgs) Handles Dep.Click

@@ -204,8 +204,8 @@ Public Class FrmModificar
         Callavia.Variables_Generales.Respuesta(0) = Nothing
         Callavia.Variables_Generales.Respuesta(1) = Nothing
         Callavia.Variables_Generales.Respuesta(2) = Nothing
-        Me.Dispose()
         Me.Close()
+        Me.Dispose()
     End Sub
 
     Private Sub Text_Enter_KeyPress(sender As Object, e As KeyPressEventArgs) Handles Txt_Nuevo.KeyPress, Txt_Actual.KeyPress

@@ -505,8 +505,8 @@ Public Class FrmMovimientos
     End Sub
 
     Private Sub Cerrar_Click(sender As Object, e As EventArgs) Handles Cerrar.Click
-        Dispose()
         Close()
+        Dispose()
     End Sub
 
     Private Sub Boton_Enter(sender As Object, e As KeyPressEventArgs) Handles Dtp_Fecha.KeyPress, Txt_Cantidad.KeyPress, Txt_Costo.KeyPress, Txt_Precio.KeyPress

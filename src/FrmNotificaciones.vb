@@ -131,8 +131,8 @@ Public Class FrmNotificaciones
     End Sub
 
     Private Sub Cerrar_Click(sender As Object, e As EventArgs) Handles Cerrar.Click
-        Dispose()
         Close()
+        Dispose()
     End Sub
     Private Sub Boton_Enter(sender As Object, e As KeyPressEventArgs) Handles TextBox1.KeyPress
 

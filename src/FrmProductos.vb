@@ -642,8 +642,8 @@ Salir:
 
     Private Sub Salir_Click(sender As Object, e As EventArgs) Handles Cerrar.Click
 
-        Me.Dispose()
         Me.Close()
+        Me.Dispose()
 
     End Sub
 

@@ -470,8 +470,8 @@ Public Class FrmProgreso
 
     End Sub
     Private Sub Cerrar_Click(sender As Object, e As EventArgs) Handles Cerrar.Click
-        Me.Dispose()
         Me.Close()
+        Me.Dispose()
     End Sub
 
     Private Sub Boton_Enter(sender As Object, e As KeyPressEventArgs) Handles Txt_Clave_Asesor.KeyPress, Txt_Arqueo.KeyPress, Txt_Serial.KeyPress

@@ -130,8 +130,8 @@ Public Class FrmRubros
     End Sub
 
     Private Sub Cerrar_Click(sender As Object, e As EventArgs) Handles Cerrar.Click
-        MyBase.Dispose()
         Me.Close()
+        MyBase.Dispose()
     End Sub
 
     ''' <summary>

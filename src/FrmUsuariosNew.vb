@@ -1034,7 +1034,8 @@ Public Class FrmUsuariosNew
     ''' </summary>
     Private Async Function EnsureDatabaseExists() As Task
         Try
-            Dim dbPath As String = IO.Path.Combine(Application.StartupPath, "Data", "callavia.db")
+            ' La callavia.db de Ruta, la misma que usan V1.5 y los servicios de sincronizacion
+            Dim dbPath As String = IO.Path.Combine(Variables_Generales.Ruta.TrimEnd("\"c, "/"c), "callavia.db")
             Console.WriteLine($"Verificando base de datos en: {dbPath}")
 
             ' Verificar si la BD existe
@@ -1339,8 +1340,9 @@ Public Class FrmUsuariosNew
             ' Obtener permisos seleccionados
             Dim selectedPermissions = GetSelectedPermissions()
 
-            ' Crear usuario sin contraseña (usamos contraseña única directamente)
+            ' Crear usuario con la contraseña validada en el formulario
             Dim newUser As New User(username, "Usuario", role) With {
+                .PasswordHash = txtPassword.Text,
                 .IsActive = isActive,
                 .CreatedAt = DateTime.Now
             }

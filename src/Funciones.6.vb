@@ -559,8 +559,8 @@ Partial Module Funciones
                 Respuesta(2) = Nothing
                 Respuesta(3) = Nothing
 
-                FrmApertura_Cajon.Dispose()
                 FrmApertura_Cajon.Close()
+                FrmApertura_Cajon.Dispose()
 
             Case "Modificacion Orden"
                 Instruccion = "INSERT INTO Notificaciones (Fecha, Hora, Usuario, Tipo, Concepto "

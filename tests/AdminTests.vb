@@ -4,6 +4,7 @@ Public Class AdminTests
     Implements IDisposable
 
     Private ReadOnly _colores As Color() = {Color_Fondo, Color_Form, Color_Form_Oscuro, Color_Label}
+    Private ReadOnly _sesion As Object() = {Usuario_Permisos, Usuario}
 
     Private Sub Preparar()
         Entorno.Preparar()
@@ -17,6 +18,9 @@ Public Class AdminTests
             f.Dispose()
         Next
         Entorno.Cerrar()
+        ' El servicio de datos del contenedor guarda la Ruta de esta prueba: las siguientes lo crean de nuevo.
+        DependencyContainer.Instance.Clear()
+        Usuario_Permisos = CType(_sesion(0), DataTable) : Usuario = CStr(_sesion(1))
         Color_Fondo = _colores(0) : Color_Form = _colores(1) : Color_Form_Oscuro = _colores(2) : Color_Label = _colores(3)
         GetType(CallaviaStyleManager).GetField("_currentTheme", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(CallaviaStyleManager.Instance, TypeDefinitions.CallaviaTema.Azul)
         Entorno.RespuestaDialogos = DialogResult.OK
@@ -114,7 +118,8 @@ Public Class AdminTests
         Return CBool(GetType(Control).GetField("is_visible", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(control))
     End Function
 
-    ' J25: impresora, cantidad de mesas y tema guardados en FrmConfiguracion siguen en vigor tras reiniciar
+    ' J25: impresora, cantidad de mesas y tema guardados en FrmConfiguracion (y venta unica y precios en la
+    ' avanzada) siguen en vigor tras reiniciar
     ' (la ventana principal muestra esas mesas); el tema llega a los formularios abiertos.
     <Fact>
     Public Sub Configuracion_impresora_mesas_y_tema_siguen_tras_reiniciar()
@@ -128,6 +133,17 @@ Public Class AdminTests
         frm.PrintDialog1.PrinterSettings.PrinterName = Entorno.ImpresoraPdf
         frm.Busqueda.PerformClick()
         Assert.Equal(Entorno.ImpresoraPdf, frm.Txt_Impresora_Factura.Text)
+
+        Entorno.AlMostrar("FrmConfiguracion_Avanzada") = Sub(f)
+                                                             Dim a = DirectCast(f, FrmConfiguracion_Avanzada)
+                                                             a.Rdb_Venta_Uni_Act.Checked = True
+                                                             a.Cmb_Precios.Text = "3"
+                                                             Evento(a.Cmb_Precios, "OnLeave")
+                                                             a.Cerrar.PerformClick()
+                                                         End Sub
+        frm.Avanzada.PerformClick()
+        Assert.Equal("Si|3", String.Join("|", Valor("Datos", "SELECT Venta_Unica & '|' & Cantidad_Precios FROM Configuracion")))
+        frm.Enabled = True
 
         frm.Cmb_Tema_Callavia.SelectedIndex = CInt(TypeDefinitions.CallaviaTema.Verde)
         Evento(frm.Cmb_Tema_Callavia, "OnSelectionChangeCommitted")
@@ -212,6 +228,13 @@ Public Class AdminTests
         Dim impreso = String.Join(vbLf, Entorno.Impresos(desde))
         Assert.True(impreso.Contains("Limonada") AndAlso Not impreso.Contains("Arepa"), impreso & String.Join(vbLf, Entorno.Dialogos))
     End Sub
+
+    ' Un control privado del formulario (campo WithEvents o no).
+    Private Shared Function Hallar(Of T As Control)(f As Control, nombre As String) As T
+        Dim banderas = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance
+        Dim prop = f.GetType().GetProperty(nombre, banderas)
+        Return DirectCast(If(prop IsNot Nothing, prop.GetValue(f), f.GetType().GetField(nombre, banderas).GetValue(f)), T)
+    End Function
 
     Private Shared Sub Ejecutar(base As String, sql As String)
         Instruccion = sql
@@ -347,23 +370,169 @@ Public Class AdminTests
         Assert.Contains(Entorno.Dialogos, Function(d) d.StartsWith("Login Usuarios"))
     End Sub
 
+    ' J24: el asistente de FrmUsuarios pregunta al agente (sustituto en el puerto 3000) y muestra su respuesta;
+    ' FrmUsuarios_New (modo Development) crea un usuario.
     <Fact>
-    Public Sub Sondeo()
+    Public Sub Usuarios_asistente_pregunta_al_agente_y_usuarios_new_crea()
         Preparar()
-        Dim salida As New List(Of String)
-        For Each t In {GetType(FrmUsuarios), GetType(FrmUsuarios_New), GetType(FrmConfiguracion), GetType(FrmConfiguracion_Avanzada), GetType(FrmConfiguracion_Inventario), GetType(FrmGestion_Grupos), GetType(FrmConfiguracionGeneral), GetType(FrmProgreso), GetType(FrmInformes), GetType(FrmMovimientos_Internos), GetType(FrmAyuda), GetType(FrmPanelDesarrollo), GetType(FrmInsumos_Test_Layout), GetType(FrmUsuariosNew), GetType(FrmUsuarios_Legacy), GetType(FrmConfiguracion_Desarrollo)}
-            Entorno.Dialogos.Clear()
-            Try
-                Dim f = CType(Activator.CreateInstance(t), Form)
-                f.Show()
-                Esperar(Function() False, 2)
-                salida.Add(t.Name & ": OK " & String.Join(" | ", Entorno.Dialogos))
-                f.Close()
-            Catch ex As Exception
-                salida.Add(t.Name & ": " & ex.ToString() & " | " & String.Join(" | ", Entorno.Dialogos))
-            End Try
-        Next
-        IO.File.WriteAllLines("/tmp/admin/sondeo.txt", salida)
+        Using api = Entorno.IniciarApi("{}")
+            Dim frm As New FrmUsuarios()
+            frm.Show()
+            ' El panel esta oculto en el diseno de FrmUsuarios; se le pregunta por su metodo publico.
+            Dim respuesta = frm.agentHelpPanel.SendMessageAsync("como doy permisos")
+            Dim chat = DirectCast(GetType(AgentHelpPanel).GetField("rtbAgentChat", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frm.agentHelpPanel), RichTextBox)
+            Esperar(Function() chat.Text.Contains("Asistente:"))
+            Assert.True(chat.Text.Contains("Comando recibido: message"), chat.Text)
+            Assert.Contains("como doy permisos", chat.Text)
+        End Using
+
+        Dim nuevo As New FrmUsuarios_New()
+        nuevo.Show()
+        nuevo.BtnNuevo.PerformClick()
+        nuevo.TxtUsuario.Text = "Marta"
+        nuevo.TxtNombre.Text = "Marta Diaz"
+        nuevo.TxtPassword.Text = "clave9"
+        nuevo.CmbEstado.SelectedIndex = 0
+        nuevo.CmbRol.SelectedItem = "Empleado"
+        nuevo.BtnGuardar.PerformClick()
+        Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("Usuario creado correctamente"))
+        Assert.Equal("Empleado|clave9|Si", String.Join("|", Valor("Datos", "SELECT Rol & '|' & Contraseña & '|' & Activo FROM Usuarios WHERE Nombre = 'Marta'")))
+    End Sub
+
+    ' J35: las pantallas sin menu funcionan al crearlas: informe de productos en Excel, consumos internos del
+    ' mes, ayuda (sin el programa de ayuda remota avisa), panel de desarrollo, bus de comandos de la prueba de insumos, usuarios (nuevo y legado) y la
+    ' configuracion de desarrollo.
+    <Fact>
+    Public Sub Pantallas_sin_menu_funcionan_al_crearlas()
+        Preparar()
+        Entorno.RespuestaDialogos = DialogResult.Yes
+        Ejecutar("Datos", "INSERT INTO Productos (Producto, Precio, Costo) VALUES ('Arepa', 6000, 2500)")
+        Dim informes As New FrmInformes()
+        informes.Show()
+        informes.Cmb_Tipo.Text = "Productos"
+        informes.Txt_Ruta_Carpeta.Text = Ruta.TrimEnd("\"c)
+        informes.Crear.PerformClick()
+        Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("creado con exito"))
+        Using c As New SQLite.SQLiteConnection("Data Source=" & IO.Path.Combine(Ruta.TrimEnd("\"c), "Informe Productos.xlsx"))
+            c.Open()
+            Dim hoja = c.GetSchema("Tables").Rows(0)("TABLE_NAME").ToString()
+            Using cmd As New SQLite.SQLiteCommand("SELECT Producto FROM [" & hoja & "] WHERE Precio = 6000 AND Costo = 2500", c)
+                Assert.Equal("Arepa", CStr(cmd.ExecuteScalar()))
+            End Using
+        End Using
+
+        Ejecutar("Registros", $"INSERT INTO Movimientos_Internos (Fecha, Producto, Cantidad, Tipo, Estado) VALUES ('{Today.ToShortDateString}', 'Arepa', 1, 'Refrigerio', 'Activo')")
+        Ejecutar("Registros", $"INSERT INTO Movimientos_Internos (Fecha, Producto, Cantidad, Tipo, Estado) VALUES ('{Today.AddMonths(-1).ToShortDateString}', 'Arepa', 2, 'Cortesia', 'Activo')")
+        Dim internos As New FrmMovimientos_Internos()
+        internos.Show()
+        Assert.Equal(1, internos.Lista_Movimientos.Rows.Cast(Of DataGridViewRow).Count(Function(r) Not r.IsNewRow))
+
+        Dim ayuda As New FrmAyuda()
+        ayuda.Show()
+        ayuda.Ayuda.PerformClick()
+        Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("Ayuda Remota no está instalada"))
+
+        Dim panel As New FrmPanelDesarrollo()
+        panel.Show()
+        Dim lista = Hallar(Of ListBox)(panel, "lstFormularios")
+        lista.SelectedItem = lista.Items.Cast(Of Object).First(Function(x) x.ToString().StartsWith("  "))
+        Entorno.Dialogos.Clear()
+        Hallar(Of Button)(panel, "btnAnalizar").PerformClick()
+        Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("ANÁLISIS DETALLADO"))
+
+        Dim prueba As New FrmInsumos_Test_Layout()
+        prueba.Show()
+        prueba.Txt_Insumo.Text = "Harina"
+        prueba.BtnNuevo.PerformClick()
+        Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("Item 'Harina' creado exitosamente"))
+
+        Dim usuariosNew As New FrmUsuariosNew()
+        usuariosNew.Show()
+        Esperar(Function() usuariosNew.btnAdd.Enabled)
+        usuariosNew.btnAdd.PerformClick()
+        usuariosNew.txtUsername.Text = "Rosa"
+        usuariosNew.txtPassword.Text = "rosa123"
+        usuariosNew.txtPasswordConfirm.Text = "rosa123"
+        usuariosNew.cmbRole.SelectedItem = "Empleado"
+        Entorno.Dialogos.Clear()
+        usuariosNew.btnSave.PerformClick()
+        Esperar(Function() Entorno.Dialogos.Any(Function(d) d.Contains("guardado")))
+        Assert.Equal("Empleado|rosa123", Valor("Datos", "SELECT Rol & '|' & Contraseña FROM Usuarios WHERE Nombre = 'Rosa'"))
+
+        Dim legado As New FrmUsuarios_Legacy()
+        legado.Show()
+        legado.Txt_Nombre.Text = "pedro"
+        legado.Cmb_Rol.Text = "Administrador"
+        legado.Txt_Contraseña.Text = "77"
+        legado.Agregar.PerformClick()
+        Assert.Equal("Administrador|No|Si", String.Join("|", Valor("Datos", "SELECT Rol & '|' & Modificar_Productos & '|' & Ajustes_Ventas FROM Usuarios WHERE Nombre = 'Pedro'")))
+
+        Dim desarrollo As New FrmConfiguracion_Desarrollo()
+        desarrollo.Show()
+        Dim modos = Hallar(Of ComboBox)(desarrollo, "CmbModoPrograma")
+        modos.SelectedIndex = modos.Items.Count - 1
+        Dim modo = modos.SelectedItem.ToString()
+        Hallar(Of CheckBox)(desarrollo, "ChkFuncionesWeb").Checked = False
+        Hallar(Of Button)(desarrollo, "BtnGuardar").PerformClick()
+        Assert.Equal(modo, ConfigurationService.Instance.GetConfigValue("Modo_Programa", ""))
+        Assert.Equal("False", ConfigurationService.Instance.GetConfigValue("FuncionesWebHabilitadas", ""))
+    End Sub
+
+    ' J25: la configuracion general (Development) hace la copia de seguridad, prueba el API y el webhook contra
+    ' el sustituto, migra Access a la callavia.db de Ruta, la sube al servidor y guarda los datos de la empresa.
+    <Fact>
+    Public Sub Configuracion_general_respaldo_pruebas_migracion_y_empresa()
+        Preparar()
+        Entorno.RespuestaDialogos = DialogResult.Yes
+        Ejecutar("Datos", "INSERT INTO Productos (Producto, Precio, Costo) VALUES ('Arepa', 6000, 2500)")
+        Using api = Entorno.IniciarApi("{""businesses"":[{""businessId"":""neg-5"",""webToken"":""tok-5""}]}")
+            ConfigurationService.Instance.SetConfigValue("API_Url_Produccion", "http://127.0.0.1:5258", "String", "")
+            ConfigurationService.Instance.SetConfigValue("Webhook_Token", "tok-5", "String", "")
+            ConfigurationService.Instance.SetConfigValue("Business_Id", "neg-5", "String", "")
+            Dim frm As New FrmConfiguracionGeneral()
+            frm.Show()
+            Dim pestanas = Hallar(Of TabControl)(frm, "TabMain")
+            pestanas.SelectedTab = Hallar(Of TabPage)(frm, "TabRutas")
+            Hallar(Of Button)(frm, "BtnBackup").PerformClick()
+            Dim respaldo = IO.Directory.GetDirectories(Ruta.TrimEnd("\"c), "Backup_*").Single()
+            Assert.Equal(3, IO.Directory.GetFiles(respaldo, "*.accdb").Length)
+
+            pestanas.SelectedTab = Hallar(Of TabPage)(frm, "TabAvanzado")
+            Hallar(Of ComboBox)(frm, "CmbEntorno").SelectedItem = "Development"
+            Hallar(Of TextBox)(frm, "TxtApiUrlDesarrollo").Text = "http://127.0.0.1:5258/health"
+            Hallar(Of Button)(frm, "BtnProbarApi").PerformClick()
+            Dim estadoApi = Hallar(Of Label)(frm, "LblApiStatus")
+            Esperar(Function() estadoApi.Text.StartsWith("200") OrElse estadoApi.Text.StartsWith("Error"))
+            Assert.StartsWith("200", estadoApi.Text)
+            pestanas.SelectedTab = Hallar(Of TabPage)(frm, "TabAgente")
+            Hallar(Of TextBox)(frm, "TxtWebhookUrl").Text = "http://127.0.0.1:5258/health"
+            Hallar(Of Button)(frm, "BtnProbarWebhook").PerformClick()
+            Dim estadoWebhook = Hallar(Of Label)(frm, "LblWebhookStatus")
+            Esperar(Function() estadoWebhook.Text.StartsWith("Respuesta") OrElse estadoWebhook.Text.StartsWith("Error"))
+            Assert.StartsWith("Respuesta: 200", estadoWebhook.Text)
+
+            pestanas.SelectedTab = Hallar(Of TabPage)(frm, "TabDesarrollo")
+            Hallar(Of Button)(frm, "BtnDevMigrar").PerformClick()
+            Esperar(Function() Entorno.Dialogos.Any(Function(d) d.Contains("Migración completada") OrElse d.Contains("falló") OrElse d.StartsWith("Error")))
+            Assert.True(Entorno.Dialogos.Any(Function(d) d.Contains("Migración completada")), String.Join(vbLf, Entorno.Dialogos))
+            Using c As New SQLite.SQLiteConnection("Data Source=" & IO.Path.Combine(Ruta.TrimEnd("\"c), "callavia.db"))
+                c.Open()
+                Using cmd As New SQLite.SQLiteCommand("SELECT COUNT(*) FROM productos WHERE nombre = 'Arepa'", c)
+                    Assert.Equal(1L, CLng(cmd.ExecuteScalar()))
+                End Using
+            End Using
+            Hallar(Of Button)(frm, "BtnDevSyncPostgres").PerformClick()
+            Dim estadoSync = Hallar(Of Label)(frm, "LblDevSyncStatus")
+            Esperar(Function() estadoSync.Text.StartsWith("OK") OrElse estadoSync.Text.StartsWith("Error"), 20)
+            Assert.StartsWith("OK", estadoSync.Text)
+            Assert.Contains("Arepa", IO.File.ReadAllText(api.Archivo))
+
+            pestanas.SelectedTab = Hallar(Of TabPage)(frm, "TabEmpresa")
+            Hallar(Of TextBox)(frm, "TxtNombreEmpresa").Text = "Cafe Luna"
+            Hallar(Of Button)(frm, "BtnGuardar").PerformClick()
+            Assert.Equal("Cafe Luna", Nombre_Empresa)
+            Assert.Equal("Cafe Luna", Valor("Datos", "SELECT Nombre_Empresa FROM Principal"))
+        End Using
     End Sub
 
 End Class

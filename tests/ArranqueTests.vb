@@ -66,6 +66,9 @@ Public Class ArranqueTests
         Using api = Entorno.IniciarApi(Negocio)
             Assert.Equal(LicenseStatus.Bloqueado, LicenseVerificationService.Instance.ValidarAlIniciar("CAFE SOL").Status)
             Carga_Incial()
+            ' Al negar la licencia Carga_Incial cierra con Application.Exit, que deja una salida pendiente en la
+            ' cola de mensajes: un dialogo la consume para que no cierre el siguiente.
+            MessageBox.Show("")
         End Using
         Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("no cuenta con una suscripción activa"))
         Assert.Equal(ConnectionState.Closed, Conexion_Datos.State)

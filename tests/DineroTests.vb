@@ -103,8 +103,6 @@ Public Class DineroTests
         Assert.Equal(Pesos(12000), frm.Txt_TotalMes.Text)
 
         frm.Facturas.CurrentCell = Fila(frm.Facturas, "ID", 2).Cells("ID")
-        ' Mono deja deshabilitado al dueño de un dialogo que se desecha en su propio manejador (FrmApertura_Cajon).
-        frm.Enabled = True
         frm.Activar_Anular.PerformClick()
         Assert.Equal("Activa", Valor("Registros", "SELECT Estado FROM Ingresos WHERE ID = 2"))
         Assert.Equal(Pesos(17000), frm.Txt_TotalMes.Text)

@@ -24,8 +24,13 @@ Public Module Entorno
         Cantidad_Mesas = mesas
         Fecha_Inventario = "01/01/2025"
         Decimales = "No"
+        ' El dia de trabajo empieza a medianoche en las pruebas (el corte del programa, Hora_Arqueo, es a las 5 am).
+        Hora_Arqueo = Date.MinValue
         Business_Id = Nothing
         API_MODE = "Development"
+        ' config.json (junto al ejecutable) se rehace en cada prueba para que ninguna herede lo de otra.
+        File.Delete(Path.Combine(System.Windows.Forms.Application.StartupPath, "config.json"))
+        LocalConfigurationService.Instance.LoadConfig()
         LocalConfigurationService.Instance.SetValue("HostVerificacionInternet", "127.0.0.1")
         VigilarDialogos()
         ' El programa se usa con la cultura de Colombia (fechas dd/MM, miles con punto).

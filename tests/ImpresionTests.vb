@@ -277,6 +277,7 @@ Public Class ImpresionTests
                 Dim texto = Text.RegularExpressions.Regex.Replace(String.Join(vbLf, Entorno.Impresos(desde)), " +", " ")
                 Assert.True(texto.Contains("Harina Dif: -3"), texto & String.Join(vbLf, Entorno.Dialogos))
                 Assert.Contains("Azucar Dif: 2", texto)
+                frm.Close()
             End Using
         Finally
             Entorno.Cerrar()
@@ -359,6 +360,8 @@ Public Class ImpresionTests
             ds.ExecuteNonQuery("INSERT INTO arqueos (fecha, hora, caja, saldo_inicial, total_ingresos, total_egresos, saldo_final, diferencia) VALUES ('" & hoy & "', '18:00', 'Principal', 50000, 27000, 0, 77000, 0)")
             Using frm As New FrmArqueoV15()
                 frm.Show()
+                ' Antes de las 5 am el arqueo abre el dia anterior; la hoja es la de hoy.
+                DirectCast(GetType(FrmArqueoV15).GetField("_dtpFecha", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frm), DateTimePicker).Value = Date.Today
                 Dim desde = DateTime.Now
                 Llamar(frm, "OnImprimirClick", frm, EventArgs.Empty)
                 Dim texto = String.Join(vbLf, Entorno.Impresos(desde))

@@ -15,6 +15,8 @@ Public Class SyncTests
             ConfigurationService.Instance.SetConfigValue(kv(0), kv(1), "String", "")
         Next
         Business_Id = "biz_1"
+        ' Cada prueba es un arranque nuevo: el cursor del inbox (since) solo vive en memoria.
+        GetType(RemoteInboxSyncService).GetField("_lastSyncTimestamp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(RemoteInboxSyncService.Instance, "")
         Dim d = JObject.Parse(datos)
         d("businesses") = JArray.Parse("[{""businessId"":""biz_1"",""webToken"":""tok_1"",""displayName"":""Negocio Uno""}]")
         Return d
@@ -115,7 +117,7 @@ Public Class SyncTests
     <Fact>
     Public Sub Inbox_sin_servidor_espacia_los_sondeos_y_se_pone_al_dia_al_volver()
         Dim d = Preparar()
-        d("inbox") = JArray.Parse("[{""businessId"":""biz_1"",""entidad"":""egreso"",""sync_id"":""eg-9"",""created_at"":""2000-01-01T00:00:00Z"",""payload"":{""concepto"":""Gas"",""total"":9000}}]")
+        d("inbox") = JArray.Parse("[{""businessId"":""biz_1"",""entidad"":""egreso"",""sync_id"":""eg-9"",""created_at"":""2025-01-01T10:00:00Z"",""payload"":{""concepto"":""Gas"",""total"":9000}}]")
         Dim sync = RemoteInboxSyncService.Instance
         sync.PollIntervalMs = 300
         Try
@@ -297,7 +299,7 @@ Public Class SyncTests
                 ' El shell arranca el sondeo de pedidos remotos con la configuracion del negocio.
                 shell.Show()
                 Assert.True(Esperar(Function() avisos.Count > 0, 30), String.Join(vbLf, Entorno.Dialogos))
-                Esperar(Function() False, 2)
+                Esperar(Function() False, 2) ' unos sondeos mas
                 Assert.Equal({"Luis:18000"}, avisos.ToArray())
                 Assert.Equal("4:Luis:ord-1", Lista("SELECT mesa_numero || ':' || usuario_panel || ':' || sync_id AS v FROM pedidos"))
                 Assert.Equal("Perro x2", Lista("SELECT nombre_producto || ' x' || CAST(cantidad AS INTEGER) AS v FROM pedido_detalle"))

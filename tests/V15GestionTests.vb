@@ -11,6 +11,7 @@ Public Class V15GestionTests
     Private Const Url As String = "http://127.0.0.1:5258"
 
     Private Shared Sub Preparar()
+        _dia = Date.Today
         Entorno.Preparar()
         V15DataServiceFactory.Reset()
         V15DataServiceFactory.GetService()
@@ -80,6 +81,8 @@ Public Class V15GestionTests
     Private Shared Function Forma(Of T As Form)(f As T) As T
         f.Size = New Size(1366, 768)
         f.Show()
+        Application.DoEvents()
+        f.PerformLayout()
         Application.DoEvents()
         Return f
     End Function
@@ -268,8 +271,11 @@ Public Class V15GestionTests
         Return t
     End Function
 
+    ' El dia de los datos: el de calendario, o el dia laboral del arqueo (antes de las 5 AM es el anterior).
+    Private Shared _dia As Date = Date.Today
+
     Private Shared Function Hoy(Optional dias As Integer = 0) As String
-        Return DateTime.Today.AddDays(dias).ToString("yyyy-MM-dd")
+        Return _dia.AddDays(dias).ToString("yyyy-MM-dd")
     End Function
 
     ' J54: el cajero no ve el boton; el propietario abre la bandeja y ve el doble arqueo del dia en su caja.
@@ -375,6 +381,7 @@ Public Class V15GestionTests
             Assert.Equal(1, historial.Rows.Count)
             Assert.Contains("Cliente pago por transferencia", String.Join("|", historial.Rows(0).Cells.Cast(Of DataGridViewCell).Select(Function(c) Convert.ToString(c.Value))))
             Dim arq = Arqueo()
+            Campo(Of DateTimePicker)(arq, "_dtpFecha").Value = Date.Today
             Assert.Equal(0D, Campo(Of Decimal)(arq, "_tIngresos"))
             Assert.Equal(20000D, Campo(Of Decimal)(arq, "_tTransfer"))
             arq.Dispose()
@@ -404,13 +411,18 @@ Public Class V15GestionTests
         Sql("INSERT INTO clientes (id, nombre, telefono) VALUES (7, 'Juan Perez', '3100000000')")
         VentaEfectivo(20000, "Credito", 7, -2)
         VentaEfectivo(30000, "Credito", 7, -1)
-        Dim frm = Forma(New FrmCreditosV15())
+        ' Desde su entrada en el menu (Financiero > Creditos), embebido en el shell.
+        Dim shell As New VentanaPrincipalV15()
+        shell.Show()
+        Application.DoEvents()
+        Clic(shell, "BtnFinCreditos_Click")
+        Dim frm = Controles(shell).OfType(Of FrmCreditosV15).First()
+        Application.DoEvents()
         Dim saldo = Function() CDec(Valor("SELECT saldo_pendiente FROM cliente_credito_view WHERE cliente_id = 7"))
         Seleccionar(frm, "Nombre", "Juan Perez")
         Dim tabs = Campo(Of TabControl)(frm, "tabDetalle")
         tabs.SelectedTab = Padres(Campo(Of TextBox)(frm, "TxtMonto")).OfType(Of TabPage).First()
         Application.DoEvents()
-        Console.WriteLine("DBGC " & String.Join(" < ", Padres(Campo(Of TextBox)(frm, "TxtMonto")).Select(Function(c) c.GetType().Name & c.Size.ToString() & c.ClientSize.ToString() & If(TypeOf c Is ScrollableControl, CType(c, ScrollableControl).AutoScroll.ToString(), ""))))
         For Each monto In {"60000", "25000", "15000"}
             Campo(Of ComboBox)(frm, "CmbMetodo").SelectedItem = "Efectivo"
             ' Como al teclear: por el ciclo de mensajes (en Mono el relleno de la pestana puede fallar al ajustar su barra).
@@ -434,6 +446,7 @@ Public Class V15GestionTests
             Assert.Equal("anulada", Valor("SELECT estado FROM ventas WHERE id = 2"))
         Finally
             r.Stop()
+            shell.Close() : shell.Dispose()
         End Try
     End Sub
 
@@ -442,11 +455,12 @@ Public Class V15GestionTests
     <Fact>
     Public Sub Arqueo_suma_el_dia_marca_faltante_y_se_guarda_ve_y_borra()
         Preparar()
+        _dia = ArqueoCuadreService.FechaDiaLaboral(Date.Now, 5)
         Sql($"INSERT INTO arqueos (fecha, caja, saldo_final, diferencia) VALUES ('{Hoy(-1)}', 'Caja 1', 100000, -2000)")
         VentaEfectivo(50000)
         Sql("INSERT INTO clientes (id, nombre) VALUES (7, 'Juan')")
         VentaEfectivo(30000, "Credito", 7)
-        Sql("INSERT INTO credito_abono (cliente_id, venta_id, monto, metodo_pago) VALUES (7, 2, 10000, 'Efectivo')")
+        Sql($"INSERT INTO credito_abono (cliente_id, venta_id, monto, metodo_pago, fecha_abono) VALUES (7, 2, 10000, 'Efectivo', '{Hoy()} 12:00:00')")
         Sql($"INSERT INTO egresos (fecha, hora, concepto, total, metodo_pago) VALUES ('{Hoy()}', '11:00', 'Hielo', 5000, 'Caja'), ('{Hoy()}', '11:00', 'Arriendo', 900000, 'Externo')")
         Dim frm = Arqueo()
         Assert.Equal(98000D, Campo(Of Decimal)(frm, "_saldoInicial"))
@@ -466,7 +480,7 @@ Public Class V15GestionTests
         Assert.Equal(-1000D, Campo(Of ArqueoCalculo)(frm, "_ultimoCalculo").Diferencia)
         Entorno.RespuestaDialogos = DialogResult.OK
         Clic(frm, "OnConfirmarClick")
-        Dim a = Sql("SELECT saldo_inicial, total_ingresos, total_egresos, saldo_final, diferencia, caja FROM arqueos WHERE fecha = date('now', 'localtime')").Rows(0)
+        Dim a = Sql($"SELECT saldo_inicial, total_ingresos, total_egresos, saldo_final, diferencia, caja FROM arqueos WHERE fecha = '{Hoy()}'").Rows(0)
         Assert.Equal({"98000", "60000", "5000", "153000", "-1000", "Caja 1"}, a.ItemArray.Select(Function(x) Convert.ToString(x)).ToArray())
         Assert.Equal("1000=2;50000=3", Valor("SELECT group_concat(CAST(denominacion AS INTEGER) || '=' || cantidad, ';') FROM (SELECT * FROM arqueo_billetes ORDER BY denominacion)"))
         Reiniciar()
@@ -475,8 +489,95 @@ Public Class V15GestionTests
         Assert.Equal("FALTANTE", Texto(frm, "_lblSemaforoTitulo"))
         Entorno.RespuestaDialogos = DialogResult.Yes
         Clic(frm, "OnEliminarArqueoClick")
-        Assert.Equal(0L, Valor("SELECT COUNT(*) FROM arqueos WHERE fecha = date('now', 'localtime')"))
+        Assert.Equal(0L, Valor($"SELECT COUNT(*) FROM arqueos WHERE fecha = '{Hoy()}'"))
         Assert.False(Campo(Of Boolean)(frm, "_modoVista"))
+    End Sub
+
+    ' Negocio enlazado (como lo deja el primer arranque) y datos del sustituto del API para el.
+    Private Shared Function Negocio(Optional datos As String = "{}") As JObject
+        For Each kv In {({"Business_Id", "biz_1"}), ({"Webhook_Token", "tok_1"}), ({"API_Url_Produccion", Url})}
+            ConfigurationService.Instance.SetConfigValue(kv(0), kv(1), "String", "")
+        Next
+        Business_Id = "biz_1"
+        Nombre_Empresa = "Negocio Uno"
+        Dim d = JObject.Parse(datos)
+        d("businesses") = JArray.Parse("[{""businessId"":""biz_1"",""webToken"":""tok_1"",""displayName"":""Negocio Uno""}]")
+        Return d
+    End Function
+
+    ' J53: el plan baja del servidor, la colaboradora responde el quiz y su avance llega al servidor.
+    <Fact>
+    Public Sub Capacitacion_baja_el_plan_se_responde_y_el_avance_sube()
+        Preparar()
+        Sql("INSERT INTO usuarios (nombre, activo, documento) VALUES ('Luisa', 'Si', '1010')")
+        Dim d = Negocio("{""capacitacion"":{""biz_1"":{""skills"":[{""code"":""SK1"",""audience"":""colaborador""}]," &
+            """temas"":[{""code"":""T1"",""skill_code"":""SK1"",""categoria"":""caja"",""nombre"":""Caja basica"",""orden"":1,""question_count"":1}]," &
+            """preguntas"":[{""panel_id"":""q-1"",""code"":""P1"",""categoria"":""T1"",""texto"":""Cuanto es 2+2"",""opciones"":[""3"",""4""],""correcta"":1,""explicacion"":""Suma""}]}}}")
+        Using api = Entorno.IniciarApi(d.ToString())
+            Dim frm = Forma(New FrmCapacitacionV15())
+            Assert.True(Esperar(Function() CLng(Valor("SELECT COUNT(*) FROM capacitacion_preguntas")) = 1), String.Join(vbLf, Entorno.Dialogos))
+            Dim cmb = Campo(Of ComboBox)(frm, "CmbColaborador")
+            cmb.SelectedIndex = 0
+            Application.DoEvents()
+            Dim tema = CapacitacionV15Service.ListarTemasConAvance("1010").Single()
+            Llamar(frm, "SeleccionarTema", tema)
+            Llamar(frm, "IniciarQuiz")
+            Controles(frm).OfType(Of Button).First(Function(b) b.Text.StartsWith("B)")).PerformClick()
+            Assert.Equal(1L, Valor("SELECT es_correcta FROM capacitacion_progreso WHERE colaborador_doc = '1010' AND question_code = 'P1'"))
+            ' Se espera bombeando mensajes: la tarea sigue en el hilo de la ventana.
+            Dim drenado = CapacitacionV15Service.DrenarProgresoPendienteAsync()
+            Dim subidos = Function() If(JObject.Parse(File.ReadAllText(api.Archivo))("learningProgress"), New JArray())
+            Assert.True(Esperar(Function() drenado.IsCompleted AndAlso subidos().Count() = 1, 20), CallaviaApiAuthHelper.LastAuthDiagnostic)
+            Dim subido = subidos().Single()
+            Assert.Equal({"1010", "q-1", "True"}, {CStr(subido("userId")), CStr(subido("questionId")), CStr(subido("isCorrect"))})
+            Assert.Equal("enviado", Valor("SELECT sync_estado FROM capacitacion_progreso"))
+        End Using
+    End Sub
+
+    ' J60: los pedidos del panel bajan una vez, se listan con su detalle y se actualiza su estado.
+    <Fact>
+    Public Sub Pedidos_remotos_bajan_una_vez_y_se_actualizan()
+        Preparar()
+        Dim d = Negocio("{""sync"":[{""table"":""ordenes"",""businessId"":""biz_1"",""rowId"":""ord-1"",""data"":{""id"":""ord-1"",""fecha"":""" & Hoy() & """,""hora"":""12:30"",""usuario_panel"":""Web"",""estado"":""nuevo"",""detalle"":[{""nombre_producto"":""Perro"",""cantidad"":2,""precio"":9000}]}}]}")
+        Using api = Entorno.IniciarApi(d.ToString())
+            Dim frm = Forma(New FrmPedidosRemotosV15())
+            For vez = 1 To 2
+                Entorno.Dialogos.Clear()
+                Clic(frm, "BtnSincronizar_Click")
+                Assert.True(Esperar(Function() Entorno.Dialogos.Any(Function(x) x.StartsWith("Sincronizacion"))), String.Join(vbLf, Entorno.Dialogos))
+            Next
+            Assert.Contains("No hay pedidos nuevos", Entorno.Dialogos.Last())
+            Assert.Equal(1L, Valor("SELECT COUNT(*) FROM pedidos WHERE sync_id = 'ord-1'"))
+            Seleccionar(frm, "usuario_panel", "Web")
+            Assert.Contains("Perro", Campo(Of TextBox)(frm, "Txt_Items").Text)
+            Clic(frm, "OnGuardarClick")
+            Campo(Of ComboBox)(frm, "Cmb_Estado").Text = "completado"
+            Campo(Of TextBox)(frm, "Txt_Notas").Text = "Entregado"
+            Clic(frm, "OnGuardarClick")
+            Reiniciar()
+            frm = Forma(New FrmPedidosRemotosV15())
+            Assert.Equal({"completado"}, Columna(Grilla(frm), "estado"))
+            Assert.Equal("Entregado", Valor("SELECT notas FROM pedidos"))
+        End Using
+    End Sub
+
+    ' J61: la conexion se prueba y restaurar trae grupos y colaboradores.
+    <Fact>
+    Public Sub Configuracion_prueba_conexion_y_restaura_grupos_y_colaboradores()
+        Preparar()
+        Dim d = Negocio("{""categorias"":[{""businessId"":""biz_1"",""id"":5,""nombre"":""Barra"",""rol"":""grupo"",""activo"":true}]," &
+            """colaboradores"":[{""businessId"":""biz_1"",""id"":""c-1"",""documento"":""1010"",""nombre_completo"":""Luisa Gomez"",""cargo"":""Cajera"",""estado"":""activo"",""grupoConteoId"":5}]}")
+        Using api = Entorno.IniciarApi(d.ToString())
+            Dim frm = Forma(New FrmConfigDesarrolloV15())
+            Campo(Of TextBox)(frm, "TxtApiUrl").Text = Url
+            Clic(frm, "BtnProbarConexion_Click")
+            Assert.True(Esperar(Function() Campo(Of Label)(frm, "LblConexionStatus").Text.StartsWith("Conexion exitosa")), Campo(Of Label)(frm, "LblConexionStatus").Text)
+            Clic(frm, "BtnSyncColaboradores_Click")
+            Assert.True(Esperar(Function() Campo(Of Button)(frm, "BtnSyncColaboradores").Enabled AndAlso CLng(Valor("SELECT COUNT(*) FROM usuarios")) > 0, 30), String.Join(vbLf, Entorno.Dialogos))
+            Dim u = Sql("SELECT nombre_completo, cargo FROM usuarios WHERE documento = '1010'").Rows(0)
+            Assert.Equal({"Luisa Gomez", "Cajera"}, u.ItemArray.Select(Function(x) Convert.ToString(x)).ToArray())
+            Assert.True(1L = CLng(Valor("SELECT COUNT(*) FROM categorias WHERE nombre = 'Barra' AND rol = 'grupo'")), String.Join(vbLf, Entorno.Dialogos))
+        End Using
     End Sub
 
 End Class

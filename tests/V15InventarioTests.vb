@@ -236,6 +236,22 @@ Public Class V15InventarioTests
         Assert.Contains("Harina", danos(0))
     End Sub
 
+    ' Con Verificacion_Prioritaria el hub no abre hasta que haya un conteo del dia.
+    <Fact>
+    Public Sub Hub_pide_primero_la_verificacion_del_dia_si_es_prioritaria()
+        Preparar()
+        Receta()
+        ConfigurationService.Instance.SetConfigValue("Verificacion_Prioritaria", "Si", "String", "")
+        Dim hub = Forma(New FrmInventarioHubV15())
+        Assert.True(Esperar(Function() hub.IsDisposed))
+        Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("Verificación pendiente"))
+        Sql("INSERT INTO verificacion_inventario (insumo_id, fecha) VALUES (1, date('now','localtime'))")
+        Dim otro = Forma(New FrmInventarioHubV15())
+        Application.DoEvents()
+        Assert.False(otro.IsDisposed)
+        Assert.Equal(2, Grilla(otro).Rows.Count)
+    End Sub
+
     ' Bombea mensajes hasta que se cumpla la condicion (acotado).
     Private Shared Function Esperar(condicion As Func(Of Boolean), Optional segundos As Integer = 20) As Boolean
         Dim limite = DateTime.Now.AddSeconds(segundos)
