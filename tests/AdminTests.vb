@@ -4,7 +4,7 @@ Public Class AdminTests
     Implements IDisposable
 
     Private ReadOnly _colores As Color() = {Color_Fondo, Color_Form, Color_Form_Oscuro, Color_Label}
-    Private ReadOnly _sesion As Object() = {Usuario_Permisos, Usuario}
+    Private ReadOnly _sesion As Object() = {Usuario_Permisos, Usuario, HayConexionInternet}
 
     Private Sub Preparar()
         Entorno.Preparar()
@@ -20,7 +20,7 @@ Public Class AdminTests
         Entorno.Cerrar()
         ' El servicio de datos del contenedor guarda la Ruta de esta prueba: las siguientes lo crean de nuevo.
         DependencyContainer.Instance.Clear()
-        Usuario_Permisos = CType(_sesion(0), DataTable) : Usuario = CStr(_sesion(1))
+        Usuario_Permisos = CType(_sesion(0), DataTable) : Usuario = CStr(_sesion(1)) : HayConexionInternet = CBool(_sesion(2))
         Color_Fondo = _colores(0) : Color_Form = _colores(1) : Color_Form_Oscuro = _colores(2) : Color_Label = _colores(3)
         GetType(CallaviaStyleManager).GetField("_currentTheme", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(CallaviaStyleManager.Instance, TypeDefinitions.CallaviaTema.Azul)
         Entorno.RespuestaDialogos = DialogResult.OK
