@@ -15,24 +15,6 @@ Public Class ArranqueTests
         Entorno.RespuestaDialogos = DialogResult.OK
     End Sub
 
-    Private Shared Function Esperar(condicion As Func(Of Boolean), Optional segundos As Integer = 20) As Boolean
-        Dim limite = DateTime.Now.AddSeconds(segundos)
-        Do Until condicion()
-            If DateTime.Now > limite Then Return False
-            Application.DoEvents()
-            Threading.Thread.Sleep(20)
-        Loop
-        Return True
-    End Function
-
-    Private Shared Function Campo(Of T)(obj As Object, nombre As String) As T
-        Return CType(obj.GetType().GetField(nombre, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(obj), T)
-    End Function
-
-    Private Shared Sub Llamar(obj As Object, metodo As String)
-        obj.GetType().GetMethod(metodo, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(obj, {obj, EventArgs.Empty})
-    End Sub
-
     Private Const Negocio As String = "{""businesses"":[{""installationCode"":""INST-77"",""businessId"":""neg-77"",""displayName"":""Cafe Sol"",""legalName"":""Cafe Sol SAS"",""webToken"":""tok-77"",""isActiveNow"":true}]," &
         """versiones"":{""callavia_desktop"":{""version"":""9.9.9.9"",""stable"":true}}}"
 
@@ -45,13 +27,13 @@ Public Class ArranqueTests
             asistente.Show()
             Dim estado = Campo(Of Label)(asistente, "LblEstado")
             Campo(Of TextBox)(asistente, "TxtBusinessId").Text = "NO-EXISTE"
-            Llamar(asistente, "BtnConectar_Click")
+            Llamar(asistente, "BtnConectar_Click", asistente, EventArgs.Empty)
             Assert.True(Esperar(Function() estado.Text.StartsWith("Código no encontrado")), estado.Text)
 
             Campo(Of TextBox)(asistente, "TxtBusinessId").Text = "INST-77"
-            Llamar(asistente, "BtnConectar_Click")
+            Llamar(asistente, "BtnConectar_Click", asistente, EventArgs.Empty)
             Assert.True(Esperar(Function() Campo(Of Panel)(asistente, "PnlConfirmacion").Visible), estado.Text)
-            Llamar(asistente, "BtnContinuar_Click")
+            Llamar(asistente, "BtnContinuar_Click", asistente, EventArgs.Empty)
             Assert.True(Esperar(Function() ConfigurationService.Instance.GetConfigValue("Business_Id", "") = "neg-77"), estado.Text)
             Assert.Equal("tok-77", ConfigurationService.Instance.GetConfigValue("Webhook_Token", ""))
         End Using

@@ -17,21 +17,13 @@ Public Class CatalogoTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        For Each f In Application.OpenForms.Cast(Of Form).ToList()
-            f.Dispose()
-        Next
-        Entorno.Cerrar()
+        Entorno.Limpiar()
         Inventario_Realizado = "Si"
         Modo_Inventario = "Tradicional"
         Business_Id = Nothing
         Nombre_Empresa = _empresa
         Threading.Thread.CurrentThread.CurrentCulture = _cultura
     End Sub
-
-    Private Shared Function Consulta(base As String, sql As String) As DataTable
-        Instruccion = sql
-        Return Fun_Cargar_Datos_Multiples(base)
-    End Function
 
     Private Shared Function Valor(base As String, sql As String) As Object
         Dim t = Consulta(base, sql)
@@ -45,16 +37,6 @@ Public Class CatalogoTests
             l.AddRange(Hijos(Of T)(c))
         Next
         Return l
-    End Function
-
-    Private Shared Function Boton(raiz As Control, texto As String) As Button
-        Return Hijos(Of Button)(raiz).First(Function(b) b.Text = texto)
-    End Function
-
-    Private Shared Function Forma(Of T As Form)(f As T) As T
-        f.Show()
-        Application.DoEvents()
-        Return f
     End Function
 
     ' J14 + J16: un producto con tres precios y una receta de dos insumos muestra su costo calculado.
@@ -249,14 +231,6 @@ Public Class CatalogoTests
         Assert.Equal(2, frm.Inventario.Rows.Cast(Of DataGridViewRow).Count(Function(f) Not f.IsNewRow))
     End Sub
 
-    Private Shared Sub Esperar(hasta As Func(Of Boolean), Optional segundos As Integer = 15)
-        Dim limite = DateTime.Now.AddSeconds(segundos)
-        Do Until hasta() OrElse DateTime.Now > limite
-            Application.DoEvents()
-            Threading.Thread.Sleep(20)
-        Loop
-    End Sub
-
     ' J30: el conteo hecho en la pagina web (panel) se descarga del API a la columna Verificacion y se confirma.
     <Fact>
     Public Sub Conteo_del_panel_web_se_descarga_y_confirma()
@@ -270,7 +244,7 @@ Public Class CatalogoTests
             Dim frm = Forma(New FrmVerificacion_Inventario())
             Entorno.RespuestaDialogos = DialogResult.OK
             frm.Controls.OfType(Of Button)().First(Function(b) b.Text = "Descargar conteo del panel").PerformClick()
-            Esperar(Function() Entorno.Dialogos.Any(Function(d) d.Contains("Conteo aplicado") OrElse d.Contains("Error") OrElse d.Contains("No se pudo")))
+            Esperar(Function() Entorno.Dialogos.Any(Function(d) d.Contains("Conteo aplicado") OrElse d.Contains("Error") OrElse d.Contains("No se pudo")), 15)
             Assert.True(Entorno.Dialogos.Any(Function(d) d.Contains("Items aplicados: 2")), String.Join(vbLf, Entorno.Dialogos))
             Dim harina = frm.Inventario.Rows.Cast(Of DataGridViewRow).First(Function(f) CStr(f.Cells("Insumo").Value) = "Harina")
             Assert.Equal("8", Convert.ToString(harina.Cells("Verificacion").Value))

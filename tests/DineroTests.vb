@@ -21,17 +21,9 @@ Public Class DineroTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        For Each f In Application.OpenForms.Cast(Of Form).ToList()
-            f.Dispose()
-        Next
-        Entorno.Cerrar()
+        Entorno.Limpiar()
         Threading.Thread.CurrentThread.CurrentCulture = _cultura
     End Sub
-
-    Private Shared Function Consulta(base As String, sql As String) As DataTable
-        Instruccion = sql
-        Return Fun_Cargar_Datos_Multiples(base)
-    End Function
 
     Private Shared Function Valor(base As String, sql As String) As Object
         Dim t = Consulta(base, sql)
@@ -54,14 +46,6 @@ Public Class DineroTests
     ' Los manejadores privados de un formulario corren al dispararse su evento (Leave, ...).
     Private Shared Sub Disparar(control As Control, evento As String)
         GetType(Control).GetMethod("On" & evento, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(control, {EventArgs.Empty})
-    End Sub
-
-    Private Shared Sub Esperar(condicion As Func(Of Boolean), Optional segundos As Integer = 15)
-        Dim limite = DateTime.Now.AddSeconds(segundos)
-        Do Until condicion() OrElse DateTime.Now > limite
-            Application.DoEvents()
-            Threading.Thread.Sleep(50)
-        Loop
     End Sub
 
     Private Shared Function Fila(grid As DataGridView, columna As String, valor As Object) As DataGridViewRow
@@ -265,7 +249,7 @@ Public Class DineroTests
             Dim fila = Consulta("Registros", "SELECT Saldo_Inicial, Ingresos, Egresos, Saldo, Diferencia, Usuario FROM Arqueo").Rows(0)
             Assert.Equal({100000D, 22000D, 5000D, 116000D, -1000D}, {CDec(fila(0)), CDec(fila(1)), CDec(fila(2)), CDec(fila(3)), CDec(fila(4))})
             Assert.Equal("Administrador", fila(5))
-            Esperar(Function() Entorno.Dialogos.Any(Function(d) d.Contains("Arqueo enviado") OrElse d.Contains("Error")))
+            Esperar(Function() Entorno.Dialogos.Any(Function(d) d.Contains("Arqueo enviado") OrElse d.Contains("Error")), 15)
             Assert.True(Entorno.Dialogos.Any(Function(d) d.Contains("Arqueo enviado exitosamente")), String.Join(vbLf, Entorno.Dialogos))
             Dim subido = Newtonsoft.Json.Linq.JObject.Parse(File.ReadAllText(api.Archivo))("arqueos")(0)
             Assert.Equal(22000D, CDec(subido("Ingresos")))

@@ -173,4 +173,112 @@ Public Module Entorno
         Return String.Join(" ", campos.Concat(Textos(f)))
     End Function
 
+    ' Ayudas comunes de las pruebas.
+    Public Sub Limpiar()
+        For Each f In System.Windows.Forms.Application.OpenForms.Cast(Of Form).ToList()
+            f.Dispose()
+        Next
+        Cerrar()
+    End Sub
+
+    ' Bombea mensajes hasta que se cumpla la condicion (acotado).
+    Public Function Esperar(condicion As Func(Of Boolean), Optional segundos As Integer = 20) As Boolean
+        Dim limite = DateTime.Now.AddSeconds(segundos)
+        Do Until condicion()
+            If DateTime.Now > limite Then Return False
+            System.Windows.Forms.Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop
+        Return True
+    End Function
+
+    ' Campo privado por reflexion, en el tipo o sus bases; los campos WithEvents de VB guardan el control en "_Nombre".
+    Public Function Campo(Of T)(obj As Object, nombre As String) As T
+        Dim tipo = obj.GetType()
+        Do Until tipo Is Nothing
+            Dim f = If(tipo.GetField(nombre, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.DeclaredOnly),
+                       tipo.GetField("_" & nombre, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.DeclaredOnly))
+            If f IsNot Nothing Then Return CType(f.GetValue(obj), T)
+            tipo = tipo.BaseType
+        Loop
+        Throw New MissingFieldException(nombre)
+    End Function
+
+    Public Function Llamar(obj As Object, metodo As String, ParamArray args As Object()) As Object
+        Dim tipo = obj.GetType()
+        Do Until tipo Is Nothing
+            Dim m = tipo.GetMethod(metodo, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.DeclaredOnly)
+            If m IsNot Nothing Then Return m.Invoke(obj, args)
+            tipo = tipo.BaseType
+        Loop
+        Throw New MissingMethodException(metodo)
+    End Function
+
+    Public Sub Clic(frm As Object, manejador As String)
+        Llamar(frm, manejador, Nothing, EventArgs.Empty)
+        System.Windows.Forms.Application.DoEvents()
+    End Sub
+
+    Public Function Forma(Of T As Form)(f As T) As T
+        f.Show()
+        System.Windows.Forms.Application.DoEvents()
+        Return f
+    End Function
+
+    Public Function Controles(raiz As Control) As IEnumerable(Of Control)
+        Return raiz.Controls.Cast(Of Control).SelectMany(Function(c) {c}.Concat(Controles(c)))
+    End Function
+
+    Public Function Boton(raiz As Control, texto As String) As Button
+        Return Controles(raiz).OfType(Of Button).First(Function(b) b.Text = texto)
+    End Function
+
+    ' La lista de cada pantalla V1.5 (ListaItems de FrmBaseListadoVisual).
+    Public Function Grilla(f As Form) As DataGridView
+        Return Campo(Of DataGridView)(f, "ListaItems")
+    End Function
+
+    Public Sub Seleccionar(f As Form, columna As String, valor As String)
+        Dim g = Grilla(f)
+        Dim fila = g.Rows.Cast(Of DataGridViewRow).FirstOrDefault(Function(r) Convert.ToString(r.Cells(columna).Value) = valor)
+        Assert.True(fila IsNot Nothing, $"{valor} no esta en {columna}: " & String.Join(",", g.Columns.Cast(Of DataGridViewColumn).Select(Function(c) c.Name)) & " / " &
+                    String.Join("|", g.Rows.Cast(Of DataGridViewRow).SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell)).Select(Function(c) Convert.ToString(c.Value))) &
+                    " / " & String.Join(vbLf, Dialogos))
+        g.CurrentCell = fila.Cells.Cast(Of DataGridViewCell).First(Function(c) c.Visible)
+        System.Windows.Forms.Application.DoEvents()
+    End Sub
+
+    ' Base SQLite (callavia.db) de la carpeta de la prueba.
+    Public Function Sql(consulta As String) As DataTable
+        Using c As New System.Data.SQLite.SQLiteConnection("Data Source=" & Path.Combine(Ruta.TrimEnd("\"c), "callavia.db") & ";Version=3;")
+            c.Open()
+            Dim t As New DataTable()
+            Using cmd As New System.Data.SQLite.SQLiteCommand(consulta, c), r = cmd.ExecuteReader()
+                t.Load(r)
+            End Using
+            Return t
+        End Using
+    End Function
+
+    Public Function Valor(consulta As String) As Object
+        Dim t = Sql(consulta)
+        Return If(t.Rows.Count = 0, Nothing, t.Rows(0)(0))
+    End Function
+
+    ' Access (Datos, Registros, Config) por las funciones del programa.
+    Public Function Consulta(base As String, sql As String) As DataTable
+        Instruccion = sql
+        Return Fun_Cargar_Datos_Multiples(base)
+    End Function
+
+    Public Sub Ejecutar(base As String, sql As String)
+        Instruccion = sql
+        Fun_Ejecutar_Consulta(base)
+    End Sub
+
+    ' Lanza el evento como lo haria el usuario (OnLeave, OnKeyPress, OnClick...), con todos sus manejadores.
+    Public Sub Disparar(control As Control, metodo As String, e As EventArgs)
+        control.GetType().GetMethod(metodo, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance, Nothing, {e.GetType()}, Nothing).Invoke(control, {e})
+    End Sub
+
 End Module

@@ -23,20 +23,11 @@ Public Class ImpresionTests
         Llenar_Cmb_Productos()
     End Sub
 
-    Private Shared Sub Ejecutar(base As String, sql As String)
-        Instruccion = sql
-        Fun_Ejecutar_Consulta(base)
-    End Sub
-
     Private Shared Function Valor(base As String, sql As String) As String
         Instruccion = sql
         Dim t = Fun_Cargar_Datos_Multiples(base)
         Return If(t.Rows.Count = 0, "", String.Join("|", t.Rows(0).ItemArray))
     End Function
-
-    Private Shared Sub Disparar(control As Control, metodo As String, e As EventArgs)
-        control.GetType().GetMethod(metodo, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance, Nothing, {e.GetType()}, Nothing).Invoke(control, {e})
-    End Sub
 
     ' Una mesa con su pedido, tomado como lo toma el usuario, lista para cobrar en efectivo.
     Private Shared Function MesaConPedido(nombre As String) As FrmVentas
@@ -283,10 +274,6 @@ Public Class ImpresionTests
             Entorno.Cerrar()
         End Try
     End Sub
-
-    Private Shared Function Llamar(obj As Object, metodo As String, ParamArray args As Object()) As Object
-        Return obj.GetType().GetMethod(metodo, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(obj, args)
-    End Function
 
     Private Shared Sub PrepararV15()
         Entorno.Preparar()

@@ -4,10 +4,7 @@ Public Class ModalTests
     Implements IDisposable
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        For Each f In Application.OpenForms.Cast(Of Form).ToList()
-            f.Dispose()
-        Next
-        Entorno.Cerrar()
+        Entorno.Limpiar()
     End Sub
 
     ' Anular una factura abre FrmApertura_Cajon; su boton Cerrar cancela y devuelve FrmIngresos utilizable.

@@ -34,27 +34,8 @@ Public Class SyncTests
         End Using
     End Function
 
-    Private Shared Function Esperar(condicion As Func(Of Boolean), Optional segundos As Integer = 10) As Boolean
-        Dim limite = DateTime.Now.AddSeconds(segundos)
-        Do Until condicion()
-            If DateTime.Now > limite Then Return False
-            System.Windows.Forms.Application.DoEvents()
-            Threading.Thread.Sleep(100)
-        Loop
-        Return True
-    End Function
-
-    ' La lista de cada pantalla V1.5 (ListaItems de FrmBaseListadoVisual).
-    Private Shared Function Grilla(f As Form) As DataGridView
-        Return CType(GetType(FrmBaseListadoVisual).GetField("ListaItems", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f), DataGridView)
-    End Function
-
     Private Shared Function Textos(g As DataGridView) As String
         Return String.Join("|", g.Rows.Cast(Of DataGridViewRow).SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell)).Select(Function(c) Convert.ToString(c.Value)))
-    End Function
-
-    Private Shared Function Llamar(obj As Object, metodo As String, ParamArray args As Object()) As Object
-        Return obj.GetType().GetMethod(metodo, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(obj, args)
     End Function
 
     Private Shared Function Embebido(Of T As Form)(shell As Control) As T
@@ -90,20 +71,20 @@ Public Class SyncTests
                 Llamar(shell, "BtnFinEgresos_Click", Nothing, EventArgs.Empty)
                 Dim egresos = Embebido(Of FrmEgresosV15)(shell)
                 Dim acusados = Function() JObject.Parse(File.ReadAllText(api.Archivo))("inbox").All(Function(x) x("acked_at") IsNot Nothing)
-                Assert.True(Esperar(acusados), sync.LastError & String.Join(vbLf, Entorno.Dialogos))
-                Assert.True(Esperar(Function() Textos(Grilla(egresos)).Contains("Compra plaza remota")), Textos(Grilla(egresos)))
+                Assert.True(Esperar(acusados, 10), sync.LastError & String.Join(vbLf, Entorno.Dialogos))
+                Assert.True(Esperar(Function() Textos(Grilla(egresos)).Contains("Compra plaza remota"), 10), Textos(Grilla(egresos)))
                 ' El siguiente sondeo no duplica nada aunque el servidor vuelva a servir lo mismo.
                 Dim otra = JObject.Parse(File.ReadAllText(api.Archivo))
                 For Each x In otra("inbox") : x("acked_at").Parent.Remove() : x("created_at") = "2030-01-01T00:00:00Z" : Next
                 File.WriteAllText(api.Archivo, otra.ToString())
-                Assert.True(Esperar(acusados))
+                Assert.True(Esperar(acusados, 10))
                 Assert.Equal(1L, Escalar("SELECT COUNT(*) FROM egresos WHERE sync_id = 'eg-1'"))
                 Assert.Equal(2L, Escalar("SELECT COUNT(*) FROM egreso_items i JOIN egresos e ON e.id = i.egreso_id WHERE e.sync_id = 'eg-1'"))
                 Assert.Equal(1L, Escalar("SELECT COUNT(*) FROM movimientos_inventario WHERE sync_id = 'mv-1'"))
                 Assert.Equal({"eg-1", "mv-1", "eg-1", "mv-1"}, recibidos.ToArray())
                 Llamar(shell, "BtnInvMovimientos_Click", Nothing, EventArgs.Empty)
                 Dim movs = Embebido(Of FrmMovInventarioV15)(shell)
-                Assert.True(Esperar(Function() Textos(Grilla(movs)).Contains("Tomate Chonto")), Textos(Grilla(movs)))
+                Assert.True(Esperar(Function() Textos(Grilla(movs)).Contains("Tomate Chonto"), 10), Textos(Grilla(movs)))
             Finally
                 RemoveHandler sync.EgresoRecibido, alEgreso
                 RemoveHandler sync.MovInventarioRecibido, alMov

@@ -20,11 +20,8 @@ Public Class V15GestionTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        For Each f In Application.OpenForms.Cast(Of Form).ToList()
-            f.Dispose()
-        Next
+        Entorno.Limpiar()
         Entorno.RespuestaDialogos = DialogResult.OK
-        Entorno.Cerrar()
     End Sub
 
     ' Un reinicio del programa: los formularios se cierran y el servicio de datos se abre de nuevo.
@@ -33,48 +30,6 @@ Public Class V15GestionTests
             f.Dispose()
         Next
         V15DataServiceFactory.Reset()
-    End Sub
-
-    Private Shared Function Sql(consulta As String) As DataTable
-        Using c As New SQLiteConnection("Data Source=" & Path.Combine(Ruta.TrimEnd("\"c), "callavia.db") & ";Version=3;")
-            c.Open()
-            Dim t As New DataTable()
-            Using cmd As New SQLiteCommand(consulta, c), r = cmd.ExecuteReader()
-                t.Load(r)
-            End Using
-            Return t
-        End Using
-    End Function
-
-    Private Shared Function Valor(consulta As String) As Object
-        Dim t = Sql(consulta)
-        Return If(t.Rows.Count = 0, Nothing, t.Rows(0)(0))
-    End Function
-
-    Private Shared Function Campo(Of T)(obj As Object, nombre As String) As T
-        Dim tipo = obj.GetType()
-        Do Until tipo Is Nothing
-            Dim f = If(tipo.GetField(nombre, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.DeclaredOnly),
-                       tipo.GetField("_" & nombre, BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.DeclaredOnly))
-            If f IsNot Nothing Then Return CType(f.GetValue(obj), T)
-            tipo = tipo.BaseType
-        Loop
-        Throw New MissingFieldException(nombre)
-    End Function
-
-    Private Shared Function Llamar(obj As Object, metodo As String, ParamArray args As Object()) As Object
-        Dim tipo = obj.GetType()
-        Do Until tipo Is Nothing
-            Dim m = tipo.GetMethod(metodo, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.DeclaredOnly)
-            If m IsNot Nothing Then Return m.Invoke(obj, args)
-            tipo = tipo.BaseType
-        Loop
-        Throw New MissingMethodException(metodo)
-    End Function
-
-    Private Shared Sub Clic(frm As Object, manejador As String)
-        Llamar(frm, manejador, Nothing, EventArgs.Empty)
-        Application.DoEvents()
     End Sub
 
     ' Del tamano que tiene embebido en el shell.
@@ -87,39 +42,12 @@ Public Class V15GestionTests
         Return f
     End Function
 
-    Private Shared Function Grilla(f As Form) As DataGridView
-        Return Campo(Of DataGridView)(f, "ListaItems")
-    End Function
-
     Private Shared Function Columna(g As DataGridView, nombre As String) As String()
         Return g.Rows.Cast(Of DataGridViewRow).Select(Function(r) Convert.ToString(r.Cells(nombre).Value)).ToArray()
     End Function
 
-    Private Shared Sub Seleccionar(f As Form, columna As String, valor As String)
-        Dim g = Grilla(f)
-        Dim fila = g.Rows.Cast(Of DataGridViewRow).FirstOrDefault(Function(r) Convert.ToString(r.Cells(columna).Value) = valor)
-        Assert.True(fila IsNot Nothing, $"{valor} no esta en {columna}: " & String.Join(",", g.Columns.Cast(Of DataGridViewColumn).Select(Function(c) c.Name)) & " / " &
-                    String.Join("|", g.Rows.Cast(Of DataGridViewRow).SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell)).Select(Function(c) Convert.ToString(c.Value))))
-        g.CurrentCell = fila.Cells.Cast(Of DataGridViewCell).First(Function(c) c.Visible)
-        Application.DoEvents()
-    End Sub
-
-    Private Shared Function Esperar(condicion As Func(Of Boolean), Optional segundos As Integer = 15) As Boolean
-        Dim limite = DateTime.Now.AddSeconds(segundos)
-        Do Until condicion()
-            If DateTime.Now > limite Then Return False
-            Application.DoEvents()
-            Threading.Thread.Sleep(50)
-        Loop
-        Return True
-    End Function
-
     Private Shared Function Padres(c As Control) As IEnumerable(Of Control)
         Return If(c.Parent Is Nothing, {}, {c.Parent}.Concat(Padres(c.Parent)))
-    End Function
-
-    Private Shared Function Controles(raiz As Control) As IEnumerable(Of Control)
-        Return raiz.Controls.Cast(Of Control).SelectMany(Function(c) {c}.Concat(Controles(c)))
     End Function
 
     ' J50: un usuario nuevo con su rol y un permiso quitado queda tras reiniciar; se edita y se borra.
@@ -298,7 +226,7 @@ Public Class V15GestionTests
             Assert.True(boton.Visible)
             Clic(shell, "BtnGesNotificaciones_Click")
             Dim frm = Controles(shell).OfType(Of FrmNotificacionesV15).First()
-            Assert.True(Esperar(Function() Grilla(frm).Rows.Count > 0 AndAlso Grilla(frm).Visible))
+            Assert.True(Esperar(Function() Grilla(frm).Rows.Count > 0 AndAlso Grilla(frm).Visible, 15))
             Assert.Equal({"2 arqueos en Caja 1"}, Columna(Grilla(frm), "Alerta"))
             Assert.Contains("Ana", Columna(Grilla(frm), "Detalle")(0))
         Finally
@@ -515,7 +443,7 @@ Public Class V15GestionTests
             """preguntas"":[{""panel_id"":""q-1"",""code"":""P1"",""categoria"":""T1"",""texto"":""Cuanto es 2+2"",""opciones"":[""3"",""4""],""correcta"":1,""explicacion"":""Suma""}]}}}")
         Using api = Entorno.IniciarApi(d.ToString())
             Dim frm = Forma(New FrmCapacitacionV15())
-            Assert.True(Esperar(Function() CLng(Valor("SELECT COUNT(*) FROM capacitacion_preguntas")) = 1), String.Join(vbLf, Entorno.Dialogos))
+            Assert.True(Esperar(Function() CLng(Valor("SELECT COUNT(*) FROM capacitacion_preguntas")) = 1, 15), String.Join(vbLf, Entorno.Dialogos))
             Dim cmb = Campo(Of ComboBox)(frm, "CmbColaborador")
             cmb.SelectedIndex = 0
             Application.DoEvents()
@@ -544,7 +472,7 @@ Public Class V15GestionTests
             For vez = 1 To 2
                 Entorno.Dialogos.Clear()
                 Clic(frm, "BtnSincronizar_Click")
-                Assert.True(Esperar(Function() Entorno.Dialogos.Any(Function(x) x.StartsWith("Sincronizacion"))), String.Join(vbLf, Entorno.Dialogos))
+                Assert.True(Esperar(Function() Entorno.Dialogos.Any(Function(x) x.StartsWith("Sincronizacion")), 15), String.Join(vbLf, Entorno.Dialogos))
             Next
             Assert.Contains("No hay pedidos nuevos", Entorno.Dialogos.Last())
             Assert.Equal(1L, Valor("SELECT COUNT(*) FROM pedidos WHERE sync_id = 'ord-1'"))
@@ -571,7 +499,7 @@ Public Class V15GestionTests
             Dim frm = Forma(New FrmConfigDesarrolloV15())
             Campo(Of TextBox)(frm, "TxtApiUrl").Text = Url
             Clic(frm, "BtnProbarConexion_Click")
-            Assert.True(Esperar(Function() Campo(Of Label)(frm, "LblConexionStatus").Text.StartsWith("Conexion exitosa")), Campo(Of Label)(frm, "LblConexionStatus").Text)
+            Assert.True(Esperar(Function() Campo(Of Label)(frm, "LblConexionStatus").Text.StartsWith("Conexion exitosa"), 15), Campo(Of Label)(frm, "LblConexionStatus").Text)
             Clic(frm, "BtnSyncColaboradores_Click")
             Assert.True(Esperar(Function() Campo(Of Button)(frm, "BtnSyncColaboradores").Enabled AndAlso CLng(Valor("SELECT COUNT(*) FROM usuarios")) > 0, 30), String.Join(vbLf, Entorno.Dialogos))
             Dim u = Sql("SELECT nombre_completo, cargo FROM usuarios WHERE documento = '1010'").Rows(0)

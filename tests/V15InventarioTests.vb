@@ -24,65 +24,6 @@ Public Class V15InventarioTests
         Entorno.Cerrar()
     End Sub
 
-    Private Shared Function Sql(consulta As String) As DataTable
-        Using c As New SQLiteConnection("Data Source=" & Path.Combine(Ruta.TrimEnd("\"c), "callavia.db") & ";Version=3;")
-            c.Open()
-            Dim t As New DataTable()
-            Using cmd As New SQLiteCommand(consulta, c), r = cmd.ExecuteReader()
-                t.Load(r)
-            End Using
-            Return t
-        End Using
-    End Function
-
-    Private Shared Function Valor(consulta As String) As Object
-        Dim t = Sql(consulta)
-        Return If(t.Rows.Count = 0, Nothing, t.Rows(0)(0))
-    End Function
-
-    Private Shared Function Campo(Of T)(obj As Object, nombre As String) As T
-        Dim tipo = obj.GetType()
-        Do Until tipo Is Nothing
-            Dim f = If(tipo.GetField(nombre, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance),
-                       tipo.GetField("_" & nombre, BindingFlags.NonPublic Or BindingFlags.Instance))
-            If f IsNot Nothing Then Return CType(f.GetValue(obj), T)
-            tipo = tipo.BaseType
-        Loop
-        Throw New MissingFieldException(nombre)
-    End Function
-
-    Private Shared Function Llamar(obj As Object, metodo As String, ParamArray args As Object()) As Object
-        Dim tipo = obj.GetType()
-        Do Until tipo Is Nothing
-            Dim m = tipo.GetMethod(metodo, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.DeclaredOnly)
-            If m IsNot Nothing Then Return m.Invoke(obj, args)
-            tipo = tipo.BaseType
-        Loop
-        Throw New MissingMethodException(metodo)
-    End Function
-
-    Private Shared Sub Clic(frm As Form, manejador As String)
-        Llamar(frm, manejador, Nothing, EventArgs.Empty)
-        Application.DoEvents()
-    End Sub
-
-    Private Shared Function Forma(Of T As Form)(f As T) As T
-        f.Show()
-        Application.DoEvents()
-        Return f
-    End Function
-
-    Private Shared Function Grilla(f As Form) As DataGridView
-        Return Campo(Of DataGridView)(f, "ListaItems")
-    End Function
-
-    Private Shared Sub Seleccionar(f As Form, columna As String, valor As String)
-        Dim g = Grilla(f)
-        Dim fila = g.Rows.Cast(Of DataGridViewRow).First(Function(r) Convert.ToString(r.Cells(columna).Value) = valor)
-        g.CurrentCell = fila.Cells.Cast(Of DataGridViewCell).First(Function(c) c.Visible)
-        Application.DoEvents()
-    End Sub
-
     ' J43: un producto con inventario directo crea su insumo y su receta 1:1, y guarda seccion, categorias y grupo.
     <Fact>
     Public Sub Producto_con_inventario_directo_crea_su_insumo_y_su_clasificacion()
@@ -251,17 +192,6 @@ Public Class V15InventarioTests
         Assert.False(otro.IsDisposed)
         Assert.Equal(2, Grilla(otro).Rows.Count)
     End Sub
-
-    ' Bombea mensajes hasta que se cumpla la condicion (acotado).
-    Private Shared Function Esperar(condicion As Func(Of Boolean), Optional segundos As Integer = 20) As Boolean
-        Dim limite = DateTime.Now.AddSeconds(segundos)
-        Do Until condicion()
-            If DateTime.Now > limite Then Return False
-            Application.DoEvents()
-            Threading.Thread.Sleep(20)
-        Loop
-        Return True
-    End Function
 
     Private Shared Function Celda(g As DataGridView, columnaClave As String, clave As String, columna As String) As String
         Dim fila = g.Rows.Cast(Of DataGridViewRow).FirstOrDefault(Function(r) Convert.ToString(r.Cells(columnaClave).Value) = clave)

@@ -34,35 +34,6 @@ Public Class V15VentasTests
         Return If(t.Rows.Count = 0, Nothing, t.Rows(0)(0))
     End Function
 
-    ' Bombea mensajes hasta que se cumpla la condicion (acotado).
-    Private Shared Function Esperar(condicion As Func(Of Boolean), Optional segundos As Integer = 30) As Boolean
-        Dim limite = DateTime.Now.AddSeconds(segundos)
-        Do Until condicion()
-            If DateTime.Now > limite Then Return False
-            Application.DoEvents()
-            Threading.Thread.Sleep(20)
-        Loop
-        Return True
-    End Function
-
-    Private Shared Function Campo(Of T)(obj As Object, nombre As String) As T
-        ' Los campos WithEvents de VB guardan el control en "_Nombre".
-        Dim f = If(obj.GetType().GetField(nombre, BindingFlags.NonPublic Or BindingFlags.Instance), obj.GetType().GetField("_" & nombre, BindingFlags.NonPublic Or BindingFlags.Instance))
-        Return CType(f.GetValue(obj), T)
-    End Function
-
-    Private Shared Function Llamar(obj As Object, metodo As String, ParamArray args As Object()) As Object
-        Return obj.GetType().GetMethod(metodo, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(obj, args)
-    End Function
-
-    Private Shared Function Controles(raiz As Control) As IEnumerable(Of Control)
-        Return raiz.Controls.Cast(Of Control).SelectMany(Function(c) {c}.Concat(Controles(c)))
-    End Function
-
-    Private Shared Function Boton(raiz As Control, texto As String) As Button
-        Return Controles(raiz).OfType(Of Button).First(Function(b) b.Text = texto)
-    End Function
-
     ' Entra por el dialogo de sesion abierto (modal): elige el usuario y prueba cada clave en orden (PIN por el
     ' teclado, o contrasena), guardando el aviso que deja cada intento.
     Private Shared Function ConducirLogin(nombre As String, claves As String(), avisos As List(Of String), porPin As Boolean) As Timer
@@ -112,7 +83,7 @@ Public Class V15VentasTests
         Dim shell As New VentanaPrincipalV15()
         Try
             shell.Show()
-            Assert.True(Esperar(Function() Controles(shell).OfType(Of FrmPlanoSalonV15).Any()), String.Join(vbLf, avisos.Concat(Entorno.Dialogos)))
+            Assert.True(Esperar(Function() Controles(shell).OfType(Of FrmPlanoSalonV15).Any(), 30), String.Join(vbLf, avisos.Concat(Entorno.Dialogos)))
         Finally
             conductor.Stop()
             shell.Close() : shell.Dispose()
@@ -147,7 +118,7 @@ Public Class V15VentasTests
         Assert.True(Esperar(Function()
                                 frm = Controles(shell).OfType(Of T).FirstOrDefault(Function(f) Not f.IsDisposed)
                                 Return frm IsNot Nothing
-                            End Function), String.Join(vbLf, Entorno.Dialogos))
+                            End Function, 30), String.Join(vbLf, Entorno.Dialogos))
         Return frm
     End Function
 

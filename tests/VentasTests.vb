@@ -28,22 +28,12 @@ Public Class VentasTests
         Llenar_Cmb_Productos()
     End Sub
 
-    Private Shared Sub Ejecutar(base As String, sql As String)
-        Instruccion = sql
-        Fun_Ejecutar_Consulta(base)
-    End Sub
-
     ' La primera fila de la consulta, con sus columnas separadas por "|".
     Private Shared Function Valor(base As String, sql As String) As String
         Instruccion = sql
         Dim t = Fun_Cargar_Datos_Multiples(base)
         Return If(t.Rows.Count = 0, "", String.Join("|", t.Rows(0).ItemArray))
     End Function
-
-    ' Lanza el evento como lo haria el usuario (OnLeave, OnKeyPress, OnClick...), con todos sus manejadores.
-    Private Shared Sub Disparar(control As Control, metodo As String, e As EventArgs)
-        control.GetType().GetMethod(metodo, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {e.GetType()}, Nothing).Invoke(control, {e})
-    End Sub
 
     ' La ventana principal del programa (su instancia por defecto, la que leen los formularios).
     Private Shared Function Principal() As Ventana_Principal
