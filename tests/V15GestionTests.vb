@@ -32,9 +32,14 @@ Public Class V15GestionTests
         V15DataServiceFactory.Reset()
     End Sub
 
-    ' Del tamano que tiene embebido en el shell.
+    ' Como lo abre el shell: embebido en una ventana, sin borde y del tamano que tiene alli.
     Private Shared Function Forma(Of T As Form)(f As T) As T
-        f.Size = New Size(1366, 768)
+        Dim ventana As New Form With {.Size = New Size(1366, 768)}
+        f.TopLevel = False
+        f.FormBorderStyle = FormBorderStyle.None
+        f.Dock = DockStyle.Fill
+        ventana.Controls.Add(f)
+        ventana.Show()
         f.Show()
         Application.DoEvents()
         f.PerformLayout()

@@ -392,8 +392,10 @@ Module ApiServer
         Return CType(Parse(File.ReadAllText(_archivo, Encoding.UTF8)), JObject)
     End Function
 
+    ' Se escribe aparte y se reemplaza de una vez: quien lee el archivo nunca lo ve a medio escribir.
     Private Sub Guardar(d As JObject)
-        File.WriteAllText(_archivo, d.ToString(Formatting.Indented), New UTF8Encoding(False))
+        File.WriteAllText(_archivo & ".tmp", d.ToString(Formatting.Indented), New UTF8Encoding(False))
+        If File.Exists(_archivo) Then File.Replace(_archivo & ".tmp", _archivo, Nothing) Else File.Move(_archivo & ".tmp", _archivo)
     End Sub
 
     Private Function Lista(d As JObject, nombre As String) As JArray
