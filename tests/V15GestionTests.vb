@@ -513,4 +513,21 @@ Public Class V15GestionTests
         End Using
     End Sub
 
+    ' J61: los modulos guardados siguen marcados tras un reinicio.
+    <Fact>
+    Public Sub Configuracion_guarda_los_modulos_y_los_lee_tras_reiniciar()
+        Preparar()
+        Dim frm = Forma(New FrmConfigDesarrolloV15())
+        Campo(Of CheckBox)(frm, "ChkModuloAlquiler").Checked = True
+        Campo(Of ComboBox)(frm, "CmbModoVenta").SelectedItem = "Solo Mostrador"
+        Campo(Of NumericUpDown)(frm, "NudLimiteImpresion").Value = 30
+        Campo(Of Button)(frm, "BtnGuardar").PerformClick()
+        Assert.StartsWith("Config Desarrollo V1.5: Configuracion guardada", Entorno.Dialogos.Last())
+        Reiniciar()
+        frm = Forma(New FrmConfigDesarrolloV15())
+        Assert.True(Campo(Of CheckBox)(frm, "ChkModuloAlquiler").Checked)
+        Assert.Equal("Solo Mostrador", Campo(Of ComboBox)(frm, "CmbModoVenta").SelectedItem)
+        Assert.Equal(30D, Campo(Of NumericUpDown)(frm, "NudLimiteImpresion").Value)
+    End Sub
+
 End Class
