@@ -26,25 +26,6 @@ Public Class AdminTests
         Entorno.RespuestaDialogos = DialogResult.OK
     End Sub
 
-    Private Shared Sub Esperar(condicion As Func(Of Boolean), Optional segundos As Integer = 10)
-        Dim limite = DateTime.Now.AddSeconds(segundos)
-        Do Until condicion() OrElse DateTime.Now > limite
-            Application.DoEvents()
-            Threading.Thread.Sleep(50)
-        Loop
-    End Sub
-
-    Private Shared Function Valor(base As String, sql As String) As Object
-        Instruccion = sql
-        Dim t = Fun_Cargar_Datos_Multiples(base)
-        Return If(t.Rows.Count = 0, Nothing, t.Rows(0)(0))
-    End Function
-
-    ' Los manejadores privados de un control corren al dispararse su evento (DoubleClick, ...).
-    Private Shared Sub Disparar(control As Control, evento As String)
-        GetType(Control).GetMethod("On" & evento, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(control, {EventArgs.Empty})
-    End Sub
-
     Private Shared Function Tarjeta(frm As FrmUsuarios, nombre As String) As UserCard
         Return frm.flpUsersList.Controls.OfType(Of UserCard).First(Function(c) c.UserName = nombre)
     End Function
@@ -108,11 +89,6 @@ Public Class AdminTests
         Assert.DoesNotContain(frm.flpUsersList.Controls.OfType(Of UserCard), Function(c) c.UserName = "Lucia")
     End Sub
 
-    ' Lanza el evento como lo haria el usuario (OnLeave, OnSelectionChangeCommitted, ...).
-    Private Shared Sub Evento(control As Control, metodo As String)
-        control.GetType().GetMethod(metodo, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance, Nothing, {GetType(EventArgs)}, Nothing).Invoke(control, {EventArgs.Empty})
-    End Sub
-
     ' Visible propio del control (el de Mono tambien mira al padre, que aqui no se muestra).
     Private Shared Function Marcado(control As Control) As Boolean
         Return CBool(GetType(Control).GetField("is_visible", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(control))
@@ -138,7 +114,7 @@ Public Class AdminTests
                                                              Dim a = DirectCast(f, FrmConfiguracion_Avanzada)
                                                              a.Rdb_Venta_Uni_Act.Checked = True
                                                              a.Cmb_Precios.Text = "3"
-                                                             Evento(a.Cmb_Precios, "OnLeave")
+                                                             Disparar(a.Cmb_Precios, "Leave")
                                                              a.Cerrar.PerformClick()
                                                          End Sub
         frm.Avanzada.PerformClick()
@@ -146,13 +122,13 @@ Public Class AdminTests
         frm.Enabled = True
 
         frm.Cmb_Tema_Callavia.SelectedIndex = CInt(TypeDefinitions.CallaviaTema.Verde)
-        Evento(frm.Cmb_Tema_Callavia, "OnSelectionChangeCommitted")
+        Disparar(frm.Cmb_Tema_Callavia, "SelectionChangeCommitted")
         Dim verde = CallaviaStyleManager.Instance.ObtenerColor(TypeDefinitions.CallaviaTema.Verde, TypeDefinitions.CallaviaElementType.Boton)
         Assert.Equal(verde, usuarios.btnNewUser.BackColor)
         Assert.Equal(verde, login.Confirmar.BackColor)
 
         frm.Cmb_Cantidad_Mesas.Text = "31"
-        Evento(frm.Cmb_Cantidad_Mesas, "OnLeave")
+        Disparar(frm.Cmb_Cantidad_Mesas, "Leave")
         Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("cuando vuelva a abrir"))
 
         ' Reinicio: lo que el arranque lee de nuevo de las bases.
@@ -187,7 +163,7 @@ Public Class AdminTests
         Dim conf = Global.Callavia.My.MyProject.Forms.FrmConfiguracion_Inventario
         conf.Show()
         conf.Cmb_Tipo.Text = "Grupos"
-        Evento(conf.Cmb_Tipo, "OnLeave")
+        Disparar(conf.Cmb_Tipo, "Leave")
         Entorno.AlMostrar("FrmGestion_Grupos") = Sub(f)
                                                      Dim g = DirectCast(f, FrmGestion_Grupos)
                                                      g.Txt_Grupo.Text = "Bebidas"
@@ -219,7 +195,7 @@ Public Class AdminTests
         Mesa.Show()
         For Each p In {"Limonada", "Arepa"}
             Mesa.Cmb_Producto.Text = p
-            Evento(Mesa.Cmb_Producto, "OnLeave")
+            Disparar(Mesa.Cmb_Producto, "Leave")
             Mesa.Txt_Cantidad.Text = "1"
             Mesa.Txt_Cantidad.GetType().GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Mesa.Txt_Cantidad, {New KeyPressEventArgs(ChrW(13))})
         Next
@@ -235,11 +211,6 @@ Public Class AdminTests
         Dim prop = f.GetType().GetProperty(nombre, banderas)
         Return DirectCast(If(prop IsNot Nothing, prop.GetValue(f), f.GetType().GetField(nombre, banderas).GetValue(f)), T)
     End Function
-
-    Private Shared Sub Ejecutar(base As String, sql As String)
-        Instruccion = sql
-        Fun_Ejecutar_Consulta(base)
-    End Sub
 
     ' J29: el puntaje de uso sale de los datos del mes (ventas, arqueos, confirmaciones de inventario y
     ' danos); el asesor entra con su clave y registra un equipo y el inicio de su visita en Firebase.

@@ -8,7 +8,6 @@ Public Class CatalogoTests
 
     ' Un PC de la lista trabaja en español de Colombia (fechas dd/MM/yyyy).
     Private Sub Preparar(Optional precios As Integer = 1)
-        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-CO")
         Entorno.Preparar()
         Entorno.RespuestaDialogos = DialogResult.Yes
         Consulta("Datos", "UPDATE Configuracion SET Cantidad_Precios = " & precios)
@@ -25,18 +24,8 @@ Public Class CatalogoTests
         Threading.Thread.CurrentThread.CurrentCulture = _cultura
     End Sub
 
-    Private Shared Function Valor(base As String, sql As String) As Object
-        Dim t = Consulta(base, sql)
-        Return If(t.Rows.Count = 0, Nothing, t.Rows(0)(0))
-    End Function
-
     Private Shared Function Hijos(Of T As Control)(raiz As Control) As List(Of T)
-        Dim l As New List(Of T)
-        For Each c As Control In raiz.Controls
-            If TypeOf c Is T Then l.Add(DirectCast(c, T))
-            l.AddRange(Hijos(Of T)(c))
-        Next
-        Return l
+        Return Controles(raiz).OfType(Of T).ToList()
     End Function
 
     ' J14 + J16: un producto con tres precios y una receta de dos insumos muestra su costo calculado.

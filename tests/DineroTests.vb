@@ -9,7 +9,6 @@ Public Class DineroTests
 
     ' Un PC de la lista trabaja en español de Colombia (fechas dd/MM/yyyy, moneda $).
     Private Sub Preparar()
-        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-CO")
         Entorno.Preparar()
         Entorno.RespuestaDialogos = DialogResult.Yes
         V15DataServiceFactory.Reset()
@@ -25,11 +24,6 @@ Public Class DineroTests
         Threading.Thread.CurrentThread.CurrentCulture = _cultura
     End Sub
 
-    Private Shared Function Valor(base As String, sql As String) As Object
-        Dim t = Consulta(base, sql)
-        Return If(t.Rows.Count = 0, Nothing, t.Rows(0)(0))
-    End Function
-
     ' Una linea de venta como la escribe FrmVentas.Registrar.
     Private Shared Sub Venta(id As Integer, producto As String, total As Integer, estado As String, Optional cliente As String = "", Optional idCliente As String = "")
         Instruccion = "INSERT INTO INGRESOS (ID, FECHA, PRODUCTO, CANTIDAD, PRECIO, TOTAL, HORA, Estado, Cliente, ID_Cliente, Usuario) VALUES ('" &
@@ -41,11 +35,6 @@ Public Class DineroTests
     Private Shared Sub Egreso(id As Integer, concepto As String, total As Integer, metodo As String)
         Instruccion = "INSERT INTO Egresos (ID, Concepto, Fecha, Codigo, Hora, Pago, Metodo, Total) VALUES (" & id & ", '" & concepto & "', '" & Date.Today.ToShortDateString & "', 'Variable', '" & CDate(Now.ToShortTimeString) & "', 'Si', '" & metodo & "', " & total & ")"
         Fun_Ejecutar_Consulta("Registros")
-    End Sub
-
-    ' Los manejadores privados de un formulario corren al dispararse su evento (Leave, ...).
-    Private Shared Sub Disparar(control As Control, evento As String)
-        GetType(Control).GetMethod("On" & evento, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(control, {EventArgs.Empty})
     End Sub
 
     Private Shared Function Fila(grid As DataGridView, columna As String, valor As Object) As DataGridViewRow

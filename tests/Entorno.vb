@@ -271,6 +271,11 @@ Public Module Entorno
         Return Fun_Cargar_Datos_Multiples(base)
     End Function
 
+    Public Function Valor(base As String, sql As String) As Object
+        Dim t = Consulta(base, sql)
+        Return If(t.Rows.Count = 0, Nothing, t.Rows(0)(0))
+    End Function
+
     Public Sub Ejecutar(base As String, sql As String)
         Instruccion = sql
         Fun_Ejecutar_Consulta(base)
@@ -280,5 +285,41 @@ Public Module Entorno
     Public Sub Disparar(control As Control, metodo As String, e As EventArgs)
         control.GetType().GetMethod(metodo, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance, Nothing, {e.GetType()}, Nothing).Invoke(control, {e})
     End Sub
+
+    Public Sub Disparar(control As Control, evento As String)
+        Disparar(control, "On" & evento, EventArgs.Empty)
+    End Sub
+
+    ' El formulario de tipo T que el shell (V1.0 o V1.5) tiene embebido.
+    Public Function Embebido(Of T As Form)(shell As Control) As T
+        Dim frm As T = Nothing
+        Assert.True(Esperar(Function()
+                                frm = Controles(shell).OfType(Of T).FirstOrDefault(Function(f) Not f.IsDisposed)
+                                Return frm IsNot Nothing
+                            End Function, 30), String.Join(vbLf, Dialogos))
+        Return frm
+    End Function
+
+    ' Responde los modales que aparezcan: cada uno con caja de texto (InputBox) recibe el siguiente texto y OK;
+    ' los demas (MessageBox) Si. Detenerlo con Stop.
+    Public Function Responder(ParamArray textos As String()) As Timer
+        RespuestaDialogos = DialogResult.None
+        Dim cola As New Queue(Of String)(textos)
+        Dim t As New Timer With {.Interval = 100}
+        AddHandler t.Tick, Sub()
+                               For Each f In System.Windows.Forms.Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal).ToList()
+                                   Dim caja = Controles(f).OfType(Of TextBox).FirstOrDefault()
+                                   Dialogos.Add(f.Text)
+                                   If caja IsNot Nothing AndAlso cola.Count > 0 Then
+                                       caja.Text = cola.Dequeue()
+                                       f.DialogResult = DialogResult.OK
+                                   Else
+                                       f.DialogResult = If(caja Is Nothing, DialogResult.Yes, DialogResult.Cancel)
+                                   End If
+                               Next
+                           End Sub
+        t.Start()
+        Return t
+    End Function
 
 End Module

@@ -23,12 +23,6 @@ Public Class ImpresionTests
         Llenar_Cmb_Productos()
     End Sub
 
-    Private Shared Function Valor(base As String, sql As String) As String
-        Instruccion = sql
-        Dim t = Fun_Cargar_Datos_Multiples(base)
-        Return If(t.Rows.Count = 0, "", String.Join("|", t.Rows(0).ItemArray))
-    End Function
-
     ' Una mesa con su pedido, tomado como lo toma el usuario, lista para cobrar en efectivo.
     Private Shared Function MesaConPedido(nombre As String) As FrmVentas
         Nombre_Mesa = nombre
@@ -125,8 +119,8 @@ Public Class ImpresionTests
             frm.Registrar.PerformClick()
             Assert.True(aviso, String.Join(vbLf, Entorno.Dialogos))
             Assert.Empty(Entorno.Impresos(desde, 0, 2))
-            Assert.Equal("28500", Valor("Registros", "SELECT SUM(Total) FROM Ingresos"))
-            Assert.Equal("0", Valor("Datos", "SELECT COUNT(*) FROM Mesa WHERE Mesa = 'Mesa04'"))
+            Assert.Equal("28500", Convert.ToString(Valor("Registros", "SELECT SUM(Total) FROM Ingresos")))
+            Assert.Equal("0", Convert.ToString(Valor("Datos", "SELECT COUNT(*) FROM Mesa WHERE Mesa = 'Mesa04'")))
         Finally
             Entorno.Cerrar()
         End Try

@@ -6,11 +6,6 @@ Public Class InicioTests
         Entorno.Cerrar()
     End Sub
 
-    Private Shared Function Consulta(base As String, sql As String) As DataTable
-        Instruccion = sql
-        Return Fun_Cargar_Datos_Multiples(base)
-    End Function
-
     ' J01: en plantillas nuevas se abren las tres bases, las mejoras de esquema de una base vieja se
     ' reaplican sin error (desde la 3.4 una por arranque) hasta la version actual y la configuracion queda cargada.
     <Fact>

@@ -38,15 +38,6 @@ Public Class SyncTests
         Return String.Join("|", g.Rows.Cast(Of DataGridViewRow).SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell)).Select(Function(c) Convert.ToString(c.Value)))
     End Function
 
-    Private Shared Function Embebido(Of T As Form)(shell As Control) As T
-        Dim frm As T = Nothing
-        Esperar(Function()
-                    frm = shell.Controls.Cast(Of Control).SelectMany(Function(c) c.Controls.Cast(Of Control)).OfType(Of T).FirstOrDefault(Function(f) Not f.IsDisposed)
-                    Return frm IsNot Nothing
-                End Function, 30)
-        Return frm
-    End Function
-
     <Fact>
     Public Sub Inbox_trae_egreso_con_items_y_movimiento_una_vez_los_confirma_y_los_muestra()
         Dim hoy = DateTime.Today.ToString("yyyy-MM-dd")

@@ -177,26 +177,6 @@ Public Class V15GestionTests
         Assert.Equal(0L, Valor("SELECT COUNT(*) FROM rubros_egreso"))
     End Sub
 
-    ' Responde los modales: cada InputBox recibe el siguiente texto y OK; los demas (MessageBox) Si.
-    Private Shared Function Responder(ParamArray textos As String()) As Timer
-        Entorno.RespuestaDialogos = DialogResult.None
-        Dim cola As New Queue(Of String)(textos)
-        Dim t As New Timer With {.Interval = 100}
-        AddHandler t.Tick, Sub()
-                               For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal).ToList()
-                                   Dim caja = Controles(f).OfType(Of TextBox).FirstOrDefault()
-                                   If caja IsNot Nothing AndAlso cola.Count > 0 Then
-                                       caja.Text = cola.Dequeue()
-                                       f.DialogResult = DialogResult.OK
-                                   Else
-                                       f.DialogResult = If(caja Is Nothing, DialogResult.Yes, DialogResult.Cancel)
-                                   End If
-                               Next
-                           End Sub
-        t.Start()
-        Return t
-    End Function
-
     Private Shared Function Permisos(rol As String, Optional id As Integer = 1) As DataTable
         Dim t As New DataTable()
         t.Columns.Add("ID", GetType(Integer)) : t.Columns.Add("Nombre") : t.Columns.Add("Rol")

@@ -112,26 +112,12 @@ Public Class V15VentasTests
         End Try
     End Sub
 
-    ' Shell sin arranque directo: migra, abre el plano como inicio y devuelve el formulario embebido de tipo T.
-    Private Shared Function Embebido(Of T As Form)(shell As VentanaPrincipalV15) As T
-        Dim frm As T = Nothing
-        Assert.True(Esperar(Function()
-                                frm = Controles(shell).OfType(Of T).FirstOrDefault(Function(f) Not f.IsDisposed)
-                                Return frm IsNot Nothing
-                            End Function, 30), String.Join(vbLf, Entorno.Dialogos))
-        Return frm
-    End Function
-
     Private Shared Function Tile(plano As FrmPlanoSalonV15, numero As Integer) As Control
         Return Controles(plano).First(Function(c) TypeOf c.Tag Is SalonMesasService.MesaTile AndAlso CType(c.Tag, SalonMesasService.MesaTile).Numero = numero)
     End Function
 
-    Private Shared Sub Evento(ctrl As Control, metodo As String, args As EventArgs)
-        GetType(Control).GetMethod(metodo, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(ctrl, {args})
-    End Sub
-
     Private Shared Sub ClicMesa(plano As FrmPlanoSalonV15, numero As Integer, Optional boton As MouseButtons = MouseButtons.Left)
-        Evento(Tile(plano, numero), "OnMouseUp", New MouseEventArgs(boton, 1, 5, 5, 0))
+        Disparar(Tile(plano, numero), "OnMouseUp", New MouseEventArgs(boton, 1, 5, 5, 0))
     End Sub
 
     <Fact>
@@ -193,28 +179,6 @@ Public Class V15VentasTests
         End Try
     End Sub
 
-    ' Responde los modales que aparezcan: cada uno con caja de texto (InputBox) recibe el siguiente texto y OK;
-    ' los demas (MessageBox) Si.
-    Private Shared Function Responder(ParamArray textos As String()) As Timer
-        Entorno.RespuestaDialogos = DialogResult.None
-        Dim cola As New Queue(Of String)(textos)
-        Dim t As New Timer With {.Interval = 100}
-        AddHandler t.Tick, Sub()
-                               For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal).ToList()
-                                   Dim caja = Controles(f).OfType(Of TextBox).FirstOrDefault()
-                                   Entorno.Dialogos.Add(f.Text)
-                                   If caja IsNot Nothing AndAlso cola.Count > 0 Then
-                                       caja.Text = cola.Dequeue()
-                                       f.DialogResult = DialogResult.OK
-                                   Else
-                                       f.DialogResult = If(caja Is Nothing, DialogResult.Yes, DialogResult.Cancel)
-                                   End If
-                               Next
-                           End Sub
-        t.Start()
-        Return t
-    End Function
-
     ' Abre el menu contextual de la mesa (clic derecho) y elige la opcion que empieza por "opcion".
     Private Shared Sub MenuMesa(plano As FrmPlanoSalonV15, numero As Integer, opcion As String)
         ClicMesa(plano, numero, MouseButtons.Right)
@@ -232,8 +196,8 @@ Public Class V15VentasTests
 
     Private Shared Sub AgregarConTarjeta(venta As FrmVentaV15, nombre As String)
         Dim tarjeta = Controles(venta).First(Function(c) TypeOf c.Tag Is VentaV15Service.ProductoItem AndAlso CType(c.Tag, VentaV15Service.ProductoItem).Nombre = nombre)
-        Evento(tarjeta, "OnClick", EventArgs.Empty)
-        Evento(tarjeta, "OnDoubleClick", EventArgs.Empty)
+        Disparar(tarjeta, "OnClick", EventArgs.Empty)
+        Disparar(tarjeta, "OnDoubleClick", EventArgs.Empty)
     End Sub
 
     <Fact>
