@@ -29,6 +29,10 @@ Public Class FrmArqueo
     Private Sub Arqueo_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Ingresos.DefaultCellStyle.SelectionBackColor = Color_Form
         Egresos.DefaultCellStyle.SelectionBackColor = Color_Form
+        Fun_Alto_Filas(Ingresos)
+        Fun_Alto_Filas(Egresos)
+        Fun_Alto_Filas(Ingresos_Externos)
+        Fun_Alto_Filas(Egresos_Externos)
 
         Me.BackColor = Color_Fondo
         Cerrar.ForeColor = Color_Label

@@ -1,6 +1,7 @@
 Public Class FrmConect
     Private Sub Frm_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Me.BackColor = Color_Fondo
+        Fun_Alto_Filas(Ordenes)
         Cerrar.ForeColor = Color_Label
         Cerrar.BackColor = Color_Form
         Confirmar.ForeColor = Color_Label

@@ -45,6 +45,7 @@ Public Class FrmEgresos
 
         Egresos.DefaultCellStyle.SelectionBackColor = Color_Form
         Detalle_Egresos.DefaultCellStyle.SelectionBackColor = Color_Form
+        Fun_Alto_Filas(Detalle_Egresos)
         Me.BackColor = Color_Fondo
 
         Nup_Mes.Value = CDec(Date.Now.Month)

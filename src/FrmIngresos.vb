@@ -43,6 +43,7 @@ Public Class FrmIngresos
 
         Facturas.DefaultCellStyle.SelectionBackColor = Color_Form
         Detalle_Factura.DefaultCellStyle.SelectionBackColor = Color_Form
+        Fun_Alto_Filas(Facturas)
 
         Cerrar.ForeColor = Color_Label
         Cerrar.BackColor = Color_Form

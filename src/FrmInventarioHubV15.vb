@@ -278,6 +278,7 @@ Partial Public Class FrmInventarioHubV15
                 CargarPaginaSinParpadeo(Sub()
                     ListaItems.AutoGenerateColumns = True
                     ListaItems.DataSource = Nothing
+                    ListaItems.RowTemplate.Height = AlturaFilaGridCanonica()
                     ListaItems.DataSource = dtData
                     ConfigurarColumnasGrid()
                 End Sub)
@@ -837,6 +838,8 @@ Partial Public Class FrmInventarioHubV15
             LogHubError("Load-step3-EnterViewMode", Nothing,
                         String.Format("ListaItems.Rows.Count={0}", ListaItems.Rows.Count))
             EnterViewMode()
+            ' EnterViewMode vacia la pestaña Ventas (LimpiarCamposDetalle): se carga de nuevo para el insumo elegido.
+            CargarHistorial(_selectedInsumoId, RangoVentasIni(), RangoVentasFin())
             ' V1.5: Ocultar los botones de ítem (Nuevo/Guardar/Cancelar/Eliminar);
             ' inventario NO se administra por CRUD — los insumos se borran desde Insumos.
             LogHubError("Load-step4-OcultarBotonesCRUD", Nothing, "antes")
@@ -910,6 +913,8 @@ Partial Public Class FrmInventarioHubV15
             If lblTotal IsNot Nothing Then
                 Dim culture As New CultureInfo("es-CO")
                 lblTotal.Text = $"{cantInsumos} insumos | Total Avalúo: {totalAvaluo.ToString("C0", culture)}"
+                ' El escalado DPI de la base fija el ancho de las etiquetas; este texto es mas largo que el inicial.
+                lblTotal.Width = TextRenderer.MeasureText(lblTotal.Text, lblTotal.Font).Width
             End If
         Catch ex As Exception
         End Try

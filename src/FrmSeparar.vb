@@ -10,6 +10,8 @@ Public Class FrmSeparar
     Private Sub Frm_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
         Me.BackColor = Color_Fondo
+        Fun_Alto_Filas(Mesa_Principal)
+        Fun_Alto_Filas(Mesa_Traspaso)
 
         'Asignamos el color al texto de los Botones
         Cerrar.ForeColor = Color_Label

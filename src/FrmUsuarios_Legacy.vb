@@ -15,6 +15,8 @@ Public Class FrmUsuarios_Legacy
         'Colores Alternos
 
         Me.BackColor = Color_Fondo
+        Fun_Alto_Filas(Permisos)
+        Fun_Alto_Filas(Detalles)
 
         'Boton
         Cerrar.ForeColor = Color_Label

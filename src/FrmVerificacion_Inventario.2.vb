@@ -39,6 +39,8 @@ Partial Public Class FrmVerificacion_Inventario
 
     Private Sub Frm_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
         Me.BackColor = Color_Fondo
+        Fun_Alto_Filas(Inventario)
+        Fun_Alto_Filas(Verificaciones_Inventario)
 
         ' 🎯 Verificar y actualizar estado de conexión desde MongoDB
         ' Este formulario depende del estado online/offline para funcionalidades web

@@ -29,9 +29,10 @@ Partial Module Funciones
         Dim Tabla As System.Data.DataTable = New DataTable
         Adaptador.Fill(Tabla)
 
-        ' Ac_Almacenador is late-bound, so any control exposing DataSource works. A control
-        ' without it fails at run time.
+        ' Ac_Almacenador is late-bound, but it must be a DataGridView (every caller passes one): its
+        ' rows take their height from Fun_Alto_Filas.
         Ac_Almacenador.DataSource = Nothing
+        Fun_Alto_Filas(Ac_Almacenador)
         Ac_Almacenador.DataSource = Tabla
 
         ' Instruccion is cleared after loading so the next caller cannot run a stale query by
@@ -40,6 +41,12 @@ Partial Module Funciones
         Adaptador.Dispose()
         Tabla.Dispose()
 
+    End Sub
+
+    ' La fila no crece con la letra de sus celdas (queda en 22 px, los de 8,25 pt) y Mono no pinta el texto que no
+    ' cabe en ella: las filas que se agreguen toman el alto que WinForms da a una letra, su alto mas 9.
+    Public Sub Fun_Alto_Filas(Grilla As DataGridView)
+        Grilla.RowTemplate.Height = Math.Max(Grilla.RowTemplate.Height, Grilla.DefaultCellStyle.Font.Height + 9)
     End Sub
 
     Public Sub Fun_Cargar_Dato_Unico(Ac_Almacenador As Object, Tipo_Conexion As String, Nulo As String)

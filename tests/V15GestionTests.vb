@@ -510,4 +510,19 @@ Public Class V15GestionTests
         Assert.Equal(30D, Campo(Of NumericUpDown)(frm, "NudLimiteImpresion").Value)
     End Sub
 
+    ' J35: una grilla legada de letra de 12 pt llenada por Fun_Cargar_Tabla da a sus filas el alto de su letra mas 9
+    ' (el de WinForms para la de 8,25 pt es 22 px); en filas de 22 px Mono no pinta el texto de 12 pt.
+    <Fact>
+    Public Sub Filas_de_una_grilla_legada_tienen_el_alto_de_su_letra()
+        Preparar()
+        Carga_Configuracion()
+        For Each producto In {"Arepa", "Jugo"}
+            Ejecutar("Registros", $"INSERT INTO Movimientos_Internos (Fecha, Producto, Cantidad, Tipo, Estado) VALUES ('{Today.ToShortDateString}', '{producto}', 1, 'Refrigerio', 'Activo')")
+        Next
+        Dim g = Entorno.Forma(New FrmMovimientos_Internos()).Lista_Movimientos
+        Dim filas = g.Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow)
+        Assert.Equal({"Arepa", "Jugo"}, filas.Select(Function(r) CStr(r.Cells("Producto").Value)).OrderBy(Function(p) p).ToArray())
+        Assert.All(filas, Sub(r) Assert.True(r.Height >= g.DefaultCellStyle.Font.Height + 9, $"{r.Height} px para {g.DefaultCellStyle.Font.Size} pt"))
+    End Sub
+
 End Class
