@@ -265,6 +265,7 @@ Public Module ConfiguradorUI
                 frm.Lista_Productos.Columns("Codigo").Visible = False
                 frm.Lista_Productos.Columns("Id_Proveedor").Visible = False
                 frm.Lista_Productos.Columns("Producto").Width = 500
+                frm.Lista_Productos.Columns("Precio").Width = 60
                 frm.Lista_Productos.Columns("Inventario_Directo").Width = 60
                 frm.Lista_Productos.Columns("Costo").Width = 60
             End If

@@ -208,6 +208,8 @@ Public Class FrmClientes
     ''' edited value.
     ''' </summary>
     Private Sub Clientes_CellValueChanged(sender As Object, e As DataGridViewCellEventArgs) Handles Clientes.CellValueChanged
+        ' The value is already in the cell: leaving edit mode keeps the reloads below from committing it again.
+        Clientes.CancelEdit()
 
         If MsgBox("¿Esta seguro que desea modificar los datos del Cliente?", vbYesNo + MsgBoxStyle.Information, Nombre_Empresa) = MsgBoxResult.Yes Then
             If Not IsNumeric(Clientes.Rows(Clientes.CurrentRow.Index).Cells("Telefono").Value) Then

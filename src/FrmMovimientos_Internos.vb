@@ -131,6 +131,10 @@ Public Class FrmMovimientos_Internos
         Me.Close()
     End Sub
 
+    Private Sub Buscar_Click(sender As Object, e As EventArgs) Handles Buscar.Click
+        LlenarGrid()
+    End Sub
+
 #End Region
 
 #Region "EVENTOS TEXT BOX"

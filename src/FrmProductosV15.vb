@@ -367,7 +367,8 @@ Public Class FrmProductosV15
 
     Protected Overrides Sub EnterCreateMode()
         MyBase.EnterCreateMode()
-        QuitarFormatoPesos(Txt_Precio, Txt_Precio2, Txt_Precio3, Txt_Costo)
+        ' Precio 2 and 3 stay blank, so SaveItem gives them the value of Precio.
+        QuitarFormatoPesos(Txt_Precio, Txt_Costo)
         Txt_Producto.Focus()
     End Sub
 
@@ -472,8 +473,9 @@ Public Class FrmProductosV15
             End If
             Dim columns As String = "ID, Producto, Precio, Precio_2, Precio_3, Inventario_Directo, Inventario, Costo, Codigo"
             ' seccion_id and grupo_id are only selected on SQLite. That is why the grid code
-            ' checks Contains before reading them.
-            If TryEsSQLite() Then columns &= ", seccion_id, grupo_id"
+            ' checks Contains before reading them. SQLite names a plain column as declared (id,
+            ' precio_2...), so the aliases give the grid the names its code looks up.
+            If TryEsSQLite() Then columns = "id AS ID, Producto, precio AS Precio, precio_2 AS Precio_2, precio_3 AS Precio_3, inventario_directo AS Inventario_Directo, inventario AS Inventario, costo AS Costo, codigo AS Codigo, seccion_id, grupo_id"
             Dim pageSql As String = BuildPagedQuery(columns, "Productos", whereClause, "Producto", _pageIndex, _pageSize)
             CargarPaginaSinParpadeo(Sub()
                                         DataService.FillGrid(ListaItems, pageSql)
@@ -484,7 +486,7 @@ Public Class FrmProductosV15
             If _logger IsNot Nothing Then _logger.LogError("LoadPage", ex, $"page={page}")
             ' If paging fails, all products are loaded in one unfiltered list sorted by name.
             Dim columns As String = "ID, Producto, Precio, Precio_2, Precio_3, Inventario_Directo, Inventario, Costo, Codigo"
-            If TryEsSQLite() Then columns &= ", seccion_id, grupo_id"
+            If TryEsSQLite() Then columns = "id AS ID, Producto, precio AS Precio, precio_2 AS Precio_2, precio_3 AS Precio_3, inventario_directo AS Inventario_Directo, inventario AS Inventario, costo AS Costo, codigo AS Codigo, seccion_id, grupo_id"
             CargarPaginaSinParpadeo(Sub()
                                         DataService.FillGrid(ListaItems, $"SELECT {columns} FROM Productos ORDER BY Producto")
                                         ConfigurarColumnasGrid()
@@ -524,7 +526,7 @@ Public Class FrmProductosV15
     ''' "0" when the fallback is blank.
     ''' </summary>
     Private Shared Function PrecioSeguro(ByVal textoPrecio As String, ByVal fallback As String) As String
-        Dim limVal As String = LimpiarFormatoPesos(If(textoPrecio, ""))
+        Dim limVal As String = If(String.IsNullOrWhiteSpace(textoPrecio), "", LimpiarFormatoPesos(textoPrecio))
         Dim d As Decimal
         If Decimal.TryParse(limVal, NumberStyles.Number, CultureInfo.InvariantCulture, d) Then
             Return limVal

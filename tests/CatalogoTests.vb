@@ -372,6 +372,7 @@ Public Class CatalogoTests
         Preparar()
         Consulta("Datos", "INSERT INTO Productos (Producto, Precio, Inventario_Directo, Costo) VALUES ('Torta', 5000, False, 3000)")
         Dim prod = Forma(Global.Callavia.My.MyProject.Forms.FrmProductos)
+        Assert.True(TextRenderer.MeasureText(CStr(prod.Lista_Productos.Rows(0).Cells("Precio").FormattedValue), prod.Lista_Productos.DefaultCellStyle.Font).Width <= prod.Lista_Productos.Columns("Precio").Width)
         prod.Lista_Productos.CurrentCell = prod.Lista_Productos.Rows(0).Cells("Precio")
         prod.Lista_Productos.Rows(0).Cells("Precio").Value = 2500
         Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("Precio menor que el Costo"))
@@ -478,6 +479,60 @@ Public Class CatalogoTests
         inv.Mtp_Fecha.SetDate(Date.Today.AddDays(-1))
         Application.DoEvents()
         Assert.True("10" = Convert.ToString(inv.Insumos.Rows(0).Cells("Inventario").Value), String.Join(vbLf, Entorno.Dialogos) & " " & Convert.ToString(inv.Insumos.Rows(0).Cells("Inventario").Value))
+    End Sub
+
+    ' J43: la lista V1.5 muestra solo el nombre; un producto nuevo lleva su precio a precio_2 y precio_3, y editar otro los conserva.
+    <Fact>
+    Public Sub Productos_V15_muestran_solo_el_nombre_y_guardan_los_tres_precios()
+        Entorno.Preparar()
+        V15DataServiceFactory.Reset()
+        V15DataServiceFactory.GetService()
+        Entorno.RespuestaDialogos = DialogResult.Yes
+        Sql("INSERT INTO productos (id, nombre, precio, precio_2, precio_3, inventario_directo, costo) VALUES (1, 'Pan', 1000, 1100, 1200, 0, 0)")
+        Dim frm = Forma(New FrmProductosV15())
+        Assert.Equal({"Producto"}, Grilla(frm).Columns.Cast(Of DataGridViewColumn).Where(Function(c) c.Visible).Select(Function(c) c.Name).ToArray())
+        Clic(frm, "OnNuevoClick")
+        Campo(Of TextBox)(frm, "Txt_Producto").Text = "arepa"
+        Campo(Of TextBox)(frm, "Txt_Precio").Text = "4000"
+        Clic(frm, "OnGuardarClick")
+        Seleccionar(frm, "Producto", "Pan")
+        Clic(frm, "OnGuardarClick")
+        Clic(frm, "OnGuardarClick")
+        Assert.Equal({"Arepa:4000:4000:4000", "Pan:1000:1100:1200"}, Sql("SELECT nombre, precio, precio_2, precio_3 FROM productos ORDER BY nombre").Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", r.ItemArray)).ToArray())
+    End Sub
+
+    ' J35: en Movimientos internos, Buscar lista el mes elegido.
+    <Fact>
+    Public Sub Movimientos_internos_buscar_lista_el_mes_elegido()
+        Preparar()
+        Dim mes = Date.Today.AddMonths(-1)
+        Ejecutar("Registros", $"INSERT INTO Movimientos_Internos (Fecha, Producto, Cantidad, Tipo, Estado) VALUES ('{Date.Today.ToShortDateString}', 'Arepa', 1, 'Refrigerio', 'Activo')")
+        Ejecutar("Registros", $"INSERT INTO Movimientos_Internos (Fecha, Producto, Cantidad, Tipo, Estado) VALUES ('{mes.ToShortDateString}', 'Jugo', 2, 'Cortesia', 'Activo')")
+        Dim frm = Forma(New FrmMovimientos_Internos())
+        frm.Nup_Mes.Value = mes.Month
+        frm.Nup_Año.Value = mes.Year
+        frm.Buscar.PerformClick()
+        Assert.Equal({"Jugo"}, frm.Lista_Movimientos.Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow).Select(Function(r) CStr(r.Cells("Producto").Value)).ToArray())
+    End Sub
+
+    ' J22: editar el telefono de un cliente en la lista pregunta una vez y lo guarda.
+    <Fact>
+    Public Sub Cliente_editado_en_la_lista_pregunta_una_vez_y_guarda()
+        Preparar()
+        Ejecutar("Datos", "INSERT INTO Clientes (ID, Nombre, Telefono, Direccion, Anexo, Correo) VALUES ('900', 'Ana Ruiz', '3001234567', 'Calle 1', 'Casa 2', 'a@b.co')")
+        Dim grid = Forma(Global.Callavia.My.MyProject.Forms.FrmClientes).Clientes
+        ' Si la recarga confirmara la edicion otra vez, la tercera confirmacion se cancela: la prueba falla sin caer.
+        Dim confirmaciones As Integer = 0
+        AddHandler grid.CellValidating, Sub(s, e)
+                                            confirmaciones += 1
+                                            e.Cancel = confirmaciones > 2
+                                        End Sub
+        grid.CurrentCell = grid.Rows(0).Cells("Telefono")
+        grid.BeginEdit(True)
+        grid.EditingControl.Text = "3110000000"
+        grid.EndEdit()
+        Assert.Single(Entorno.Dialogos.Where(Function(d) d.Contains("modificar los datos del Cliente")))
+        Assert.Equal("3110000000", CStr(Valor("Datos", "SELECT Telefono FROM Clientes")))
     End Sub
 
 End Class
