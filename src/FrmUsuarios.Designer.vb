@@ -283,6 +283,10 @@ Partial Class FrmUsuarios
         '
         'tcUserDetails
         '
+        Me.tcUserDetails.Controls.Add(Me.tpInformation)
+        Me.tcUserDetails.Controls.Add(Me.tpPermissions)
+        Me.tcUserDetails.Controls.Add(Me.tpPassword)
+        Me.tcUserDetails.Controls.Add(Me.tpBusinesses)
         Me.tcUserDetails.Dock = System.Windows.Forms.DockStyle.Fill
         Me.tcUserDetails.Font = New System.Drawing.Font("Segoe UI", 9.0!)
         Me.tcUserDetails.Location = New System.Drawing.Point(20, 15)

@@ -4,6 +4,8 @@ Partial Public Class FrmVentas
     Inherits DpiFormBaseOptimized
 
     Private Sub Cmb_Dato_Leave(sender As Object, e As EventArgs) Handles Cmb_Dato.Leave
+        ' Typed text that is in the list selects it, as the list's autocomplete does.
+        If Cmb_Dato.SelectedIndex = -1 Then Cmb_Dato.SelectedIndex = Cmb_Dato.FindStringExact(Cmb_Dato.Text)
         If Cmb_Dato.SelectedIndex = -1 And Cmb_Dato.Text <> "" Then
             MsgBox("Selecione una opcion valida", MsgBoxStyle.Information, Nombre_Empresa)
             Cmb_Dato.ResetText()

@@ -95,9 +95,10 @@ Partial Module Funciones
         Ac_Almacenador.DataSource = Nothing
         Ac_Almacenador.DataSource = Tabla
         ' Mostrar must name a column of the query result. ResetText leaves the combo showing no
-        ' text after binding.
+        ' text after binding, and nothing selected.
         Ac_Almacenador.DisplayMember = Mostrar
         Ac_Almacenador.ResetText()
+        Ac_Almacenador.SelectedIndex = -1
 
         Instruccion = ""
 

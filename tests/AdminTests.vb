@@ -30,8 +30,9 @@ Public Class AdminTests
         Return frm.flpUsersList.Controls.OfType(Of UserCard).First(Function(c) c.UserName = nombre)
     End Function
 
-    ' J24: un usuario creado en FrmUsuarios y luego con dos permisos marcados inicia sesion y solo tiene esos;
-    ' un cambio de clave con la confirmacion distinta se rechaza; desactivarlo lo saca de la lista.
+    ' J24: un usuario creado en FrmUsuarios y luego con dos permisos marcados (sus datos y permisos a la vista,
+    ' guardados con su nombre completo) inicia sesion y solo tiene esos; un cambio de clave con la confirmacion
+    ' distinta se rechaza; desactivarlo lo saca de la lista.
     <Fact>
     Public Sub Usuarios_crea_usuario_con_dos_permisos_que_inicia_sesion_solo_con_ellos()
         Preparar()
@@ -51,15 +52,21 @@ Public Class AdminTests
 
         Disparar(Tarjeta(frm, "Lucia").pnlUserCard, "DoubleClick")
         Esperar(Function() frm.lblStatus.Text.StartsWith("Modo edición"))
+        Assert.True(Controles(frm).Contains(frm.txtUsername) AndAlso frm.txtUsername.Visible AndAlso frm.txtUsername.Text = "Lucia")
+        frm.tcUserDetails.SelectedTab = frm.tpPermissions
+        Assert.True(Controles(frm).Contains(frm.dgvPermissions) AndAlso frm.dgvPermissions.Visible)
         For Each fila As DataGridViewRow In frm.dgvPermissions.Rows
             If {"MOD_ASIGNACIONES", "HIST_FACTURAS"}.Contains(CStr(fila.Tag)) Then fila.Cells("colAccess").Value = True
         Next
+        frm.tcUserDetails.SelectedTab = frm.tpInformation
         Entorno.Dialogos.Clear()
         frm.btnSave.PerformClick()
         Esperar(Function() Entorno.Dialogos.Any(Function(d) d.Contains("guardado")))
+        Assert.True("Lucia" = CStr(Valor("Datos", "SELECT Nombre_Completo FROM Usuarios WHERE Nombre = 'Lucia'")), String.Join(vbLf, Entorno.Dialogos))
 
         Disparar(Tarjeta(frm, "Lucia").pnlUserCard, "Click")
         Esperar(Function() frm.lblStatus.Text.StartsWith("Modo visualización"))
+        frm.tcUserDetails.SelectedTab = frm.tpPassword
         frm.txtPassword.Text = "nueva123"
         frm.txtPasswordConfirm.Text = "nueva124"
         frm.btnChangePassword.PerformClick()
@@ -212,6 +219,38 @@ Public Class AdminTests
         Return DirectCast(If(prop IsNot Nothing, prop.GetValue(f), f.GetType().GetField(nombre, banderas).GetValue(f)), T)
     End Function
 
+    ' J05 y J25: el primer elemento de una lista se puede elegir: el primer usuario del login entra con su clave
+    ' (una clave errada se rechaza) y FrmConfiguracion_Inventario guarda la regla del primer producto.
+    <Fact>
+    Public Sub Listas_el_primer_elemento_se_elige_en_el_login_y_en_la_configuracion_de_inventario()
+        Preparar()
+        Ejecutar("Datos", "INSERT INTO Usuarios (Nombre, Contraseña, Rol, Activo, Modificar_Asignaciones) VALUES ('Ana', '1234', 'Propietario', 'Si', 'Si')")
+        Ejecutar("Datos", "INSERT INTO Usuarios (Nombre, Contraseña, Rol, Activo, Modificar_Asignaciones) VALUES ('Beto', '99', 'Administrador', 'Si', 'Si')")
+        Entorno.AlMostrar("FrmLogin_Legacy") = Sub(f)
+                                               Dim login = DirectCast(f, FrmLoginNew)
+                                               login.Cmb_Usuario.SelectedIndex = 0
+                                               login.Txt_Contraseña.Text = "99"
+                                               login.Confirmar.PerformClick()
+                                               login.Txt_Contraseña.Text = "1234"
+                                               login.Confirmar.PerformClick()
+                                           End Sub
+        Permisos_Usuario()
+        Dim principal = Global.Callavia.My.MyProject.Forms.Ventana_Principal
+        Assert.True(principal.Txt_Usuario.Text = "Ana", String.Join(vbLf, Entorno.Dialogos))
+        Assert.Equal("Propietario", principal.Txt_Rol.Text)
+        Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("Contraseña Incorrecta"))
+
+        Ejecutar("Datos", "INSERT INTO Productos (Producto, Precio) VALUES ('Limonada', 4000)")
+        Ejecutar("Datos", "INSERT INTO Insumos (Insumo, Inventario_Directo) VALUES ('Empaque vaso', False)")
+        Dim conf As New FrmConfiguracion_Inventario()
+        conf.Show()
+        conf.Cmb_Item.SelectedIndex = 0
+        conf.Cmb_Insumo.SelectedIndex = 0
+        conf.Txt_Cantidad.Text = "1"
+        conf.Confirmar.PerformClick()
+        Assert.Equal("Limonada|Empaque vaso", Valor("Datos", "SELECT Item & '|' & Insumo FROM Configuracion_Inventario"))
+    End Sub
+
     ' J29: el puntaje de uso sale de los datos del mes (ventas, arqueos, confirmaciones de inventario y
     ' danos); el asesor entra con su clave y registra un equipo y el inicio de su visita en Firebase.
     <Fact>
@@ -342,7 +381,7 @@ Public Class AdminTests
     End Sub
 
     ' J24: el asistente de FrmUsuarios pregunta al agente (sustituto en el puerto 3000) y muestra su respuesta;
-    ' FrmUsuarios_New (modo Development) crea un usuario.
+    ' FrmUsuarios_New (modo Development) crea un usuario, que inicia sesion sin permisos.
     <Fact>
     Public Sub Usuarios_asistente_pregunta_al_agente_y_usuarios_new_crea()
         Preparar()
@@ -368,6 +407,18 @@ Public Class AdminTests
         nuevo.BtnGuardar.PerformClick()
         Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("Usuario creado correctamente"))
         Assert.Equal("Empleado|clave9|Si", String.Join("|", Valor("Datos", "SELECT Rol & '|' & Contraseña & '|' & Activo FROM Usuarios WHERE Nombre = 'Marta'")))
+
+        Entorno.AlMostrar("FrmLogin_Legacy") = Sub(f)
+                                               Dim login = DirectCast(f, FrmLoginNew)
+                                               login.Cmb_Usuario.Text = "Marta"
+                                               login.Txt_Contraseña.Text = "clave9"
+                                               login.Confirmar.PerformClick()
+                                           End Sub
+        Dim principal = Global.Callavia.My.MyProject.Forms.Ventana_Principal
+        principal.Login.PerformClick()
+        Assert.Equal("Marta|Empleado", principal.Txt_Usuario.Text & "|" & principal.Txt_Rol.Text)
+        Assert.False(principal.Tsp_Insumos_Asigandos.Available)
+        Assert.Equal("No", Usuario_Permisos.Rows(0)("Visualizar_Totales"))
     End Sub
 
     ' J35: las pantallas sin menu funcionan al crearlas: informe de productos en Excel, consumos internos del

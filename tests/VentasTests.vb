@@ -229,6 +229,39 @@ Public Class VentasTests
         End Try
     End Sub
 
+    ' El cliente elegido (el primero de la lista) o escrito en Cmb_Dato llena Txt_Cliente, y la venta a credito a
+    ' ese cliente queda registrada y aparece en FrmCreditos.
+    <Fact>
+    Public Sub J11_Cliente_de_la_lista_o_escrito_y_venta_a_credito()
+        Preparar()
+        Try
+            Ejecutar("Datos", "INSERT INTO Clientes (ID, Nombre, Estado) VALUES ('1001', 'Ana Ruiz', 'Activo')")
+            Ejecutar("Datos", "INSERT INTO Clientes (ID, Nombre, Estado) VALUES ('1002', 'Beto Gil', 'Activo')")
+            Dim frm = Abrir("Mesa02")
+            Agregar(frm, "Gaseosa", "2")
+            frm.Cmb_TCliente.Text = "ID"
+            Disparar(frm.Cmb_TCliente, "Leave")
+            frm.Cmb_Dato.SelectedIndex = 0
+            Disparar(frm.Cmb_Dato, "Leave")
+            Assert.True(frm.Txt_Cliente.Text = "Ana Ruiz", Diagnostico())
+            ' Lo que hace el teclado en la caja de texto del combo de Mono.
+            Dim escrito = Campo(Of TextBox)(frm.Cmb_Dato, "textbox_ctrl")
+            Disparar(escrito, "OnKeyPress", New KeyPressEventArgs("1"c))
+            escrito.Text = "1002"
+            Disparar(frm.Cmb_Dato, "Leave")
+            Assert.True(frm.Txt_Cliente.Text = "Beto Gil", Diagnostico())
+            PagarCon("Credito", "")
+            frm.Registrar.PerformClick()
+            Assert.Equal("Beto Gil|1002|Credito", Valor("Registros", "SELECT Cliente, ID_Cliente, Estado FROM Ingresos"))
+            Using creditos As New FrmCreditos()
+                creditos.Show()
+                Assert.Contains(creditos.Creditos.Rows.Cast(Of DataGridViewRow), Function(r) CStr(r.Cells("Cliente").Value) = "Beto Gil")
+            End Using
+        Finally
+            Entorno.Cerrar()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub J11_Orden_en_linea_del_auxiliar_se_carga_en_la_mesa()
         Preparar()
