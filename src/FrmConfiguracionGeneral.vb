@@ -471,6 +471,7 @@ Partial Public Class FrmConfiguracionGeneral
 
             Dim dlg As New PrintPreviewDialog()
             dlg.Document = doc
+            ImprimirDesdeVista(dlg, Impresora_Factura, "la factura de ejemplo")
             dlg.Width = 850
             dlg.Height = 700
             dlg.Text = "Vista previa — Factura Carta"

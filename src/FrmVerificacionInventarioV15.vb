@@ -1501,6 +1501,7 @@ Public Class FrmVerificacionInventarioV15
             AddHandler pd.PrintPage, AddressOf ImprimirReportePagina
             Using vista As New PrintPreviewDialog()
                 vista.Document = pd
+                ImprimirDesdeVista(vista, Variables_Generales.Impresora_Factura, "el reporte de verificacion")
                 vista.WindowState = FormWindowState.Maximized
                 vista.ShowDialog()
             End Using

@@ -158,14 +158,26 @@ Public Module FuncionesImpresion
     End Function
 
     ''' <summary>
-    ''' Mono entrega la hoja de la impresora en puntos (1/72") y no en centésimas de pulgada como
-    ''' .NET (la vista previa sí usa centésimas): cada página impresa se escala al empezar.
+    ''' En la impresora, Mono ubica el texto en puntos (1/72") y las figuras en la unidad de la hoja,
+    ''' no todo en centésimas de pulgada como .NET (la vista previa sí usa centésimas): cada página
+    ''' impresa pasa a puntos, para que texto y figuras vayan juntos, y se escala a centésimas.
     ''' </summary>
     Public Sub AjustarEscalaHoja(sender As Object, e As Printing.PrintPageEventArgs)
         Dim doc = TryCast(sender, Printing.PrintDocument)
         If doc IsNot Nothing AndAlso Type.GetType("Mono.Runtime") IsNot Nothing AndAlso Not doc.PrintController.IsPreview Then
+            e.Graphics.PageUnit = GraphicsUnit.Point
             e.Graphics.ScaleTransform(0.72F, 0.72F)
         End If
+    End Sub
+
+    ''' <summary>
+    ''' El botón Imprimir de la vista previa de Mono (su barra ToolBar) no imprime nada: aquí manda el
+    ''' documento a la impresora dada.
+    ''' </summary>
+    Public Sub ImprimirDesdeVista(vista As PrintPreviewDialog, impresora As String, contexto As String)
+        For Each barra In vista.Controls.OfType(Of ToolBar)()
+            AddHandler barra.ButtonClick, Sub(s, ev) If ev.Button Is barra.Buttons(0) Then ImprimirDocumentoSeguro(vista.Document, impresora, contexto)
+        Next
     End Sub
 
     ''' <summary>

@@ -152,7 +152,7 @@ Public Module Entorno
         Return nuevos.Select(Function(f) Salida("pdftotext", $"-layout ""{f.FullName}"" -")).ToList()
     End Function
 
-    Private Function Salida(programa As String, argumentos As String) As String
+    Public Function Salida(programa As String, argumentos As String) As String
         Dim inicio As New ProcessStartInfo(programa, argumentos) With {
             .UseShellExecute = False, .RedirectStandardOutput = True, .StandardOutputEncoding = Text.Encoding.UTF8, .CreateNoWindow = True}
         Using p = Process.Start(inicio)

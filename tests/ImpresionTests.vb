@@ -59,7 +59,15 @@ Public Class ImpresionTests
             Assert.Contains("Limonada $4.500 $4.500", texto)
             Assert.Contains("Callavia Pruebas", texto)
             Assert.Contains("TOTAL $28.500", texto)
-            Assert.Contains("Cambio: $1.500", texto)
+            ' Pago y cambio van en el recuadro translucido de totales, que el PostScript de Mono pasa a imagen.
+            ' La cabecera blanca va dentro de su franja de color: a 72 ppp un pixel es un punto de la hoja.
+            Dim pdf = New IO.DirectoryInfo(IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")).GetFiles("*.pdf").Where(Function(a) a.LastWriteTime >= desde).OrderBy(Function(a) a.Length).Last().FullName
+            Dim nombre = Text.RegularExpressions.Regex.Match(Entorno.Salida("pdftotext", $"-bbox ""{pdf}"" -"), "xMax=""([\d.]+)"" yMax=""([\d.]+)"">Pruebas<")
+            Dim png = IO.Path.Combine(IO.Path.GetTempPath(), "carta")
+            Entorno.Salida("pdftoppm", $"-png -r 72 -singlefile ""{pdf}"" ""{png}""")
+            Using hoja As New Bitmap(png & ".png")
+                Assert.True(hoja.GetPixel(CInt(Val(nombre.Groups(1).Value)) + 3, CInt(Val(nombre.Groups(2).Value)) - 3).GetBrightness() < 0.5F, nombre.Value)
+            End Using
         Finally
             Entorno.Cerrar()
         End Try
@@ -178,7 +186,7 @@ Public Class ImpresionTests
         End Try
     End Sub
 
-    ' La vista previa de la factura Carta de FrmConfiguracionGeneral y la impresion desde ella (su boton Imprimir).
+    ' La vista previa de la factura Carta de FrmConfiguracionGeneral y la impresion desde ella (el boton Imprimir de su barra).
     <Fact>
     Public Sub Vista_previa_carta_imprime_los_productos_de_ejemplo()
         Preparar()
@@ -187,10 +195,9 @@ Public Class ImpresionTests
             Using frm As New FrmConfiguracionGeneral()
                 frm.Show()
                 Entorno.AlMostrar(If(New PrintPreviewDialog().Name, "")) = Sub(f)
-                                                                       Dim vista = CType(f, PrintPreviewDialog)
-                                                                       vista.Document.PrinterSettings.PrinterName = Entorno.ImpresoraPdf
-                                                                       vista.Document.Print()
-                                                                       vista.Close()
+                                                                       Dim barra = f.Controls.OfType(Of ToolBar)().Single()
+                                                                       Disparar(barra, "OnButtonClick", New ToolBarButtonClickEventArgs(barra.Buttons(0)))
+                                                                       f.Close()
                                                                    End Sub
                 Dim boton = CType(GetType(FrmConfiguracionGeneral).GetProperty("BtnImpresionPreview", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frm), Button)
                 Disparar(boton, "OnClick", EventArgs.Empty)
@@ -233,7 +240,7 @@ Public Class ImpresionTests
         End Try
     End Sub
 
-    ' El reporte de una sesion de conteo V1.5 (vista previa e impresion desde ella).
+    ' El reporte de una sesion de conteo V1.5 (vista previa e impresion desde el boton Imprimir de su barra).
     <Fact>
     Public Sub Reporte_de_conteo_v15_lleva_las_diferencias()
         PrepararV15()
@@ -253,10 +260,9 @@ Public Class ImpresionTests
                 Llamar(frm, "BtnReporteCompleto_Click", frm, EventArgs.Empty)
                 Dim desde = DateTime.Now
                 Entorno.AlMostrar(If(New PrintPreviewDialog().Name, "")) = Sub(f)
-                                                                               Dim vista = CType(f, PrintPreviewDialog)
-                                                                               vista.Document.PrinterSettings.PrinterName = Entorno.ImpresoraPdf
-                                                                               vista.Document.Print()
-                                                                               vista.Close()
+                                                                               Dim barra = f.Controls.OfType(Of ToolBar)().Single()
+                                                                               Disparar(barra, "OnButtonClick", New ToolBarButtonClickEventArgs(barra.Buttons(0)))
+                                                                               f.Close()
                                                                            End Sub
                 Llamar(frm, "BtnReporteImprimir_Click", frm, EventArgs.Empty)
                 Dim texto = Text.RegularExpressions.Regex.Replace(String.Join(vbLf, Entorno.Impresos(desde)), " +", " ")

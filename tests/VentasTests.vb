@@ -217,7 +217,6 @@ Public Class VentasTests
             frm.Cliente_Nuevo.PerformClick()
             Assert.Equal("Ana Ruiz", frm.Txt_Cliente.Text)
             Assert.Equal("Calle 5-Casa 2", frm.Direccion.Text)
-            Formato_Impresion = "Carta"
             PagarCon("Efectivo", "")
             Dim desde = DateTime.Now
             frm.Registrar.PerformClick()
