@@ -691,7 +691,7 @@ Public Class FrmVerificacionInventarioV15
             Dim fila = ListaItems.Rows(e.RowIndex)
             ' Cantidad_Sistema holds the Decimal read when the page was loaded, so the difference
             ' is against stock at load time, not at edit time.
-            Dim sistemaStr As String = If(fila.Cells("Cantidad_Sistema").Value?.ToString(), "0")
+            Dim sistemaStr As String = Convert.ToString(fila.Cells("Cantidad_Sistema").Value, CultureInfo.InvariantCulture)
             Dim fisicaStr As String = If(fila.Cells("Cantidad_Fisica").Value?.ToString(), "").Trim()
 
             Dim sistema As Decimal = 0
@@ -709,10 +709,11 @@ Public Class FrmVerificacionInventarioV15
                 Return
             End If
 
-            ' Invariant culture is tried first and the current culture only if that fails. Text
+            ' Invariant culture without group separators is tried first ("13", "12.5"), then the
+            ' current culture, where the comma is the decimal separator ("12,5" is 12.5). Text
             ' rejected by both shows a warning and clears the count, difference and category of
             ' the row.
-            If Not Decimal.TryParse(fisicaStr, NumberStyles.Number, CultureInfo.InvariantCulture, fisica) AndAlso
+            If Not Decimal.TryParse(fisicaStr, NumberStyles.Float, CultureInfo.InvariantCulture, fisica) AndAlso
                Not Decimal.TryParse(fisicaStr, NumberStyles.Number, CultureInfo.CurrentCulture, fisica) Then
                 MessageBox.Show("Cantidad fisica invalida. Use solo numeros.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 fila.Cells("Cantidad_Fisica").Value = ""
@@ -727,8 +728,8 @@ Public Class FrmVerificacionInventarioV15
             ' "15.46" because the format keeps two decimals, while the difference is computed from
             ' the unrounded value and shown as "3.46".
             Dim diferencia = fisica - sistema
-            ' Normalizar el texto de fisica con "," miles.
-            fila.Cells("Cantidad_Fisica").Value = fisica.ToString("#,##0.##", CultureInfo.InvariantCulture)
+            ' Normalizar el texto de fisica sin separador de miles.
+            fila.Cells("Cantidad_Fisica").Value = fisica.ToString("0.##", CultureInfo.InvariantCulture)
             fila.Cells("Diferencia").Value = diferencia.ToString("#,##0.##", CultureInfo.InvariantCulture)
 
             ' Auto-sugerir categoria segun signo de la diferencia.
@@ -804,7 +805,7 @@ Public Class FrmVerificacionInventarioV15
             End If
 
             Dim sistema As Decimal = 0
-            Decimal.TryParse(If(fila.Cells("Cantidad_Sistema").Value?.ToString(), "0"), NumberStyles.Number, CultureInfo.InvariantCulture, sistema)
+            Decimal.TryParse(Convert.ToString(fila.Cells("Cantidad_Sistema").Value, CultureInfo.InvariantCulture), NumberStyles.Number, CultureInfo.InvariantCulture, sistema)
             ' Sistema is taken from the grid row, so the snapshot is the stock read when that page
             ' was loaded.
             _estadoVerif(idInsumo) = New VerifEstado With {
@@ -1411,7 +1412,7 @@ Public Class FrmVerificacionInventarioV15
         Dim d As Decimal
         ' Invariant culture is tried first, then the current culture. A failed TryParse leaves 0,
         ' so unreadable values count as zero.
-        If Decimal.TryParse(valor.ToString(), NumberStyles.Number, CultureInfo.InvariantCulture, d) Then Return d
+        If Decimal.TryParse(Convert.ToString(valor, CultureInfo.InvariantCulture), NumberStyles.Number, CultureInfo.InvariantCulture, d) Then Return d
         Decimal.TryParse(valor.ToString(), NumberStyles.Number, CultureInfo.CurrentCulture, d)
         Return d
     End Function

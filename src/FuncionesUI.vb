@@ -49,6 +49,8 @@ Module FuncionesUI
 
     Public Sub VisibilidadControl(ParamArray controles() As Object)
         Try
+            ' Los llamadores pasan pares {control, visibilidad}: se aplanan a control, visibilidad, ...
+            controles = controles.SelectMany(Function(par) DirectCast(par, Object())).ToArray()
             ' Recorrer los pares control-visibilidad
             For i As Integer = 0 To controles.Length - 1 Step 2
 

@@ -45,13 +45,6 @@ Public Class DineroTests
         Return Format(v, "$#,##0")
     End Function
 
-    Private Shared Function Editar(grid As DataGridView, fila As Integer, columna As String, texto As String) As Boolean
-        grid.CurrentCell = grid.Rows(fila).Cells(columna)
-        grid.BeginEdit(True)
-        grid.EditingControl.Text = texto
-        Return grid.EndEdit()
-    End Function
-
     ' J19: el historial del dia con su total; anular (con el motivo de FrmApertura_Cajon en la bitacora) y reactivar.
     <Fact>
     Public Sub Ingresos_anular_con_motivo_saca_la_factura_del_total_y_reactivar_la_devuelve()
@@ -137,6 +130,20 @@ Public Class DineroTests
         Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("La Factura se ha pagado completamente"))
         Assert.Equal("Pagada", Valor("Registros", "SELECT Estado FROM Ingresos WHERE ID = 7"))
         Assert.Equal("Abono-Transferencia", Valor("Registros", "SELECT Estado FROM Creditos WHERE ID = 7 AND Total = 20000"))
+    End Sub
+
+    ' J20: en Abono se ocultan el saldo global y los botones de la factura; al volver a Credito se muestran.
+    <Fact>
+    Public Sub Creditos_cambiar_el_estado_oculta_y_muestra_saldos_y_botones()
+        Preparar()
+        Dim frm = Global.Callavia.My.MyProject.Forms.FrmCreditos
+        frm.Show()
+        Dim visibles = Function() New Control() {frm.Txt_Total_Saldo_Creditos, frm.Activar_Factura, frm.Anular_Factura}.Select(Function(c) c.Visible).ToArray()
+        For Each estado In {"Abono", "Credito"}
+            frm.Cmb_Estado.Text = estado
+            Disparar(frm.Cmb_Estado, "Leave")
+            Assert.Equal(Enumerable.Repeat(estado = "Credito", 3).ToArray(), visibles())
+        Next
     End Sub
 
     ' J20: anular el abono de una factura ya pagada la devuelve a Credito con su saldo.

@@ -248,6 +248,14 @@ Public Module Entorno
         System.Windows.Forms.Application.DoEvents()
     End Sub
 
+    ' Escribe en la celda como el usuario: entra a editarla, teclea el texto y sale.
+    Public Function Editar(grid As DataGridView, fila As Integer, columna As String, texto As String) As Boolean
+        grid.CurrentCell = grid.Rows(fila).Cells(columna)
+        grid.BeginEdit(True)
+        grid.EditingControl.Text = texto
+        Return grid.EndEdit()
+    End Function
+
     ' Base SQLite (callavia.db) de la carpeta de la prueba.
     Public Function Sql(consulta As String) As DataTable
         Using c As New System.Data.SQLite.SQLiteConnection("Data Source=" & Path.Combine(Ruta.TrimEnd("\"c), "callavia.db") & ";Version=3;")

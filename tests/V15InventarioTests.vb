@@ -237,6 +237,25 @@ Public Class V15InventarioTests
         Assert.Equal("-3", Celda(g, "Insumo", "Harina", "Diferencia"))
     End Sub
 
+    ' J48: una existencia fraccionaria (12,5) contada en 13 sobra 0,5 y confirmar la deja en 13; la entera tambien cuadra.
+    <Fact>
+    Public Sub Conteo_tecleado_sobre_existencia_fraccionaria_ajusta_la_fraccion()
+        Preparar()
+        Receta()
+        Sql("UPDATE insumos SET inventario = 12.5 WHERE id = 1")
+        Dim frm = Forma(New FrmVerificacionInventarioV15())
+        Dim g = Grilla(frm)
+        For Each conteo In {({"Harina", "13"}), ({"Azucar", "3,5"})}
+            Editar(g, g.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells("Insumo").Value) = conteo(0)).Index, "Cantidad_Fisica", conteo(1))
+        Next
+        ConfirmarYReportar(frm)
+        Assert.Equal(New Object() {13.0, 3.5}, {Valor("SELECT inventario FROM insumos WHERE id = 1"), Valor("SELECT inventario FROM insumos WHERE id = 2")})
+        Assert.Equal("Ajuste-Entrada|0.5|Verificacion: Sobrante", Valor("SELECT tipo || '|' || cantidad || '|' || nota FROM movimientos_inventario WHERE insumo_id = 1"))
+        ' El detalle de ajustes de la sesion muestra la existencia y la diferencia como se contaron.
+        Clic(frm, "BtnReporteAjustes_Click")
+        Assert.Equal({"12,5", "0,5"}, {"Cantidad_Sistema", "Diferencia"}.Select(Function(c) Celda(g, "Insumo", "Harina", c)).ToArray())
+    End Sub
+
     ' J48: las sesiones de conteo guardadas en el panel (sustituto del API) se descargan por dia, se aplican (gana la
     ' mas reciente) y se confirman.
     <Fact>
