@@ -507,13 +507,13 @@ Public Class DpiFormBaseOptimized
                         CInt(origMargin.Bottom * scaleFactor))
                 End If
 
-                ' For Labels, ensure AutoSize is disabled to prevent forced heights
+                ' For Labels, keep the designer's AutoSize: an AutoSize label's saved size was measured
+                ' at this DPI, not at design DPI, so scaling it would cut its text
                 If TypeOf ctrl Is Label Then
-                    ' Labels end with AutoSize off whatever their original value was. The Label
-                    ' and TextBox size reassignments come after the font is set so the font change
-                    ' cannot leave a different height.
-                    CType(ctrl, Label).AutoSize = False
-                    ' Reforzar el tamaño escalado después de desactivar AutoSize
+                    ' The Label and TextBox size reassignments come after the font is set so the font
+                    ' change cannot leave a different height.
+                    CType(ctrl, Label).AutoSize = originalAutoSize
+                    ' Reforzar el tamaño escalado (sin efecto si AutoSize sigue activo)
                     ctrl.Size = newSize
                 End If
 
@@ -529,7 +529,7 @@ Public Class DpiFormBaseOptimized
                 If hasAutoSize Then
                     ' A CheckBox or RadioButton that started with AutoSize True stays False at the
                     ' scaled size. One that started False is set back to False. After scaling,
-                    ' none of the three types is left with AutoSize True.
+                    ' neither type is left with AutoSize True.
                     If TypeOf ctrl Is CheckBox OrElse TypeOf ctrl Is RadioButton Then
                         If originalAutoSize Then
                             ' Si originalmente AutoSize era True, mantenerlo desactivado para conservar el tamaño escalado

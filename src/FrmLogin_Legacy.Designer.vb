@@ -104,6 +104,7 @@ Partial Class FrmLoginNew
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(308, 156)
+        Me.Text = "Login Usuarios"
         Me.ControlBox = False
         Me.Controls.Add(Me.Confirmar)
         Me.Controls.Add(Me.Cmb_Usuario)
@@ -117,7 +118,6 @@ Partial Class FrmLoginNew
         Me.ShowIcon = False
         Me.ShowInTaskbar = False
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
-        Me.Text = "Login Usuarios"
         Me.ResumeLayout(False)
         Me.PerformLayout()
 

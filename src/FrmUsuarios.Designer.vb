@@ -429,7 +429,7 @@ Partial Class FrmUsuarios
         'btnSave
         '
         Me.btnSave.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.btnSave.Location = New System.Drawing.Point(1090, 10)
+        Me.btnSave.Location = New System.Drawing.Point(1040, 10)
         Me.btnSave.Name = "btnSave"
         Me.btnSave.Size = New System.Drawing.Size(100, 35)
         Me.btnSave.TabIndex = 0
@@ -603,7 +603,7 @@ Partial Class FrmUsuarios
         'FrmUsuarios
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(9.0!, 20.0!)
-        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
         Me.ClientSize = New System.Drawing.Size(1800, 924)
         Me.Controls.Add(Me.splMain)
         Me.Controls.Add(Me.pnlHeader)

@@ -53,6 +53,10 @@ Public Class AdminTests
         Disparar(Tarjeta(frm, "Lucia").pnlUserCard, "DoubleClick")
         Esperar(Function() frm.lblStatus.Text.StartsWith("Modo edición"))
         Assert.True(Controles(frm).Contains(frm.txtUsername) AndAlso frm.txtUsername.Visible AndAlso frm.txtUsername.Text = "Lucia")
+        ' Tras el escalado de DpiFormBaseOptimized cada etiqueta cabe en su texto (Mono no dibuja la linea que
+        ' no cabe) y ningun boton tapa el texto de otro.
+        Assert.All({frm.lblUsername, frm.lblRole, frm.lblEstado, frm.lblTitle}, Sub(l) Assert.True(l.Height >= l.Font.Height AndAlso l.Width >= l.PreferredSize.Width, l.Name & " " & l.Size.ToString()))
+        Assert.True(frm.btnDelete.Right <= frm.btnRefresh.Left AndAlso frm.btnSave.Right <= frm.btnCancel.Left)
         frm.tcUserDetails.SelectedTab = frm.tpPermissions
         Assert.True(Controles(frm).Contains(frm.dgvPermissions) AndAlso frm.dgvPermissions.Visible)
         For Each fila As DataGridViewRow In frm.dgvPermissions.Rows
@@ -226,8 +230,10 @@ Public Class AdminTests
         Preparar()
         Ejecutar("Datos", "INSERT INTO Usuarios (Nombre, Contraseña, Rol, Activo, Modificar_Asignaciones) VALUES ('Ana', '1234', 'Propietario', 'Si', 'Si')")
         Ejecutar("Datos", "INSERT INTO Usuarios (Nombre, Contraseña, Rol, Activo, Modificar_Asignaciones) VALUES ('Beto', '99', 'Administrador', 'Si', 'Si')")
+        Dim botonesEnteros As Boolean
         Entorno.AlMostrar("FrmLogin_Legacy") = Sub(f)
                                                Dim login = DirectCast(f, FrmLoginNew)
+                                               botonesEnteros = login.ClientRectangle.Contains(login.Confirmar.Bounds) AndAlso login.ClientRectangle.Contains(login.Cerrar.Bounds)
                                                login.Cmb_Usuario.SelectedIndex = 0
                                                login.Txt_Contraseña.Text = "99"
                                                login.Confirmar.PerformClick()
@@ -239,6 +245,7 @@ Public Class AdminTests
         Assert.True(principal.Txt_Usuario.Text = "Ana", String.Join(vbLf, Entorno.Dialogos))
         Assert.Equal("Propietario", principal.Txt_Rol.Text)
         Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("Contraseña Incorrecta"))
+        Assert.True(botonesEnteros)
 
         Ejecutar("Datos", "INSERT INTO Productos (Producto, Precio) VALUES ('Limonada', 4000)")
         Ejecutar("Datos", "INSERT INTO Insumos (Insumo, Inventario_Directo) VALUES ('Empaque vaso', False)")
