@@ -19,7 +19,8 @@ Public Class FrmAyuda
     End Sub
 
     Private Sub Cerrar_Click(sender As Object, e As EventArgs) Handles Cerrar.Click
-        ' Closes Ventana_Principal, not only this dialog.
+        ' Closes Ventana_Principal, not only this dialog; the dialog first (under Mono the main window does not close while it is shown).
+        Me.Close()
         Ventana_Principal.Close()
     End Sub
 

@@ -28,6 +28,7 @@ Partial Public Class FrmVentas
                 Total_Factura = Txt_Total.Text
                 Respuesta(0) = Cliente
                 FrmCambio.ShowDialog()
+                FrmCambio.Dispose()
 
                 If Respuesta(0) = "No" Then Exit Sub
 

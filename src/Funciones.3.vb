@@ -33,6 +33,7 @@ Partial Module Funciones
 
             'Inicia el programa con Login
             FrmLoginNew.ShowDialog()
+            FrmLoginNew.Dispose()
         Else
             'Obtener los permisos de los usuarios
             Instruccion = "SELECT * FROM Usuarios WHERE Activo = True"

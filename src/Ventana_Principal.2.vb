@@ -344,6 +344,7 @@ Partial Public Class Ventana_Principal
         Else
 
             Variables_Generales.Mesa.ShowDialog()
+            Variables_Generales.Mesa.Dispose()
         End If
 
     End Sub
@@ -385,6 +386,8 @@ Partial Public Class Ventana_Principal
             Variables_Generales.Conexion_Configuracion.Close()
             Application.Exit()
             Application.ExitThread()
+            ' Disposed before End: under Mono the message boxes it owns would reach it from their finalizers at exit.
+            Me.Dispose()
             End
         Catch ex As Exception
 
@@ -502,6 +505,7 @@ Partial Public Class Ventana_Principal
         ' Mostrar el formulario de login nuevo
         Dim loginForm As New FrmLoginNew()
         Dim resultado As DialogResult = loginForm.ShowDialog()
+        loginForm.Dispose()
 
         ' Si el login fue exitoso, mostrar mensaje de bienvenida
         If resultado = DialogResult.OK Then

@@ -42,4 +42,27 @@ Public Class InicioTests
         Assert.Equal(1, Consulta("Registros", "SELECT ID FROM Egresos WHERE Fecha = #" & hoy & "#").Rows.Count)
     End Sub
 
+    ' J35: Cerrar de FrmAyuda, mostrado modal sobre la ventana principal, cierra el programa (la ventana principal
+    ' pide cerrarse; aqui se cancela para que su FormClosed no termine el proceso de las pruebas).
+    <Fact>
+    Public Sub Cerrar_de_ayuda_cierra_la_ventana_principal()
+        Entorno.Preparar()
+        Global.Callavia.My.MyProject.Forms.Ventana_Principal = Nothing
+        Dim vp = Global.Callavia.My.MyProject.Forms.Ventana_Principal
+        ' La carga inicial (con las compuertas de licencia) ya la hizo Preparar.
+        RemoveHandler vp.Load, DirectCast([Delegate].CreateDelegate(GetType(EventHandler), vp, "MDIParent1_Load"), EventHandler)
+        Dim cierre As Boolean = False
+        AddHandler vp.FormClosing, Sub(s, e)
+                                       cierre = True
+                                       e.Cancel = True
+                                   End Sub
+        vp.Show()
+        Entorno.AlMostrar("FrmAyuda") = Sub(f) DirectCast(f, FrmAyuda).Cerrar.PerformClick()
+        Using ayuda As New FrmAyuda()
+            ayuda.ShowDialog()
+        End Using
+        Global.Callavia.My.MyProject.Forms.Ventana_Principal = Nothing
+        Assert.True(cierre, String.Join(vbLf, Entorno.Dialogos))
+    End Sub
+
 End Class
