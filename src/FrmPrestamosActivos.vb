@@ -85,6 +85,7 @@ Public Class FrmPrestamosActivos
         AddHandler BtnDevolucion.Click, Sub(s, ev)
                                             Dim dev = New FrmDevolucion()
                                             dev.ShowDialog()
+                                            dev.Dispose()
                                             ' Reloads after the dialog closes so registered
                                             ' returns appear. With no selection the argument is
                                             ' Nothing and all loans load.

@@ -257,6 +257,7 @@ Partial Public Class Ventana_Principal
     Private Sub MnuAlquilerArticulos_Click(sender As Object, e As EventArgs)
         Dim frm As New FrmArticulosAlquiler()
         frm.ShowDialog()
+        frm.Dispose()
     End Sub
 
     ''' <summary>
@@ -265,6 +266,7 @@ Partial Public Class Ventana_Principal
     Private Sub MnuAlquilerPrestamo_Click(sender As Object, e As EventArgs)
         Dim frm As New FrmNuevoPrestamo()
         frm.ShowDialog()
+        frm.Dispose()
     End Sub
 
     ''' <summary>
@@ -273,6 +275,7 @@ Partial Public Class Ventana_Principal
     Private Sub MnuAlquilerDevolucion_Click(sender As Object, e As EventArgs)
         Dim frm As New FrmDevolucion()
         frm.ShowDialog()
+        frm.Dispose()
     End Sub
 
     ''' <summary>
@@ -281,6 +284,7 @@ Partial Public Class Ventana_Principal
     Private Sub MnuAlquilerActivos_Click(sender As Object, e As EventArgs)
         Dim frm As New FrmPrestamosActivos()
         frm.ShowDialog()
+        frm.Dispose()
     End Sub
 #End Region
 
@@ -402,6 +406,7 @@ Partial Public Class Ventana_Principal
             ' Here V1.5 opens as a modal dialog over this window, while in direct boot it opens
             ' modeless as the main window.
             v15.ShowDialog()
+            v15.Dispose()
         Catch ex As Exception
             MsgBox("Error abriendo V1.5: " & ex.Message, MsgBoxStyle.Critical, "Error")
         End Try
@@ -471,6 +476,7 @@ Partial Public Class Ventana_Principal
             ' Usar el formulario de usuarios existente
             Dim formUsuarios As New FrmUsuarios()
             formUsuarios.ShowDialog()
+            formUsuarios.Dispose()
         Catch ex As Exception
             ' Solo manejo errores de apertura del formulario existente
             Console.WriteLine($"Error abriendo formulario de usuarios: {ex.Message}")
@@ -490,6 +496,7 @@ Partial Public Class Ventana_Principal
             ' Abrir el formulario de usuarios modernizado
             Dim formUsuarios As New FrmUsuarios_New()
             formUsuarios.ShowDialog()
+            formUsuarios.Dispose()
 
         Catch ex As Exception
             ' Solo manejo errores de apertura del formulario
@@ -530,6 +537,7 @@ Partial Public Class Ventana_Principal
             ' Abrir nueva configuración general
             Dim formConfig As New FrmConfiguracionGeneral()
             formConfig.ShowDialog()
+            formConfig.Dispose()
 
         Catch ex As Exception
             MessageBox.Show($"Error abriendo configuración: {ex.Message}", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
