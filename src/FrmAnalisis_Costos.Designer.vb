@@ -197,6 +197,7 @@ Partial Class FrmAnalisis_Costos
         Me.AutoScaleDimensions = New System.Drawing.SizeF(9.0!, 20.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(1778, 868)
+        Me.Text = "Analisis Utilidad Bruta"
         Me.ControlBox = False
         Me.Controls.Add(Me.Txt_Porcentaje)
         Me.Controls.Add(Me.Label4)
@@ -217,7 +218,6 @@ Partial Class FrmAnalisis_Costos
         Me.ShowIcon = False
         Me.ShowInTaskbar = False
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
-        Me.Text = "Analisis Utilidad Bruta"
         CType(Me.Ventas, System.ComponentModel.ISupportInitialize).EndInit()
         Me.ResumeLayout(False)
         Me.PerformLayout()

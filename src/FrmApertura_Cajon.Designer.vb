@@ -105,6 +105,7 @@ Partial Class FrmApertura_Cajon
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(256, 132)
+        Me.Text = "Apertura Cajon"
         Me.ControlBox = False
         Me.Controls.Add(Me.Confirmar)
         Me.Controls.Add(Me.Cmb_Tipo)
@@ -119,7 +120,6 @@ Partial Class FrmApertura_Cajon
         Me.ShowIcon = False
         Me.ShowInTaskbar = False
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
-        Me.Text = "Apertura Cajon"
         Me.ResumeLayout(False)
         Me.PerformLayout()
 

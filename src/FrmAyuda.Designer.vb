@@ -102,6 +102,7 @@ Partial Class FrmAyuda
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(564, 202)
+        Me.Text = "Callavia Digital"
         Me.ControlBox = False
         Me.Controls.Add(Me.Label4)
         Me.Controls.Add(Me.Label3)
@@ -115,7 +116,6 @@ Partial Class FrmAyuda
         Me.ShowIcon = False
         Me.ShowInTaskbar = False
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
-        Me.Text = "Callavia Digital"
         Me.ResumeLayout(False)
         Me.PerformLayout()
 

@@ -188,6 +188,7 @@ Partial Class FrmCambio
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(323, 268)
+        Me.Text = "Pago y Cambio"
         Me.ControlBox = False
         Me.Controls.Add(Me.Confirmar)
         Me.Controls.Add(Me.Cerrar)
@@ -209,7 +210,6 @@ Partial Class FrmCambio
         Me.ShowIcon = False
         Me.ShowInTaskbar = False
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
-        Me.Text = "Pago y Cambio"
         Me.ResumeLayout(False)
         Me.PerformLayout()
 

@@ -260,6 +260,7 @@ Partial Class FrmConsolidacion
         Me.AutoScaleDimensions = New System.Drawing.SizeF(9.0!, 20.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(1778, 868)
+        Me.Text = "Consolidacion"
         Me.ControlBox = False
         Me.Controls.Add(Me.DataGridView1)
         Me.Controls.Add(Me.Nup_Mes)
@@ -282,7 +283,6 @@ Partial Class FrmConsolidacion
         Me.ShowIcon = False
         Me.ShowInTaskbar = False
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
-        Me.Text = "Consolidacion"
         CType(Me.Dinamico, System.ComponentModel.ISupportInitialize).EndInit()
         CType(Me.Nup_Mes, System.ComponentModel.ISupportInitialize).EndInit()
         CType(Me.Nup_Año, System.ComponentModel.ISupportInitialize).EndInit()

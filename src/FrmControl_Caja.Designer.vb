@@ -151,6 +151,7 @@ Partial Class FrmControl_Caja
         Me.AutoScaleDimensions = New System.Drawing.SizeF(9.0!, 20.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(1778, 868)
+        Me.Text = "FrmBase"
         Me.ControlBox = False
         Me.Controls.Add(Me.Ordenes)
         Me.Controls.Add(Me.Confirmar)
@@ -167,7 +168,6 @@ Partial Class FrmControl_Caja
         Me.ShowIcon = False
         Me.ShowInTaskbar = False
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
-        Me.Text = "FrmBase"
         CType(Me.Ordenes, System.ComponentModel.ISupportInitialize).EndInit()
         Me.ResumeLayout(False)
         Me.PerformLayout()

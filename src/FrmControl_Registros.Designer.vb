@@ -304,6 +304,7 @@ Partial Class FrmControl_Registros
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(1249, 537)
+        Me.Text = "FrmBase"
         Me.ControlBox = False
         Me.Controls.Add(Me.Dtp_Fecha_Registros)
         Me.Controls.Add(Me.Label10)
@@ -329,7 +330,6 @@ Partial Class FrmControl_Registros
         Me.ShowIcon = False
         Me.ShowInTaskbar = False
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
-        Me.Text = "FrmBase"
         CType(Me.Ordenes, System.ComponentModel.ISupportInitialize).EndInit()
         CType(Me.Registros, System.ComponentModel.ISupportInitialize).EndInit()
         CType(Me.Inconsistencias, System.ComponentModel.ISupportInitialize).EndInit()

@@ -245,6 +245,7 @@ Partial Class FrmEstado_Resultados
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(981, 445)
+        Me.Text = "FrmBase"
         Me.ControlBox = False
         Me.Controls.Add(Me.Nup_Mes)
         Me.Controls.Add(Me.Nup_Año)
@@ -266,7 +267,6 @@ Partial Class FrmEstado_Resultados
         Me.ShowIcon = False
         Me.ShowInTaskbar = False
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
-        Me.Text = "FrmBase"
         CType(Me.Grupos, System.ComponentModel.ISupportInitialize).EndInit()
         CType(Me.Rubros, System.ComponentModel.ISupportInitialize).EndInit()
         CType(Me.Nup_Mes, System.ComponentModel.ISupportInitialize).EndInit()

@@ -163,6 +163,7 @@ Partial Class FrmGestion_Grupos
         Me.AutoScaleDimensions = New System.Drawing.SizeF(9.0!, 20.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(1078, 963)
+        Me.Text = "Gestion Grupos"
         Me.ControlBox = False
         Me.Controls.Add(Me.Eliminar)
         Me.Controls.Add(Me.Grupos)
@@ -180,7 +181,6 @@ Partial Class FrmGestion_Grupos
         Me.ShowIcon = False
         Me.ShowInTaskbar = False
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
-        Me.Text = "Gestion Grupos"
         CType(Me.Grupos, System.ComponentModel.ISupportInitialize).EndInit()
         Me.ResumeLayout(False)
         Me.PerformLayout()

@@ -158,6 +158,7 @@ Partial Class FrmInformes
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(384, 248)
+        Me.Text = "Informes"
         Me.ControlBox = False
         Me.Controls.Add(Me.Gpb_Crear_Planilla)
         Me.Controls.Add(Me.Cerrar)
@@ -168,7 +169,6 @@ Partial Class FrmInformes
         Me.ShowIcon = False
         Me.ShowInTaskbar = False
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
-        Me.Text = "Informes"
         Me.Gpb_Crear_Planilla.ResumeLayout(False)
         Me.Gpb_Crear_Planilla.PerformLayout()
         Me.ResumeLayout(False)

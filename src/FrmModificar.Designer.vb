@@ -101,6 +101,7 @@ Partial Class FrmModificar
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(465, 150)
+        Me.Text = "Modificar"
         Me.ControlBox = False
         Me.Controls.Add(Me.Txt_Actual)
         Me.Controls.Add(Me.Confirmar)
@@ -114,7 +115,6 @@ Partial Class FrmModificar
         Me.ShowIcon = False
         Me.ShowInTaskbar = False
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
-        Me.Text = "Modificar"
         Me.ResumeLayout(False)
         Me.PerformLayout()
 

@@ -271,6 +271,7 @@ Partial Class FrmPresupuesto
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(1249, 499)
+        Me.Text = "Presupuesto"
         Me.ControlBox = False
         Me.Controls.Add(Me.Txt_Insumos)
         Me.Controls.Add(Me.Label4)
@@ -293,7 +294,6 @@ Partial Class FrmPresupuesto
         Me.ShowIcon = False
         Me.ShowInTaskbar = False
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
-        Me.Text = "Presupuesto"
         CType(Me.Ventas_Proyectadas, System.ComponentModel.ISupportInitialize).EndInit()
         CType(Me.Insumos, System.ComponentModel.ISupportInitialize).EndInit()
         CType(Me.Egresos_Proyectados, System.ComponentModel.ISupportInitialize).EndInit()

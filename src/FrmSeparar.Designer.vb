@@ -292,6 +292,7 @@ Partial Class FrmSeparar
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(1232, 438)
+        Me.Text = "Separar Cuenta"
         Me.ControlBox = False
         Me.Controls.Add(Me.Pasar_Todo)
         Me.Controls.Add(Me.Cmb_Mesa)
@@ -316,7 +317,6 @@ Partial Class FrmSeparar
         Me.ShowIcon = False
         Me.ShowInTaskbar = False
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
-        Me.Text = "Separar Cuenta"
         CType(Me.Mesa_Principal, System.ComponentModel.ISupportInitialize).EndInit()
         CType(Me.Mesa_Traspaso, System.ComponentModel.ISupportInitialize).EndInit()
         CType(Me.Nup_Cantidad, System.ComponentModel.ISupportInitialize).EndInit()
