@@ -99,6 +99,7 @@ Public Class FrmLoginNew
     End Sub
 
     Private Sub Cmb_Usuario_Leave(sender As Object, e As EventArgs) Handles Cmb_Usuario.Leave
+        If Cmb_Usuario.SelectedIndex = -1 Then Cmb_Usuario.SelectedIndex = Cmb_Usuario.FindStringExact(Cmb_Usuario.Text)
         If Cmb_Usuario.SelectedIndex = -1 And Cmb_Usuario.Text <> "" Then
             MsgBox("Selecione un Usuario Valido", MsgBoxStyle.Information, Nombre_Empresa)
             Cmb_Usuario.ResetText()

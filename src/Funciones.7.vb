@@ -483,6 +483,7 @@ Partial Module Funciones
     Public Sub Fun_Cmb_Leave(sender As Object, e As EventArgs, Optional Mensaje As String = "Selecione una opción valida")
 
         ' The message fires only for typed text that matches no item. An empty combo is accepted.
+        If sender.SelectedIndex = -1 Then sender.SelectedIndex = sender.FindStringExact(sender.Text)
         If sender.SelectedIndex = -1 And sender.Text <> "" Then
             MsgBox(Mensaje, vbInformation, Nombre_Empresa)
             sender.ResetText()

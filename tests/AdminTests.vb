@@ -258,6 +258,29 @@ Public Class AdminTests
         Assert.Equal("Limonada|Empaque vaso", Valor("Datos", "SELECT Item & '|' & Insumo FROM Configuracion_Inventario"))
     End Sub
 
+    ' Lo escrito en una lista que es uno de sus elementos se acepta al salir de ella (Fun_Cmb_Leave) y la regla
+    ' se guarda; lo escrito que no esta en la lista se rechaza con el mensaje y se borra.
+    <Fact>
+    Public Sub Listas_lo_escrito_se_acepta_solo_si_esta_en_la_lista()
+        Preparar()
+        Ejecutar("Datos", "INSERT INTO Productos (Producto, Precio) VALUES ('Limonada', 4000)")
+        Ejecutar("Datos", "INSERT INTO Insumos (Insumo, Inventario_Directo) VALUES ('Empaque vaso', False)")
+        Dim conf As New FrmConfiguracion_Inventario()
+        conf.Show()
+        ' Lo que hace el teclado en la caja de texto del combo de Mono.
+        Dim escrito = Campo(Of TextBox)(conf.Cmb_Item, "textbox_ctrl")
+        For Each texto In {"Pera", "Limonada"}
+            Disparar(escrito, "OnKeyPress", New KeyPressEventArgs(texto(0)))
+            escrito.Text = texto
+            Disparar(conf.Cmb_Item, "Leave")
+        Next
+        Assert.Equal(1, Entorno.Dialogos.Count)
+        conf.Cmb_Insumo.SelectedIndex = 0
+        conf.Txt_Cantidad.Text = "1"
+        conf.Confirmar.PerformClick()
+        Assert.Equal("Limonada|Empaque vaso", Valor("Datos", "SELECT Item & '|' & Insumo FROM Configuracion_Inventario"))
+    End Sub
+
     ' J29: el puntaje de uso sale de los datos del mes (ventas, arqueos, confirmaciones de inventario y
     ' danos); el asesor entra con su clave y registra un equipo y el inicio de su visita en Firebase.
     <Fact>
