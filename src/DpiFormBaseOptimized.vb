@@ -679,6 +679,14 @@ Public Class DpiFormBaseOptimized
             End If
         End If
     End Sub
+
+    ' Mono apila las ventanas de los controles en el orden en que las crea (el primero agregado, que el diseñador pone
+    ' al frente, queda al fondo) y solo las reordena en VisibleChanged, que no llega al mostrar un formulario con
+    ' ShowInTaskbar en False: las etiquetas tapan sus cajas. Alzarlos del ultimo al primero, ya mostrado, lo reordena.
+    Protected Overrides Sub OnShown(e As EventArgs)
+        For Each ctrl As Control In Me.Controls.Cast(Of Control).Reverse().ToList() : ctrl.BringToFront() : Next
+        MyBase.OnShown(e)
+    End Sub
 #Region "Theme Styling Functionality"
 
     ' Variables para theme styling

@@ -60,11 +60,6 @@ Public Class FrmHistorial_Insumos
         Fecha = Now.ToShortDateString
     End Sub
 
-    ' Cada etiqueta llega hasta debajo de su caja; Mono deja las cajas detras de las etiquetas, que tapan su texto.
-    Private Sub Frm_Shown(sender As Object, e As EventArgs) Handles MyBase.Shown
-        For Each Caja As Control In {Cmb_Tipo, Dtp_Fecha, Cmb_Insumo, Txt_Inventario_Inicial, Txt_Entradas, Txt_Salidas, Txt_Consumo, Txt_Inventario_Actual} : Caja.BringToFront() : Next
-    End Sub
-
     Private Sub Confirmar_Click(sender As Object, e As EventArgs) Handles Confirmar.Click
         LlenarGrid()
         Anterior.Visible = True

@@ -515,6 +515,21 @@ Public Class CatalogoTests
         Assert.Equal({"Jugo"}, frm.Lista_Movimientos.Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow).Select(Function(r) CStr(r.Cells("Producto").Value)).ToArray())
     End Sub
 
+    ' J35: la caja Tipo de Movimientos internos se ve delante de su etiqueta: el borde derecho de la etiqueta, que cae
+    ' dentro de la caja, no se ve sobre ella.
+    <Fact>
+    Public Sub Movimientos_internos_la_etiqueta_no_tapa_su_caja()
+        Preparar()
+        Dim frm = Forma(New FrmMovimientos_Internos())
+        Esperar(Function() False, 1)
+        Dim borde = frm.RectangleToScreen(New Rectangle(frm.Label1.Right - 1, frm.Cmb_Tipo.Top + 4, 1, frm.Cmb_Tipo.Height - 8))
+        Using bmp As New Bitmap(1, borde.Height), g = Graphics.FromImage(bmp)
+            g.CopyFromScreen(borde.Location, Point.Empty, bmp.Size)
+            Assert.True(Enumerable.Range(0, borde.Height).Count(Function(y) bmp.GetPixel(0, y).GetBrightness() < 0.3F) < borde.Height \ 2)
+        End Using
+        frm.Close()
+    End Sub
+
     ' J22: editar el telefono de un cliente en la lista pregunta una vez y lo guarda.
     <Fact>
     Public Sub Cliente_editado_en_la_lista_pregunta_una_vez_y_guarda()
