@@ -502,7 +502,7 @@ Public Class CartaFacturaRenderer
             Dim sfTotal As New StringFormat() With {.FormatFlags = StringFormatFlags.NoClip, .Alignment = StringAlignment.Far,
                                                 .LineAlignment = StringAlignment.Center}
             ' Shows _datos.Total as given; it is not computed from the rows above.
-            g.DrawString("TOTAL  " & Format(_datos.Total, "$#,##0"), _fntBold, brushTxtTot, rectTotal, sfTotal)
+            g.DrawString("TOTAL  " & Format(_datos.Total, "$#,##0"), _fntBold, brushTxtTot, New RectangleF(boxX + pad, yActual, boxW - pad * 2, hFila + 8), sfTotal)
         End Using
 
         ' ── Texto adicional (izquierda, dentro de la sección) ────

@@ -97,9 +97,6 @@ Partial Class FrmVentas
             End If
 
             _cartaRenderer = New CartaFacturaRenderer(datos)
-
-            ' Configurar el tamaño del papel en la página de impresión
-            e.PageSettings.PaperSize = New Printing.PaperSize("Letter", 850, 1100) ' 8.5 x 11 pulgadas
         End If
 
         ' Dibujar la página usando el renderer
@@ -110,6 +107,11 @@ Partial Class FrmVentas
         If Not e.HasMorePages Then
             _cartaRenderer = Nothing
         End If
+    End Sub
+
+    ' El papel Carta va antes de la primera página: Mono hace la hoja con el papel del documento al empezar.
+    Private Sub HojaImpresion_BeginPrint(sender As Object, e As PrintEventArgs) Handles HojaImpresion.BeginPrint
+        If Formato_Impresion = "Carta" Then HojaImpresion.DefaultPageSettings.PaperSize = New Printing.PaperSize("Letter", 850, 1100) ' 8.5 x 11 pulgadas
     End Sub
 
     Private Sub HojaImpresion2_PrintPage(sender As Object, e As PrintPageEventArgs) Handles HojaImpresion2.PrintPage

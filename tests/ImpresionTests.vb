@@ -60,13 +60,17 @@ Public Class ImpresionTests
             Assert.Contains("Callavia Pruebas", texto)
             Assert.Contains("TOTAL $28.500", texto)
             ' Pago y cambio van en el recuadro translucido de totales, que el PostScript de Mono pasa a imagen.
-            ' La cabecera blanca va dentro de su franja de color: a 72 ppp un pixel es un punto de la hoja.
+            ' La hoja es Carta; la cabecera blanca y el TOTAL van dentro de su franja de color: a 72 ppp un pixel es un punto de la hoja.
             Dim pdf = New IO.DirectoryInfo(IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")).GetFiles("*.pdf").Where(Function(a) a.LastWriteTime >= desde).OrderBy(Function(a) a.Length).Last().FullName
-            Dim nombre = Text.RegularExpressions.Regex.Match(Entorno.Salida("pdftotext", $"-bbox ""{pdf}"" -"), "xMax=""([\d.]+)"" yMax=""([\d.]+)"">Pruebas<")
+            Assert.Contains("612 x 792", Entorno.Salida("pdfinfo", $"""{pdf}"""))
+            Dim cajas = Entorno.Salida("pdftotext", $"-bbox ""{pdf}"" -")
+            Dim nombre = Text.RegularExpressions.Regex.Match(cajas, "xMax=""([\d.]+)"" yMax=""([\d.]+)"">Pruebas<")
+            Dim total = Text.RegularExpressions.Regex.Match(cajas, ">TOTAL</word>\s*<word xMin=""[\d.]+"" yMin=""([\d.]+)"" xMax=""([\d.]+)"" yMax=""([\d.]+)"">\$28[.,]500<")
             Dim png = IO.Path.Combine(IO.Path.GetTempPath(), "carta")
             Entorno.Salida("pdftoppm", $"-png -r 72 -singlefile ""{pdf}"" ""{png}""")
             Using hoja As New Bitmap(png & ".png")
                 Assert.True(hoja.GetPixel(CInt(Val(nombre.Groups(1).Value)) + 3, CInt(Val(nombre.Groups(2).Value)) - 3).GetBrightness() < 0.5F, nombre.Value)
+                Assert.True(hoja.GetPixel(CInt(Val(total.Groups(2).Value)) + 2, CInt((Val(total.Groups(1).Value) + Val(total.Groups(3).Value)) / 2)).GetBrightness() < 0.9F, total.Value)
             End Using
         Finally
             Entorno.Cerrar()
