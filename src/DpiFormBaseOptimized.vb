@@ -416,8 +416,8 @@ Public Class DpiFormBaseOptimized
 
                 ' CInt rounds half to even. A 75-wide control at 1.25 becomes 94, and a 13-high
                 ' one at 1.5 becomes 20.
-                Dim newSize As New Size(CInt(originalSize.Width * scaleFactor),
-                                        CInt(originalSize.Height * scaleFactor))
+                Dim newSize As New Size(Math.Max(ctrl.MinimumSize.Width, CInt(originalSize.Width * scaleFactor)),
+                                        Math.Max(ctrl.MinimumSize.Height, CInt(originalSize.Height * scaleFactor)))
                 ctrl.Size = newSize
 
                 ' Las fuentes estándar del formulario se mantienen iguales a la fuente del formulario

@@ -383,6 +383,7 @@ Public MustInherit Class FrmBaseListadoVisual
         ListaItems.ReadOnly = True
         ListaItems.RowHeadersVisible = False
         ListaItems.SelectionMode = DataGridViewSelectionMode.FullRowSelect
+        ListaItems.RowTemplate.Height = AlturaFilaGridCanonica()
 
         ' DoubleBuffered para reducir parpadeo durante el paginado.
         Dim pDouble As System.Reflection.PropertyInfo = GetType(DataGridView).GetProperty("DoubleBuffered", System.Reflection.BindingFlags.Instance Or System.Reflection.BindingFlags.NonPublic)
@@ -627,8 +628,8 @@ Public MustInherit Class FrmBaseListadoVisual
             pnlActions.Dock = DockStyle.Bottom
             pnlActions.Height = ACTIONS_HEIGHT
             pnlActions.Padding = New Padding(ACTIONS_PAD, 10, 28, ACTIONS_PAD)
-            pnlRightContent.Controls.Add(pnlActions)
             pnlRightContent.Controls.Add(pnlTabHost)
+            pnlRightContent.Controls.Add(pnlActions)
         Else
             ' ── Layout clásico: una tabla de detalle ──
             '   Con imagen (nomenclatura) se agrega una 3ra columna

@@ -278,7 +278,6 @@ Partial Public Class FrmInventarioHubV15
                 CargarPaginaSinParpadeo(Sub()
                     ListaItems.AutoGenerateColumns = True
                     ListaItems.DataSource = Nothing
-                    ListaItems.RowTemplate.Height = AlturaFilaGridCanonica()
                     ListaItems.DataSource = dtData
                     ConfigurarColumnasGrid()
                 End Sub)
@@ -552,7 +551,7 @@ Partial Public Class FrmInventarioHubV15
             .Text = titulo,
             .Font = New Font("Segoe UI", 9, FontStyle.Bold),
             .AutoSize = False,
-            .Size = New Size(ancho - 10, 18),
+            .Size = New Size(ancho - 10, 20),
             .Location = New Point(0, 0),
             .TextAlign = ContentAlignment.MiddleLeft,
             .Tag = TAG_TITULO_CAMPO_PESTANA

@@ -63,6 +63,9 @@ Partial Public Class FrmUsuarios_New
         Me.InitializeComponent()
 
         ' Configure form size and DPI scale
+        For Each c As Control In pnlPager.Controls
+            c.MinimumSize = Size.Empty
+        Next
         DpiManager.ConfigureFormDpiComplete(Me, 144UI, New Size(1100, 1019), True)
 
         ' Inicializar HelpProvider (opcional)
@@ -152,6 +155,7 @@ Partial Public Class FrmUsuarios_New
             styleApplicator.ApplyButtonTheme(BtnEliminar, ButtonThemeType.Danger, temaActual)
             styleApplicator.ApplyButtonTheme(BtnActualizar, ButtonThemeType.Primary, temaActual)
             styleApplicator.ApplyButtonTheme(Cerrar, ButtonThemeType.Secondary, temaActual)
+            Cerrar.Top = pnlFooter.Height - Cerrar.Height - 8
 
             ' ✅ Labels de título
             For Each lbl As Label In {Label1, Label2, Label3, Label4, Label5, Label6}
@@ -169,6 +173,7 @@ Partial Public Class FrmUsuarios_New
 
                 ' ✅ Usar CallaviaFormStyleApplicator para consistencia completa
                 styleApplicator.ApplyDataGridViewTheme(dgvUsuarios, temaActual)
+                dgvUsuarios.RowTemplate.Height = 40
             End If
 
             ' Apply search button style from theme
@@ -1125,7 +1130,7 @@ Partial Public Class FrmUsuarios_New
             Dim styleApplicator As New CallaviaFormStyleApplicator()
             styleApplicator.ApplyDataGridViewTheme(dgvUsuarios, tema)
 
-            dgvUsuarios.AutoSizeRowsMode = DataGridViewAutoSizeRowsMode.AllCells
+            dgvUsuarios.AutoSizeRowsMode = DataGridViewAutoSizeRowsMode.None
             dgvUsuarios.DefaultCellStyle.WrapMode = DataGridViewTriState.True
             dgvUsuarios.RowTemplate.Height = 40
             dgvUsuarios.RowTemplate.MinimumHeight = 40

@@ -336,4 +336,37 @@ Public Class V15InventarioTests
         End Using
     End Sub
 
+    ' Un control se ve entero si cabe en el area de cada contenedor que lo rodea.
+    Private Shared Function Entero(c As Control) As Boolean
+        Dim r = c.RectangleToScreen(c.ClientRectangle)
+        Dim p = c.Parent
+        Do Until p Is Nothing
+            If Not p.RectangleToScreen(p.ClientRectangle).Contains(r) Then Return False
+            p = p.Parent
+        Loop
+        Return True
+    End Function
+
+    ' Bajo Mono: las filas de las listas (hub y usuarios) caben su letra de 12 pt; el paginador, Cerrar y el resumen
+    ' de Ventas se ven enteros, el resumen por encima de la barra de acciones.
+    <Fact>
+    Public Sub Listas_muestran_sus_filas_paginador_y_resumen_enteros()
+        Preparar()
+        Receta()
+        Ejecutar("Datos", "INSERT INTO Usuarios (Nombre, Contraseña, Rol, Activo) VALUES ('Marta', '1', 'Empleado', 'Si'), ('Luis', '2', 'Administrador', 'Si')")
+        Dim hub = Forma(New FrmInventarioHubV15())
+        Dim usuarios = Forma(New FrmUsuarios_New())
+        For Each g In {Grilla(hub), usuarios.dgvUsuarios}
+            Assert.Equal(2, g.Rows.Count)
+            Assert.True(g.Rows(0).Height >= g.DefaultCellStyle.Font.Height + 9, $"{g.Name}: fila de {g.Rows(0).Height} px")
+        Next
+        Dim resumen = Controles(hub).OfType(Of Label).First(Function(l) l.Text = "ENTRADAS:")
+        Dim barra = Campo(Of FlowLayoutPanel)(hub, "pnlActions")
+        Assert.False(barra.RectangleToScreen(barra.ClientRectangle).IntersectsWith(resumen.RectangleToScreen(resumen.ClientRectangle)))
+        Assert.True(resumen.Height >= resumen.Font.Height, $"ENTRADAS: {resumen.Height} px")
+        For Each c In {"btnFirst", "btnPrev", "lblPage", "btnNext", "btnLast"}.SelectMany(Function(n) {Campo(Of Control)(hub, n), Campo(Of Control)(usuarios, n)}).Concat({usuarios.Cerrar, resumen})
+            Assert.True(Entero(c), $"{c.FindForm().Name}.{c.Name} {c.Bounds} en {c.Parent.ClientRectangle}")
+        Next
+    End Sub
+
 End Class
