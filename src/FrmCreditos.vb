@@ -779,6 +779,10 @@ Public Class FrmCreditos
             FuncionesImpresion.ImprimirDocumentoSeguro(Me.HojaImpresion, Variables_Generales.Impresora_Factura, "el comprobante de abono")
         End If
     End Sub
+    ' El papel Carta va antes de la primera página: Mono hace la hoja con el papel del documento al empezar.
+    Private Sub HojaImpresion_BeginPrint(sender As Object, e As PrintEventArgs) Handles HojaImpresion.BeginPrint
+        If Variables_Generales.Formato_Impresion = "Carta" Then HojaImpresion.DefaultPageSettings.PaperSize = New PaperSize("Letter", 850, 1100) ' 8.5 x 11 pulgadas
+    End Sub
     Private Sub HojaImpresion_PrintPage(sender As Object, e As PrintPageEventArgs) Handles HojaImpresion.PrintPage
         AjustarEscalaHoja(sender, e)
 
@@ -1196,12 +1200,7 @@ Public Class FrmCreditos
                                        "Factura pagada completamente. ¡Gracias por elegirnos!",
                                        "¡Gracias por elegirnos!")
 
-                ' After this, Letter size is forced at 850 x 1100 hundredths of an inch (8.5 x 11
-                ' in), whatever the printer's default.
                 _cartaRenderer = New CartaFacturaRenderer(datos)
-
-                ' Forzar tamaño Carta (8.5" x 11") independientemente de la impresora
-                e.PageSettings.PaperSize = New PaperSize("Letter", 850, 1100)
 
             End If
 

@@ -774,6 +774,11 @@ Public Class FrmIngresos
         End If
     End Sub
 
+    ' El papel Carta va antes de la primera página: Mono hace la hoja con el papel del documento al empezar.
+    Private Sub HojaImpresion_BeginPrint(sender As Object, e As PrintEventArgs) Handles HojaImpresion.BeginPrint
+        If Formato_Impresion = "Carta" Then HojaImpresion.DefaultPageSettings.PaperSize = New PaperSize("Letter", 850, 1100) ' 8.5 x 11 pulgadas
+    End Sub
+
     Private Sub HojaImpresion_PrintPage(sender As Object, e As PrintPageEventArgs) Handles HojaImpresion.PrintPage
         AjustarEscalaHoja(sender, e)
 
@@ -1125,9 +1130,6 @@ Public Class FrmIngresos
                 datos.Total = ParsearDecimal(fila.Cells("Total").Value)
 
                 _cartaRenderer = New CartaFacturaRenderer(datos)
-
-                ' Configurar papel Carta
-                e.PageSettings.PaperSize = New PaperSize("Letter", 850, 1100)
             End If
 
             ' Imprimir la página

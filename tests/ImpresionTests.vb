@@ -61,8 +61,7 @@ Public Class ImpresionTests
             Assert.Contains("TOTAL $28.500", texto)
             ' Pago y cambio van en el recuadro translucido de totales, que el PostScript de Mono pasa a imagen.
             ' La hoja es Carta; la cabecera blanca y el TOTAL van dentro de su franja de color: a 72 ppp un pixel es un punto de la hoja.
-            Dim pdf = New IO.DirectoryInfo(IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")).GetFiles("*.pdf").Where(Function(a) a.LastWriteTime >= desde).OrderBy(Function(a) a.Length).Last().FullName
-            Assert.Contains("612 x 792", Entorno.Salida("pdfinfo", $"""{pdf}"""))
+            Dim pdf = PdfCarta(desde)
             Dim cajas = Entorno.Salida("pdftotext", $"-bbox ""{pdf}"" -")
             Dim nombre = Text.RegularExpressions.Regex.Match(cajas, "xMax=""([\d.]+)"" yMax=""([\d.]+)"">Pruebas<")
             Dim total = Text.RegularExpressions.Regex.Match(cajas, ">TOTAL</word>\s*<word xMin=""[\d.]+"" yMin=""([\d.]+)"" xMax=""([\d.]+)"" yMax=""([\d.]+)"">\$28[.,]500<")
@@ -76,6 +75,14 @@ Public Class ImpresionTests
             Entorno.Cerrar()
         End Try
     End Sub
+
+    ' El PDF impreso desde "desde", en hoja Carta (8.5 x 11 pulgadas: 612 x 792 puntos).
+    Private Shared Function PdfCarta(desde As DateTime) As String
+        Entorno.Impresos(desde)
+        Dim pdf = New IO.DirectoryInfo(IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")).GetFiles("*.pdf").Where(Function(a) a.LastWriteTime >= desde).OrderBy(Function(a) a.Length).Last().FullName
+        Assert.Contains("612 x 792", Entorno.Salida("pdfinfo", $"""{pdf}"""))
+        Return pdf
+    End Function
 
     ' Segunda impresora de ordenes (barra). La cola "Callavia_PDF_2" la agrega .ci/run como la primera.
     <Fact>
@@ -161,6 +168,9 @@ Public Class ImpresionTests
             Assert.True(texto.Contains("-Almuerzo") AndAlso texto.Contains("2x$12.000=$24.000"), texto & String.Join(vbLf, Entorno.Dialogos))
             Assert.Contains("1x$5.000=$5.000", texto)
             Assert.Contains("Total= $29.000", texto)
+            Formato_Impresion = "Carta" : desde = DateTime.Now
+            frm.Imprimir.PerformClick()
+            PdfCarta(desde)
             frm.Close()
         Finally
             Entorno.Cerrar()
@@ -184,6 +194,9 @@ Public Class ImpresionTests
             Assert.Contains("$9.000 Abono", texto)
             Assert.Contains("Total Factura: $29.000", texto)
             Assert.Contains("Saldo pendiente: $20.000", texto)
+            Formato_Impresion = "Carta" : desde = DateTime.Now
+            frm.Imprimir.PerformClick()
+            PdfCarta(desde)
             frm.Close()
         Finally
             Entorno.Cerrar()
