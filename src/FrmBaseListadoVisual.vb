@@ -1387,8 +1387,9 @@ Public MustInherit Class FrmBaseListadoVisual
             applicator.ApplyButtonTheme(BtnCancelar, ButtonThemeType.Secondary, tema)
             applicator.ApplyButtonTheme(BtnEliminar, ButtonThemeType.Danger, tema)
             applicator.ApplyButtonTheme(BtnCerrar, ButtonThemeType.Secondary, tema)
-            ' Set after ApplyButtonTheme, so this height is the one that remains.
-            BtnCerrar.Height = BTN_HEIGHT
+            ' Set after ApplyButtonTheme: the CRUD buttons' scaled height, centred in the footer.
+            BtnCerrar.Height = BtnNuevo.Height
+            BtnCerrar.Top = (pnlFooter.Height - BtnCerrar.Height) \ 2
             ' Labels de detalle: color de TITULO del tema.
             If tblDetalle IsNot Nothing Then
                 For Each c As Control In tblDetalle.Controls

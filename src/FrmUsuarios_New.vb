@@ -1256,8 +1256,8 @@ Partial Public Class FrmUsuarios_New
                 BtnAyuda.Text = "❓"
             End If
 
-            ' ✅ PASO 5: Configurar tamaño de 36x36px y reposicionar
-            Dim buttonSize As Integer = 36 ' Size fijo de 36x36
+            ' ✅ PASO 5: Configurar tamaño (36x36px, sin pasar la barra de título) y reposicionar
+            Dim buttonSize As Integer = Math.Min(36, pnlTitleBar.Height - 4)
             BtnAyuda.Size = New Size(buttonSize, buttonSize)
             BtnAyuda.MinimumSize = New Size(buttonSize, buttonSize)
             BtnAyuda.MaximumSize = New Size(buttonSize, buttonSize)
@@ -1300,8 +1300,8 @@ Partial Public Class FrmUsuarios_New
                 Exit Sub
             End If
 
-            ' Usar tamaño fijo de 36x36
-            Dim buttonSize As Integer = 36
+            ' Usar el tamaño que le dio SetupHelpButton
+            Dim buttonSize As Integer = BtnAyuda.Width
             Dim buttonPadding As Integer = 8
 
             ' Obtener ancho del panel contenedor padre

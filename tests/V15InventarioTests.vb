@@ -364,7 +364,7 @@ Public Class V15InventarioTests
         Dim barra = Campo(Of FlowLayoutPanel)(hub, "pnlActions")
         Assert.False(barra.RectangleToScreen(barra.ClientRectangle).IntersectsWith(resumen.RectangleToScreen(resumen.ClientRectangle)))
         Assert.True(resumen.Height >= resumen.Font.Height, $"ENTRADAS: {resumen.Height} px")
-        For Each c In {"btnFirst", "btnPrev", "lblPage", "btnNext", "btnLast"}.SelectMany(Function(n) {Campo(Of Control)(hub, n), Campo(Of Control)(usuarios, n)}).Concat({usuarios.Cerrar, resumen})
+        For Each c In {"btnFirst", "btnPrev", "lblPage", "btnNext", "btnLast"}.SelectMany(Function(n) {Campo(Of Control)(hub, n), Campo(Of Control)(usuarios, n)}).Concat({usuarios.Cerrar, usuarios.BtnAyuda, Campo(Of Control)(hub, "BtnCerrar"), resumen})
             Assert.True(Entero(c), $"{c.FindForm().Name}.{c.Name} {c.Bounds} en {c.Parent.ClientRectangle}")
         Next
     End Sub
