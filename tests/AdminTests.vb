@@ -8,7 +8,6 @@ Public Class AdminTests
 
     Private Sub Preparar()
         Entorno.Preparar()
-        DependencyContainer.Instance.Clear()
         Carga_Configuracion()
         Try : Permisos_Usuario() : Catch : End Try
     End Sub
@@ -18,8 +17,6 @@ Public Class AdminTests
             f.Dispose()
         Next
         Entorno.Cerrar()
-        ' El servicio de datos del contenedor guarda la Ruta de esta prueba: las siguientes lo crean de nuevo.
-        DependencyContainer.Instance.Clear()
         Usuario_Permisos = CType(_sesion(0), DataTable) : Usuario = CStr(_sesion(1)) : HayConexionInternet = CBool(_sesion(2))
         Color_Fondo = _colores(0) : Color_Form = _colores(1) : Color_Form_Oscuro = _colores(2) : Color_Label = _colores(3)
         GetType(CallaviaStyleManager).GetField("_currentTheme", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(CallaviaStyleManager.Instance, TypeDefinitions.CallaviaTema.Azul)

@@ -37,6 +37,9 @@ Public Module Entorno
         Globalization.CultureInfo.DefaultThreadCurrentCulture = New Globalization.CultureInfo("es-CO")
         Threading.Thread.CurrentThread.CurrentCulture = Globalization.CultureInfo.DefaultThreadCurrentCulture
 
+        ' Como un arranque nuevo: los servicios del contenedor (datos de la Ruta anterior, intentos fallidos de
+        ' sesion que bloquean una cuenta) no pasan de una prueba a otra.
+        DependencyContainer.Instance.Clear()
         EnsureBDTemplates(Ruta)
         Conexion_Datos = Conexion("Datos")
         Conexion_Registros = Conexion("Registros")
