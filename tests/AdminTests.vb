@@ -23,6 +23,19 @@ Public Class AdminTests
         Entorno.RespuestaDialogos = DialogResult.OK
     End Sub
 
+    ' Inicia sesion con el boton Login de la barra de la ventana principal (FrmLoginNew) y la devuelve.
+    Private Shared Function EntrarDesdeLaBarra(nombre As String, clave As String) As Ventana_Principal
+        Entorno.AlMostrar("FrmLogin_Legacy") = Sub(f)
+                                                   Dim login = DirectCast(f, FrmLoginNew)
+                                                   login.Cmb_Usuario.Text = nombre
+                                                   login.Txt_Contraseña.Text = clave
+                                                   login.Confirmar.PerformClick()
+                                               End Sub
+        Dim principal = Global.Callavia.My.MyProject.Forms.Ventana_Principal
+        principal.Login.PerformClick()
+        Return principal
+    End Function
+
     Private Shared Function Tarjeta(frm As FrmUsuarios, nombre As String) As UserCard
         Return frm.flpUsersList.Controls.OfType(Of UserCard).First(Function(c) c.UserName = nombre)
     End Function
@@ -74,14 +87,7 @@ Public Class AdminTests
         Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("no coinciden"))
         Assert.Equal("clave123", Valor("Datos", "SELECT Contraseña FROM Usuarios WHERE Nombre = 'Lucia'"))
 
-        Entorno.AlMostrar("FrmLogin_Legacy") = Sub(f)
-                                               Dim login = DirectCast(f, FrmLoginNew)
-                                               login.Cmb_Usuario.Text = "Lucia"
-                                               login.Txt_Contraseña.Text = "clave123"
-                                               login.Confirmar.PerformClick()
-                                           End Sub
-        Dim principal = Global.Callavia.My.MyProject.Forms.Ventana_Principal
-        principal.Login.PerformClick()
+        Dim principal = EntrarDesdeLaBarra("Lucia", "clave123")
         Assert.True(Entorno.Dialogos.Any(Function(d) d.Contains("Bienvenido, Lucia")), String.Join(vbLf, Entorno.Dialogos))
         Dim concedidos = Usuario_Permisos.Columns.Cast(Of DataColumn).Where(Function(c) c.ColumnName <> "Activo").Where(Function(c) CStr(Usuario_Permisos.Rows(0)(c).ToString()) = "Si").Select(Function(c) c.ColumnName)
         Assert.Equal({"Historial_Facturas", "Modificar_Asignaciones"}, concedidos.OrderBy(Function(c) c).ToArray())
@@ -435,14 +441,7 @@ Public Class AdminTests
         Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("Usuario creado correctamente"))
         Assert.Equal("Empleado|clave9|Si", String.Join("|", Valor("Datos", "SELECT Rol & '|' & Contraseña & '|' & Activo FROM Usuarios WHERE Nombre = 'Marta'")))
 
-        Entorno.AlMostrar("FrmLogin_Legacy") = Sub(f)
-                                               Dim login = DirectCast(f, FrmLoginNew)
-                                               login.Cmb_Usuario.Text = "Marta"
-                                               login.Txt_Contraseña.Text = "clave9"
-                                               login.Confirmar.PerformClick()
-                                           End Sub
-        Dim principal = Global.Callavia.My.MyProject.Forms.Ventana_Principal
-        principal.Login.PerformClick()
+        Dim principal = EntrarDesdeLaBarra("Marta", "clave9")
         Assert.Equal("Marta|Empleado", principal.Txt_Usuario.Text & "|" & principal.Txt_Rol.Text)
         Assert.False(principal.Tsp_Insumos_Asigandos.Available)
         Assert.Equal("No", Usuario_Permisos.Rows(0)("Visualizar_Totales"))
