@@ -172,11 +172,18 @@ Public Module FuncionesImpresion
 
     ''' <summary>
     ''' El botón Imprimir de la vista previa de Mono (su barra ToolBar) no imprime nada: aquí manda el
-    ''' documento a la impresora dada.
+    ''' documento a la impresora dada, con el controlador de la impresora: el de la vista previa, que la
+    ''' vista deja en el documento, solo vuelve a dibujarla. Después lo repone, para que la vista se redibuje.
     ''' </summary>
     Public Sub ImprimirDesdeVista(vista As PrintPreviewDialog, impresora As String, contexto As String)
         For Each barra In vista.Controls.OfType(Of ToolBar)()
-            AddHandler barra.ButtonClick, Sub(s, ev) If ev.Button Is barra.Buttons(0) Then ImprimirDocumentoSeguro(vista.Document, impresora, contexto)
+            AddHandler barra.ButtonClick, Sub(s, ev)
+                                              If ev.Button IsNot barra.Buttons(0) Then Return
+                                              Dim controlador = vista.Document.PrintController
+                                              vista.Document.PrintController = New StandardPrintController()
+                                              ImprimirDocumentoSeguro(vista.Document, impresora, contexto)
+                                              vista.Document.PrintController = controlador
+                                          End Sub
         Next
     End Sub
 

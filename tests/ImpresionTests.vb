@@ -211,11 +211,7 @@ Public Class ImpresionTests
             Dim desde = DateTime.Now
             Using frm As New FrmConfiguracionGeneral()
                 frm.Show()
-                Entorno.AlMostrar(If(New PrintPreviewDialog().Name, "")) = Sub(f)
-                                                                       Dim barra = f.Controls.OfType(Of ToolBar)().Single()
-                                                                       Disparar(barra, "OnButtonClick", New ToolBarButtonClickEventArgs(barra.Buttons(0)))
-                                                                       f.Close()
-                                                                   End Sub
+                Entorno.AlMostrar(If(New PrintPreviewDialog().Name, "")) = AddressOf ImprimirConLaPaginaDibujada
                 Dim boton = CType(GetType(FrmConfiguracionGeneral).GetProperty("BtnImpresionPreview", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frm), Button)
                 Disparar(boton, "OnClick", EventArgs.Empty)
             End Using
@@ -276,11 +272,7 @@ Public Class ImpresionTests
                 sesiones.CurrentCell = sesiones.Rows(0).Cells.Cast(Of DataGridViewCell).First(Function(c) c.Visible)
                 Llamar(frm, "BtnReporteCompleto_Click", frm, EventArgs.Empty)
                 Dim desde = DateTime.Now
-                Entorno.AlMostrar(If(New PrintPreviewDialog().Name, "")) = Sub(f)
-                                                                               Dim barra = f.Controls.OfType(Of ToolBar)().Single()
-                                                                               Disparar(barra, "OnButtonClick", New ToolBarButtonClickEventArgs(barra.Buttons(0)))
-                                                                               f.Close()
-                                                                           End Sub
+                Entorno.AlMostrar(If(New PrintPreviewDialog().Name, "")) = AddressOf ImprimirConLaPaginaDibujada
                 Llamar(frm, "BtnReporteImprimir_Click", frm, EventArgs.Empty)
                 Dim texto = Text.RegularExpressions.Regex.Replace(String.Join(vbLf, Entorno.Impresos(desde)), " +", " ")
                 Assert.True(texto.Contains("Harina Dif: -3"), texto & String.Join(vbLf, Entorno.Dialogos))
@@ -290,6 +282,16 @@ Public Class ImpresionTests
         Finally
             Entorno.Cerrar()
         End Try
+    End Sub
+
+    ' Como el usuario: pulsa Imprimir (primer boton de la barra de la vista previa) cuando la vista ya dibujo su pagina.
+    Private Shared Sub ImprimirConLaPaginaDibujada(f As Form)
+        Dim vista = CType(f, PrintPreviewDialog)
+        Dim paginas = GetType(PrintPreviewControl).GetField("page_infos", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Assert.True(Esperar(Function() paginas.GetValue(vista.PrintPreviewControl) IsNot Nothing), "La vista previa no dibujo su pagina")
+        Dim barra = f.Controls.OfType(Of ToolBar)().Single()
+        Disparar(barra, "OnButtonClick", New ToolBarButtonClickEventArgs(barra.Buttons(0)))
+        f.Close()
     End Sub
 
     Private Shared Sub PrepararV15()
