@@ -43,6 +43,7 @@ Public Class FrmCreditos
         FormularioComboBoxes.ConfigurarComboBox(Cmb_Estado, New String() {"Abono", "Credito", "Pagada", "Multiple"}, "Credito")
         FormularioComboBoxes.ConfigurarComboBox(Cmb_Tipo_Abono, New String() {"Efectivo", "Transferencia"}, "Efectivo")
         FormularioComboBoxes.ConfigurarComboBoxDesdeBD(Cmb_Cliente, "SELECT Nombre FROM Clientes", "Datos", "Nombre", "")
+        Funciones.Fun_Alto_Filas(Creditos)
         LlenarGrid()
         Variables_Generales.Restriccion = "Creditos"
         Restricciones.Restriccion_Version()
