@@ -2,6 +2,7 @@ Option Compare Text
 
 Public Class FrmAnalisis_Costos
     Private Sub Frm_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        Fun_Alto_Filas(Ventas)
         Me.BackColor = Color_Fondo
         Cerrar.ForeColor = Color_Label
         Cerrar.BackColor = Color_Form

@@ -5,6 +5,9 @@ Imports System.ComponentModel
 Public Class FrmControl_Registros
 
     Private Sub Frm_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        Fun_Alto_Filas(Ordenes)
+        Fun_Alto_Filas(Registros)
+        Fun_Alto_Filas(Inconsistencias)
         Me.BackColor = Color_Fondo
         Cerrar.ForeColor = Color_Label
         Cerrar.BackColor = Color_Form
