@@ -1209,9 +1209,9 @@ Public Class FrmVerificacionInventarioV15
         End Try
     End Sub
 
-    Private Sub FrmVerificacionInventarioV15_FormClosed(sender As Object, e As FormClosedEventArgs) Handles MyBase.FormClosed
+    Private Sub FrmVerificacionInventarioV15_FormClosed(sender As Object, e As EventArgs) Handles MyBase.FormClosed, MyBase.Disposed
         Try
-            ' Disposing the listener stops further downloads from reaching a closed form.
+            ' Disposing the listener stops further downloads from reaching a closed (or only disposed) form.
             If _descargaListener IsNot Nothing Then
                 _descargaListener.Dispose()
                 _descargaListener = Nothing

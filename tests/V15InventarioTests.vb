@@ -15,13 +15,7 @@ Public Class V15InventarioTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        ' Cerrar (no solo desechar) suelta el escucha local del conteo.
-        For Each f In Application.OpenForms.Cast(Of Form).ToList()
-            f.Close()
-            f.Dispose()
-        Next
-        Entorno.RespuestaDialogos = DialogResult.OK
-        Entorno.Cerrar()
+        Entorno.Limpiar()
     End Sub
 
     ' J43: un producto con inventario directo crea su insumo y su receta 1:1, y guarda seccion, categorias y grupo.
@@ -208,11 +202,12 @@ Public Class V15InventarioTests
     End Function
 
     ' J48: un conteo enviado al escucha local (localhost:5959) llena la grilla; confirmarlo escribe los ajustes, la
-    ' existencia y la sesion que lista el reporte del dia.
+    ' existencia y la sesion que lista el reporte del dia. Una pantalla anterior desechada sin cerrarse suelta el puerto.
     <Fact>
     Public Sub Conteo_recibido_por_el_escucha_local_se_confirma_con_sus_ajustes()
         Preparar()
         Receta()
+        Forma(New FrmVerificacionInventarioV15()).Dispose()
         Dim frm = Forma(New FrmVerificacionInventarioV15())
         Dim envio = Task.Run(Function()
                                  Using c As New Net.WebClient()
