@@ -37,6 +37,12 @@ Public Class FrmSinSuscripcion
         timerAutoVerify.Start()
     End Sub
 
+    ' The timer is not in a container: it would go on ticking after the form is disposed.
+    Protected Overrides Sub Dispose(disposing As Boolean)
+        If disposing Then timerAutoVerify.Dispose()
+        MyBase.Dispose(disposing)
+    End Sub
+
     Private Sub BuildLayout()
         Me.Text = "Callavia Digital"
         Me.ClientSize = New Size(560, 600)

@@ -448,7 +448,7 @@ Partial Module Funciones
 
                 ' The background task is not awaited, and Carga_Incial carries on at once. Its
                 ' errors are swallowed, and the startup logs are posted even when linking fails.
-                Task.Run(Sub()
+                Tarea_Arranque = Task.Run(Sub()
                              Try
                                  ' Vaciar la cola local de eventos antes del primer login.
                                  SyncOutboxService.Instance.VaciarLoteLocal()

@@ -46,12 +46,17 @@ Partial Module Funciones
         End Try
     End Function
 
+    Private Tarea_Arranque As Task
+
     ''' <summary>
     ''' Cierra las conexiones OLE abiertas y fuerza un cierre total de todos los forms
     ''' de la aplicacion, incluido Ventana_Principal. Itera sobre una copia de la
     ''' coleccion de forms abiertos.
     ''' </summary>
     Private Sub CerrarConexionesYSalir()
+        ' The startup task of Carga_Incial uses these connections and reopens them, so it must
+        ' finish before they are closed.
+        Try : Tarea_Arranque?.Wait() : Catch : End Try
         Try
             Variables_Generales.Conexion_Datos.Close()
         Catch

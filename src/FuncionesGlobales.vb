@@ -35,9 +35,9 @@ Partial Module Funciones
     ''' business-setup/{businessId}.
     ''' Best-effort: ante cualquier falla no hace nada y los pictureboxes conservan la cache.
     ''' </summary>
-    Public Async Sub SincronizarAparienciaAsync(businessId As String)
-        ' Async Sub cannot be awaited, so callers cannot tell when it finishes. Every failure,
-        ' including timeouts and bad JSON, ends in the outer Catch.
+    Public Async Function SincronizarAparienciaAsync(businessId As String) As Task
+        ' The returned Task never faults: every failure, including timeouts and bad JSON, ends
+        ' in the outer Catch.
         Try
             ' Option Compare Text makes this and every later = comparison case-insensitive.
             Dim baseUrl As String = If(API_MODE = "Production", "https://api.negocio.example", "http://localhost:5258")
@@ -49,7 +49,7 @@ Partial Module Funciones
                 client.Timeout = TimeSpan.FromSeconds(10)
                 Dim response = Await client.GetAsync(url)
                 If Not response.IsSuccessStatusCode Then
-                    Exit Sub
+                    Exit Function
                 End If
 
                 Dim json As String = Await response.Content.ReadAsStringAsync()
@@ -175,7 +175,7 @@ Partial Module Funciones
         Catch
             ' Silencioso: best-effort. Los pictureboxes usan su cache local intacta.
         End Try
-    End Sub
+    End Function
 
 #End Region
 

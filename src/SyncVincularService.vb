@@ -14,7 +14,7 @@ Public Class SyncVincularService
 
     Public Sub IniciarVinculacion(idEmpresaMostrar As String)
         LogService.Instance.Log(TypeDefinitions.LogType.ConfigInfo, "VINCULACION_STARTUP", $"Vinculacion iniciada para {idEmpresaMostrar}")
-        SincronizarAparienciaAsync(idEmpresaMostrar)
+        SincronizarAparienciaAsync(idEmpresaMostrar).Wait()
     End Sub
 
 End Class
