@@ -476,6 +476,7 @@ Partial Public Class FrmConfiguracionGeneral
             dlg.Height = 700
             dlg.Text = "Vista previa — Factura Carta"
             dlg.ShowDialog()
+            dlg.Dispose()
 
         Catch ex As Exception
             MessageBox.Show("Error en vista previa: " & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)

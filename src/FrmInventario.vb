@@ -462,7 +462,7 @@ inta:            Next
     ''' Stops at the first process that cannot be killed, leaving later ones running.
     ''' </summary>
     Private Sub Cerrar_Procesos()
-        For Each Proceso As Process In Process.GetProcesses
+        For Each Proceso As Process In Process.GetProcessesByName("EXCEL")
             If Proceso IsNot Nothing Then
                 If Proceso.ProcessName.ToString = "EXCEL" Then
                     Try

@@ -2077,6 +2077,8 @@ Partial Public Class VentanaPrincipalV15
             RemoveHandler RemoteInboxSyncService.Instance.EgresoRecibido, AddressOf OnEgresoSyncRecibido
             RemoveHandler RemoteInboxSyncService.Instance.MovInventarioRecibido, AddressOf OnMovInvSyncRecibido
             RemoteInboxSyncService.Instance.Stop()
+            ' Closed, the window shows no notification still waiting in its debounce timers.
+            _egresoDebounceTimer.Stop() : _movInvDebounceTimer.Stop()
         Catch
         End Try
         MyBase.OnFormClosing(e)
