@@ -13,10 +13,7 @@ Public Class AdminTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        For Each f In Application.OpenForms.Cast(Of Form).ToList()
-            f.Dispose()
-        Next
-        Entorno.Cerrar()
+        Entorno.Limpiar()
         Usuario_Permisos = CType(_sesion(0), DataTable) : Usuario = CStr(_sesion(1)) : HayConexionInternet = CBool(_sesion(2))
         Color_Fondo = _colores(0) : Color_Form = _colores(1) : Color_Form_Oscuro = _colores(2) : Color_Label = _colores(3)
         GetType(CallaviaStyleManager).GetField("_currentTheme", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(CallaviaStyleManager.Instance, TypeDefinitions.CallaviaTema.Azul)

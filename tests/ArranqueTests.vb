@@ -7,10 +7,7 @@ Public Class ArranqueTests
     Implements IDisposable
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) TypeOf x IsNot Ventana_Principal).ToList()
-            f.Dispose()
-        Next
-        Entorno.Cerrar()
+        Entorno.Limpiar()
         Business_Id = Nothing
         Entorno.RespuestaDialogos = DialogResult.OK
     End Sub

@@ -14,6 +14,9 @@ Public Module Entorno
     <ThreadStatic> Private _vigia As Timer
 
     Public Function Preparar(Optional mesas As Integer = 21) As String
+        ' Como en el programa, el hilo tiene el contexto de WinForms desde el comienzo: lo asincrono que el codigo empiece
+        ' vuelve a este hilo, y xunit no lleva la prueba ni las siguientes a otro hilo.
+        Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
         Dim carpeta As String = Path.Combine(Path.GetTempPath(), "callavia-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(carpeta)
         Ruta = carpeta & "\"
@@ -109,14 +112,19 @@ Public Module Entorno
     Public Sub VigilarDialogos()
         Dialogos.Clear()
         AlMostrar.Clear()
+        _manejados.Clear()
+        RespuestaDialogos = DialogResult.OK
         If _vigia IsNot Nothing Then Return
         ' Como My.Application (UnhandledException) en el programa: un error en un mensaje de ventana no cierra
         ' la aplicacion; queda anotado.
         AddHandler System.Windows.Forms.Application.ThreadException, Sub(s, e) Dialogos.Add("Error: " & e.Exception.ToString())
         _vigia = New Timer With {.Interval = 300}
         AddHandler _vigia.Tick, Sub()
+                                    ' Un dialogo con accion espera a que no haya otro modal sobre el: cerrado desde el bucle de otro,
+                                    ' Mono deja el suyo esperando para siempre.
+                                    Dim encima = System.Windows.Forms.Application.OpenForms.Cast(Of Form).LastOrDefault(Function(x) x.Modal)
                                     For Each f As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form).ToList()
-                                        If f.Modal AndAlso Not _manejados.Contains(f) Then
+                                        If f.Modal AndAlso Not _manejados.Contains(f) AndAlso (f Is encima OrElse Not AlMostrar.ContainsKey(f.Name)) Then
                                             Dialogos.Add(f.Text & ": " & TextoDe(f))
                                             Dim accion As Action(Of Form) = Nothing
                                             If AlMostrar.TryGetValue(f.Name, accion) Then
@@ -181,6 +189,14 @@ Public Module Entorno
         For Each f In System.Windows.Forms.Application.OpenForms.Cast(Of Form).ToList()
             f.Dispose()
         Next
+        ' Tambien las instancias por defecto (My.Forms) que no se mostraron: la prueba siguiente crea las suyas.
+        Dim formas = Global.Callavia.My.MyProject.Forms
+        For Each c In formas.GetType().GetFields(Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Where(Function(x) GetType(Form).IsAssignableFrom(x.FieldType))
+            Dim f = CType(c.GetValue(formas), Form)
+            If f IsNot Nothing Then f.Dispose() : c.SetValue(formas, Nothing)
+        Next
+        ' Lo que la prueba mando a imprimir sale de la cola antes de la siguiente.
+        Impresos(DateTime.Now, 0)
         Cerrar()
     End Sub
 

@@ -1,6 +1,11 @@
 ' Impresiones: facturas, ordenes, comandas, reimpresiones y hojas de arqueo/conteo, cada una a la cola PDF de
 ' CUPS (Entorno.ImpresoraPdf); la impresora inexistente muestra FrmNotificacionImpresora.
 Public Class ImpresionTests
+    Implements IDisposable
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Entorno.Limpiar()
+    End Sub
 
     Private Sub Preparar(Optional impresora As String = Entorno.ImpresoraPdf)
         Entorno.Preparar()
@@ -211,7 +216,7 @@ Public Class ImpresionTests
             Dim desde = DateTime.Now
             Using frm As New FrmConfiguracionGeneral()
                 frm.Show()
-                Entorno.AlMostrar(If(New PrintPreviewDialog().Name, "")) = AddressOf ImprimirConLaPaginaDibujada
+                Entorno.AlMostrar("") = AddressOf ImprimirConLaPaginaDibujada
                 Dim boton = CType(GetType(FrmConfiguracionGeneral).GetProperty("BtnImpresionPreview", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frm), Button)
                 Disparar(boton, "OnClick", EventArgs.Empty)
             End Using
@@ -272,7 +277,7 @@ Public Class ImpresionTests
                 sesiones.CurrentCell = sesiones.Rows(0).Cells.Cast(Of DataGridViewCell).First(Function(c) c.Visible)
                 Llamar(frm, "BtnReporteCompleto_Click", frm, EventArgs.Empty)
                 Dim desde = DateTime.Now
-                Entorno.AlMostrar(If(New PrintPreviewDialog().Name, "")) = AddressOf ImprimirConLaPaginaDibujada
+                Entorno.AlMostrar("") = AddressOf ImprimirConLaPaginaDibujada
                 Llamar(frm, "BtnReporteImprimir_Click", frm, EventArgs.Empty)
                 Dim texto = Text.RegularExpressions.Regex.Replace(String.Join(vbLf, Entorno.Impresos(desde)), " +", " ")
                 Assert.True(texto.Contains("Harina Dif: -3"), texto & String.Join(vbLf, Entorno.Dialogos))

@@ -3,7 +3,7 @@ Public Class InicioTests
     Implements IDisposable
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Entorno.Cerrar()
+        Entorno.Limpiar()
     End Sub
 
     ' J01: en plantillas nuevas se abren las tres bases, las mejoras de esquema de una base vieja se

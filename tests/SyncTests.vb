@@ -4,6 +4,11 @@ Imports Newtonsoft.Json.Linq
 
 ' Servicios de sincronizacion con el API (sustituto en stubs/ApiServer) y migracion de Access a SQLite.
 Public Class SyncTests
+    Implements IDisposable
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Entorno.Limpiar()
+    End Sub
 
     Private Const Url As String = "http://127.0.0.1:5258"
 

@@ -2,6 +2,11 @@ Imports System.Reflection
 
 ' V1.5: el shell (primer arranque, sesion), el POS y el plano de salon.
 Public Class V15VentasTests
+    Implements IDisposable
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Entorno.Limpiar()
+    End Sub
 
     ' Datos del legado que el primer arranque migra: dos usuarios, dos productos y la receta de uno.
     Private Shared Sub Preparar()

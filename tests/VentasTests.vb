@@ -3,6 +3,11 @@ Imports System.Reflection
 ' Ventas del lado legado: abrir una mesa o la caja (J10), tomar el pedido y registrar la venta en FrmVentas
 ' (J11), el cajon (J12) y los domicilios pendientes (J13).
 Public Class VentasTests
+    Implements IDisposable
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Entorno.Limpiar()
+    End Sub
 
     Private Sub Preparar()
         Entorno.Preparar()
