@@ -67,7 +67,9 @@ Public Class SyncTests
                 Llamar(shell, "BtnFinEgresos_Click", Nothing, EventArgs.Empty)
                 Dim egresos = Embebido(Of FrmEgresosV15)(shell)
                 Dim acusados = Function() JObject.Parse(File.ReadAllText(api.Archivo))("inbox").All(Function(x) x("acked_at") IsNot Nothing)
-                Assert.True(Esperar(acusados, 10), sync.LastError & String.Join(vbLf, Entorno.Dialogos))
+                ' El insumo que crea el movimiento se sube aparte; editar el archivo antes pierde la edicion.
+                Dim subido = Function() If(JObject.Parse(File.ReadAllText(api.Archivo))("sync"), New JArray()).Any(Function(x) CStr(x("table")) = "Insumos")
+                Assert.True(Esperar(Function() acusados() AndAlso subido(), 10), sync.LastError & String.Join(vbLf, Entorno.Dialogos))
                 Assert.True(Esperar(Function() Textos(Grilla(egresos)).Contains("Compra plaza remota"), 10), Textos(Grilla(egresos)))
                 ' El siguiente sondeo no duplica nada aunque el servidor vuelva a servir lo mismo.
                 Dim otra = JObject.Parse(File.ReadAllText(api.Archivo))
