@@ -17,7 +17,6 @@ Public Class AdminTests
         Usuario_Permisos = CType(_sesion(0), DataTable) : Usuario = CStr(_sesion(1)) : HayConexionInternet = CBool(_sesion(2))
         Color_Fondo = _colores(0) : Color_Form = _colores(1) : Color_Form_Oscuro = _colores(2) : Color_Label = _colores(3)
         GetType(CallaviaStyleManager).GetField("_currentTheme", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(CallaviaStyleManager.Instance, TypeDefinitions.CallaviaTema.Azul)
-        Entorno.RespuestaDialogos = DialogResult.OK
     End Sub
 
     ' Inicia sesion con el boton Login de la barra de la ventana principal (FrmLoginNew) y la devuelve.

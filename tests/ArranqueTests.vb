@@ -9,7 +9,6 @@ Public Class ArranqueTests
     Public Sub Dispose() Implements IDisposable.Dispose
         Entorno.Limpiar()
         Business_Id = Nothing
-        Entorno.RespuestaDialogos = DialogResult.OK
     End Sub
 
     Private Const Negocio As String = "{""businesses"":[{""installationCode"":""INST-77"",""businessId"":""neg-77"",""displayName"":""Cafe Sol"",""legalName"":""Cafe Sol SAS"",""webToken"":""tok-77"",""isActiveNow"":true}]," &

@@ -253,7 +253,6 @@ Public Class ImpresionTests
                 Assert.Contains("Azucar: 1", texto)
             End Using
         Finally
-            Entorno.RespuestaDialogos = DialogResult.OK
             Entorno.Cerrar()
         End Try
     End Sub

@@ -163,7 +163,6 @@ Public Class SyncTests
                 Assert.Equal(12L, CLng(Escalar("SELECT cantidad_por_unidad FROM insumos WHERE sync_uuid = 'uuid-pan'")))
                 frm.Dispose()
             Finally
-                Entorno.RespuestaDialogos = DialogResult.OK
                 Entorno.Cerrar()
             End Try
         End Using
@@ -236,7 +235,6 @@ Public Class SyncTests
             Assert.Equal(String.Join(",", cedulas), Lista("SELECT sync_uuid AS v FROM productos ORDER BY id"))
             frm.Dispose()
         Finally
-            Entorno.RespuestaDialogos = DialogResult.OK
             Entorno.Cerrar()
         End Try
     End Sub
@@ -258,7 +256,6 @@ Public Class SyncTests
             Next
             frm.Dispose()
         Finally
-            Entorno.RespuestaDialogos = DialogResult.OK
             Entorno.Cerrar()
         End Try
     End Sub

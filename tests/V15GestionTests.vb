@@ -21,7 +21,6 @@ Public Class V15GestionTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Entorno.Limpiar()
-        Entorno.RespuestaDialogos = DialogResult.OK
     End Sub
 
     ' Un reinicio del programa: los formularios se cierran y el servicio de datos se abre de nuevo.

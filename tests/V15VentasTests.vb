@@ -92,7 +92,6 @@ Public Class V15VentasTests
         Finally
             conductor.Stop()
             shell.Close() : shell.Dispose()
-            Entorno.RespuestaDialogos = DialogResult.OK
             DirectBootV15 = False
         End Try
         Return avisos

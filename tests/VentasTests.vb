@@ -167,7 +167,6 @@ Public Class VentasTests
             Assert.Equal(0, vp.Lista_Domicilios.Rows.Count)
             Assert.NotEmpty(Entorno.Impresos(desde))
         Finally
-            Entorno.RespuestaDialogos = DialogResult.OK
             Entorno.Cerrar()
         End Try
     End Sub
