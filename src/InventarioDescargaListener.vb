@@ -32,8 +32,8 @@ Public Class InventarioDescargaListener
             _listener.Prefixes.Add($"http://localhost:{PUERTO}{PATH_DESCARGA}")
             _listener.Start()
             _cts = New CancellationTokenSource()
-            _task = Task.Run(AddressOf ListenLoopAsync)
             _running = True
+            _task = Task.Run(AddressOf ListenLoopAsync)
             Return True
         Catch ex As HttpListenerException
             _running = False
