@@ -29,6 +29,7 @@ Public Class AccessToSQLiteMigrationService
                                 End Try
                                 Dim sourceConnStr As String = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & sourcePath & ";Persist Security Info=False;"
                                 Dim targetConnStr As String = $"Data Source={targetPath};Version=3;"
+                                Dim allTablesMigrated As Boolean = True
 
                                 Using oleConn As New OleDbConnection(sourceConnStr)
                                     oleConn.Open()
@@ -42,11 +43,12 @@ Public Class AccessToSQLiteMigrationService
                                                 MigrateTable(tableName, oleConn, sqlConn)
                                                 RaiseEvent ProgressChanged(tableName, (i + 1) / _tablesToMigrate.Length * 100)
                                             Catch ex As Exception
+                                                allTablesMigrated = False
                                             End Try
                                         Next
                                     End Using
                                 End Using
-                                Return True
+                                Return allTablesMigrated
                             Catch ex As Exception
                                 Return False
                             End Try
