@@ -28,8 +28,8 @@ Partial Class AgentHelpPanel
         ' 
         Me.pnlAgentHelp.BackColor = Color.FromArgb(CByte(250), CByte(250), CByte(250))
         Me.pnlAgentHelp.BorderStyle = BorderStyle.FixedSingle
-        Me.pnlAgentHelp.Controls.Add(Me.pnlHeader)
         Me.pnlAgentHelp.Controls.Add(Me.rtbAgentChat)
+        Me.pnlAgentHelp.Controls.Add(Me.pnlHeader)
         Me.pnlAgentHelp.Controls.Add(Me.pnlInput)
         Me.pnlAgentHelp.Dock = DockStyle.Fill
         Me.pnlAgentHelp.Location = New Point(0, 0)

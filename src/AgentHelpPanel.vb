@@ -125,7 +125,7 @@ Public Class AgentHelpPanel
             Dim buttonColor = CallaviaStyleManager.Instance.ObtenerColor(tema, TypeDefinitions.CallaviaElementType.Boton)
 
             ' Aplicar colores del tema al panel
-            DirectCast(pnlAgentHelp.Controls(0), Panel).BackColor = buttonColor ' Asumiendo que el primer control es el header
+            pnlHeader.BackColor = buttonColor
 
             ' Actualizar el color del botón enviar
             btnAgentSend.BackColor = buttonColor
