@@ -146,12 +146,14 @@ Public Class AgentHelpPanel
 
         ' The "Pensando..." line is added last, so RemoveLastMessage deletes it once the reply
         ' arrives. Nothing may append to the chat between these steps.
+        Dim thinkingShown As Boolean = False
         Try
             ' Mostrar mensaje del usuario
             AddChatMessage("Tú", message, Color.Black)
 
             ' Mostrar indicador de pensando
             AddChatMessage("Sistema", "Pensando...", Color.Gray)
+            thinkingShown = True
 
             ' Obtener respuesta del agente
             Dim response = Await AgentIntegrationService.Instance.SendCommandAsync("message", New Dictionary(Of String, Object) From {
@@ -160,6 +162,7 @@ Public Class AgentHelpPanel
             })
 
             ' Eliminar el mensaje "pensando..."
+            thinkingShown = False
             RemoveLastMessage()
 
             ' Mostrar respuesta del agente
@@ -167,8 +170,8 @@ Public Class AgentHelpPanel
 
             Return response
         Catch ex As Exception
-            ' On failure RemoveLastMessage is skipped, so the "Pensando..." line stays above this
-            ' error.
+            ' On failure the "Pensando..." line, if still shown, is removed before this error.
+            If thinkingShown Then RemoveLastMessage()
             Dim errorMsg = $"Error: {ex.Message}"
             AddChatMessage("Sistema", errorMsg, Color.Red)
             Return errorMsg
