@@ -43,9 +43,9 @@ Public Class ApiClient
     ''' <param name="timeout">Tiempo de espera en milisegundos</param>
     Public Sub SetTimeout(timeout As Integer) Implements IApiService.SetTimeout
         _timeout = timeout
-        ' HttpClient accepts a new Timeout only before its first request; after that this throws.
-        ' Zero or negative values other than infinite are rejected.
-        _httpClient.Timeout = TimeSpan.FromMilliseconds(timeout)
+        ' HttpClient accepts a new Timeout only before its first request, so a new client is
+        ' created with it. Zero or negative values other than infinite are rejected.
+        _httpClient = New HttpClient() With {.Timeout = TimeSpan.FromMilliseconds(timeout)}
     End Sub
 
     ''' <summary>
@@ -95,18 +95,26 @@ Public Class ApiClient
     ''' <param name="headers">Encabezados a agregar</param>
     Private Sub AddHeaders(request As HttpRequestMessage, headers As Dictionary(Of String, String))
         ' Agregar encabezados por defecto
+        Dim merged = New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
         For Each header In _defaultHeaders
-            ' Headers.Add appends rather than replaces, so a key in both dictionaries is sent with
-            ' both values. Content headers such as Content-Type throw here.
-            request.Headers.Add(header.Key, header.Value)
+            ' A key in both dictionaries is sent once, with the per-call value.
+            merged(header.Key) = header.Value
         Next
 
         ' Agregar encabezados específicos
         If headers IsNot Nothing Then
             For Each header In headers
-                request.Headers.Add(header.Key, header.Value)
+                merged(header.Key) = header.Value
             Next
         End If
+
+        ' Content headers such as Content-Type go on the content, when the request has one.
+        For Each header In merged
+            If Not request.Headers.TryAddWithoutValidation(header.Key, header.Value) AndAlso request.Content IsNot Nothing Then
+                request.Content.Headers.Remove(header.Key)
+                request.Content.Headers.TryAddWithoutValidation(header.Key, header.Value)
+            End If
+        Next
     End Sub
 
     ''' <summary>

@@ -43,10 +43,9 @@ Public Class ApiService
     ''' <param name="timeout">Timeout en milisegundos</param>
     Public Sub SetTimeout(timeout As Integer) Implements IApiService.SetTimeout
         _timeout = timeout
-        ' HttpClient only accepts a new Timeout before its first request is sent, so call this
-        ' before any request. The value is in milliseconds, for example 5000 gives five
-        ' seconds.
-        _httpClient.Timeout = TimeSpan.FromMilliseconds(timeout)
+        ' HttpClient only accepts a new Timeout before its first request is sent, so a new client
+        ' is created with it. The value is in milliseconds, for example 5000 gives five seconds.
+        _httpClient = New HttpClient() With {.Timeout = TimeSpan.FromMilliseconds(timeout)}
     End Sub
 
     ''' <summary>
@@ -93,19 +92,26 @@ Public Class ApiService
     ''' </summary>
     Private Sub AddHeaders(request As HttpRequestMessage, headers As Dictionary(Of String, String))
         ' Headers por defecto
+        Dim merged = New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
         For Each header In _defaultHeaders
-            ' Per-call headers are added after these defaults and do not replace a default
-            ' with the same name. Content headers such as Content-Type cannot be added to
-            ' request headers.
-            request.Headers.Add(header.Key, header.Value)
+            ' A per-call header replaces a default with the same name.
+            merged(header.Key) = header.Value
         Next
 
         ' Headers específicos de la petición
         If headers IsNot Nothing Then
             For Each header In headers
-                request.Headers.Add(header.Key, header.Value)
+                merged(header.Key) = header.Value
             Next
         End If
+
+        ' Content headers such as Content-Type go on the content, when the request has one.
+        For Each header In merged
+            If Not request.Headers.TryAddWithoutValidation(header.Key, header.Value) AndAlso request.Content IsNot Nothing Then
+                request.Content.Headers.Remove(header.Key)
+                request.Content.Headers.TryAddWithoutValidation(header.Key, header.Value)
+            End If
+        Next
     End Sub
 
     ' ========== MÉTODOS PÚBLICOS ==========

@@ -90,9 +90,11 @@ Public Class UnifiedApiService
     ' Establece el timeout para las peticiones HTTP
     Public Sub SetTimeout(timeout As Integer) Implements IApiService.SetTimeout
         _timeout = timeout
-        ' HttpClient only accepts a new Timeout before its first request is sent, so this belongs
-        ' in startup configuration.
-        HttpClient.Timeout = TimeSpan.FromMilliseconds(timeout)
+        ' HttpClient only accepts a new Timeout before its first request is sent, so a new shared
+        ' client is created with it.
+        Dim client As New HttpClient() With {.Timeout = TimeSpan.FromMilliseconds(timeout)}
+        client.DefaultRequestHeaders.Add("User-Agent", "CallaviaDesktop/2.0")
+        _sharedHttpClient = client
     End Sub
 
     ' Establece headers por defecto que se aplicarán a todas las peticiones
