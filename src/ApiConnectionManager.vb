@@ -54,15 +54,17 @@ Public Class ApiConnectionManager
         Try
             ' Asking for an unknown pool name creates that pool empty.
             If Not _connectionPools.ContainsKey(poolName) Then
-                _connectionPools(poolName) = New Queue(Of HttpClient)()
+                _connectionPools.TryAdd(poolName, New Queue(Of HttpClient)())
             End If
 
             Dim pool = _connectionPools(poolName)
             ' An empty pool gives a new client that has no BaseAddress, so callers must pass
             ' absolute URIs.
-            If pool.Count > 0 Then
-                Return pool.Dequeue()
-            End If
+            SyncLock pool
+                If pool.Count > 0 Then
+                    Return pool.Dequeue()
+                End If
+            End SyncLock
 
             ' Si no hay conexiones disponibles, crear una nueva
             Return CreateNewConnection()
@@ -75,17 +77,19 @@ Public Class ApiConnectionManager
     Public Sub ReturnConnectionToPool(poolName As String, client As HttpClient)
         Try
             If Not _connectionPools.ContainsKey(poolName) Then
-                _connectionPools(poolName) = New Queue(Of HttpClient)()
+                _connectionPools.TryAdd(poolName, New Queue(Of HttpClient)())
             End If
 
             Dim pool = _connectionPools(poolName)
             
             ' Limitar el tamaño del pool a 10 conexiones
-            If pool.Count < 10 Then
-                pool.Enqueue(client)
-            Else
-                client.Dispose()
-            End If
+            SyncLock pool
+                If pool.Count < 10 Then
+                    pool.Enqueue(client)
+                    Return
+                End If
+            End SyncLock
+            client.Dispose()
         Catch ex As Exception
             client.Dispose()
         End Try
@@ -125,10 +129,12 @@ Public Class ApiConnectionManager
             _connections.Clear()
 
             For Each kvp In _connectionPools
-                While kvp.Value.Count > 0
-                    Dim client = kvp.Value.Dequeue()
-                    client.Dispose()
-                End While
+                SyncLock kvp.Value
+                    While kvp.Value.Count > 0
+                        Dim client = kvp.Value.Dequeue()
+                        client.Dispose()
+                    End While
+                End SyncLock
             Next
             _connectionPools.Clear()
         Catch ex As Exception
