@@ -52,7 +52,7 @@ Public Class ApiUpdateProvider
 
             ' A missing "version" or "stable" property, or a wrong type, throws and is
             ' reported as an error. Only "releaseNotes" is optional.
-            Dim doc = JsonDocument.Parse(json)
+            Using doc = JsonDocument.Parse(json)
             Dim versionServidor = doc.RootElement.GetProperty("version").GetString()
             Dim stable = doc.RootElement.GetProperty("stable").GetBoolean()
             Dim releaseNotes = If(doc.RootElement.TryGetProperty("releaseNotes", Nothing),
@@ -84,6 +84,7 @@ Public Class ApiUpdateProvider
             End If
 
             Return UpdateCheckResult.CreateError("No se pudo comparar versiones.", Nothing)
+            End Using
 
         Catch ex As Exception
             Return UpdateCheckResult.CreateError($"No se pudo verificar actualizaciones: {ex.Message}", Nothing)
