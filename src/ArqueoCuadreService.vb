@@ -118,7 +118,7 @@ Public NotInheritable Class ArqueoCuadreService
             Dim o = cmd.ExecuteScalar()
             If o Is Nothing OrElse IsDBNull(o) Then Return 0D
             Dim d As Decimal
-            If Decimal.TryParse(o.ToString(), NumberStyles.Any, CultureInfo.InvariantCulture, d) Then Return d
+            If Decimal.TryParse(Convert.ToString(o, CultureInfo.InvariantCulture), NumberStyles.Any, CultureInfo.InvariantCulture, d) Then Return d
             Return 0D
         End Using
     End Function

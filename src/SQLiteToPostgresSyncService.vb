@@ -50,7 +50,7 @@ Public Class SQLiteToPostgresSyncService
         ' culture, so "1,234.50" gives 1234.50 and "12,5" gives 125.
         If v Is Nothing OrElse TypeOf v Is DBNull Then Return New Decimal(0)
         Dim d As Decimal
-        If Decimal.TryParse(v.ToString(), Globalization.NumberStyles.Any, Globalization.CultureInfo.InvariantCulture, d) Then Return d
+        If Decimal.TryParse(Convert.ToString(v, Globalization.CultureInfo.InvariantCulture), Globalization.NumberStyles.Any, Globalization.CultureInfo.InvariantCulture, d) Then Return d
         Return New Decimal(0)
     End Function
 
