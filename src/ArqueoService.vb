@@ -194,9 +194,9 @@ Public Class ArqueoService
                         If success Then
                             Dim idElement As System.Text.Json.JsonElement = Nothing
                             If jsonRaiz.TryGetProperty("id", idElement) Then
-                                Dim idStr = idElement.GetString()
+                                Dim idStr = idElement.ToString()
                             ElseIf jsonRaiz.TryGetProperty("arqueoId", idElement) Then
-                                Dim idStr = idElement.GetString()
+                                Dim idStr = idElement.ToString()
                             End If
                         End If
                         Dim mensajeElement As System.Text.Json.JsonElement = Nothing
@@ -228,7 +228,7 @@ Public Class ArqueoService
                     End If
                 Catch jsonEx As Exception
                     ' Si falla el parsing JSON específico, verificar texto simple del mensaje
-                    If response.Contains("exitosamente") OrElse response.Contains("creado") OrElse response.Contains("guardado") Then
+                    If response.Contains("exitosamente") OrElse response.Contains("creado") OrElse response.Replace("guardado_postgres", "").Contains("guardado") Then
                         Return True
                     End If
                 End Try
