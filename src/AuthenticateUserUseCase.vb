@@ -1,6 +1,7 @@
 Option Compare Text
 
 Imports System.Security.Cryptography
+Imports System.Collections.Concurrent
 
 ''' <summary>
 ''' Caso de uso para autenticación de usuarios
@@ -10,6 +11,7 @@ Public Class AuthenticateUserUseCase
     ' Singleton pattern
     Private Shared _instance As AuthenticateUserUseCase
     Private Shared ReadOnly _lock As New Object()
+    Private Shared ReadOnly _issuedTokens As New ConcurrentDictionary(Of String, DateTime)()
 
     Public Sub New()
     End Sub
@@ -55,8 +57,10 @@ Public Class AuthenticateUserUseCase
     ''' </summary>
     Public Function ValidateToken(token As String) As Boolean
         Try
-            ' Validación simple: verificar formato y longitud
-            Return Not String.IsNullOrEmpty(token) AndAlso token.Length > 10
+            ' Validación simple: verificar que el token fue emitido y no ha expirado
+            If String.IsNullOrEmpty(token) Then Return False
+            Dim expiration As DateTime
+            Return _issuedTokens.TryGetValue(token, expiration) AndAlso expiration > DateTime.Now
         Catch ex As Exception
             Return False
         End Try
@@ -86,7 +90,7 @@ Public Class AuthenticateUserUseCase
             End If
 
             ' VALIDACIÓN HARDCODEADA: Solo admin/admin
-            If request.Username.ToLower() = "admin" AndAlso request.Password = "admin" Then
+            If request.Username.ToLower() = "admin" AndAlso String.Equals(request.Password, "admin", StringComparison.Ordinal) Then
                 ' Crear usuario simulado
                 Dim userInfo As New Dictionary(Of String, Object) From {
                     {"Id", "1"},
@@ -99,6 +103,7 @@ Public Class AuthenticateUserUseCase
                 ' Generar token simple
                 Dim token = GenerateSessionToken()
                 Dim expiration = DateTime.Now.AddHours(8)
+                _issuedTokens(token) = expiration
 
                 Return LoginResponse.CreateSuccess(token, userInfo, expiration)
             Else
