@@ -15,7 +15,7 @@ Public Class AuthenticationService
     Public Sub New(databaseService As DatabaseConnectionService, Optional securityConfig As SecurityConfiguration = Nothing)
         _databaseService = databaseService
         _securityConfig = If(securityConfig, New SecurityConfiguration())
-        _failedAttempts = New Dictionary(Of String, List(Of DateTime))()
+        _failedAttempts = New Dictionary(Of String, List(Of DateTime))(StringComparer.OrdinalIgnoreCase)
         _activeSessions = New Dictionary(Of String, SessionInfo)()
     End Sub
 
@@ -61,12 +61,12 @@ Public Class AuthenticationService
                     Return String.Equals(storedPassword, HashPassword(password), StringComparison.Ordinal)
                 End If
                 ' Contraseña en texto plano
-                Return storedPassword = password
+                Return String.Equals(storedPassword, password, StringComparison.Ordinal)
             End If
 
             Return False
         Catch ex As Exception
-            Return False
+            Throw
         End Try
     End Function
 
@@ -100,7 +100,7 @@ Public Class AuthenticationService
                 End Using
             End Using
         Catch ex As Exception
-            Return New DataTable()
+            Throw
         End Try
     End Function
 
@@ -219,7 +219,7 @@ Public Class AuthenticationService
 
         Catch ex As Exception
             Console.WriteLine($"GetUserInfoAsync: Error: {ex.Message}")
-            Return Nothing
+            Throw
         End Try
     End Function
 
@@ -449,7 +449,7 @@ Public Class AuthenticationService
 
             Return Convert.ToInt32(result.Rows(0)(0)) > 0
         Catch ex As Exception
-            Return False
+            Throw
         End Try
     End Function
 
