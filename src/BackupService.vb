@@ -97,11 +97,15 @@ Public Class BackupService
     ''' <param name="targetPath">Ruta de la base de datos destino</param>
     ''' <returns>True si se restauró correctamente</returns>
     Public Function RestoreBackup(backupPath As String, targetPath As String) As Boolean
+        Dim restoreSource As String = Nothing
         Try
             If Not File.Exists(backupPath) Then
                 Throw New FileNotFoundException($"Respaldo no encontrado: {backupPath}")
             End If
             
+            ' Copia temporal del respaldo, ya que la limpieza tras el respaldo de seguridad puede eliminarlo
+            restoreSource = Path.GetTempFileName()
+            File.Copy(backupPath, restoreSource, True)
             ' Crear respaldo del estado actual antes de restaurar
             If File.Exists(targetPath) Then
                 ' The current target is saved first so the restore can be undone. If that save
@@ -110,7 +114,7 @@ Public Class BackupService
             End If
             
             ' Restaurar base de datos
-            File.Copy(backupPath, targetPath, True)
+            File.Copy(restoreSource, targetPath, True)
             
             Return True
             
@@ -118,6 +122,12 @@ Public Class BackupService
             ' Any failure, including a missing backup file, is reported as False rather than
             ' thrown.
             Return False
+        Finally
+            Try
+                If restoreSource IsNot Nothing Then File.Delete(restoreSource)
+            Catch
+                ' Ignorar el error
+            End Try
         End Try
     End Function
     
