@@ -1,3 +1,4 @@
+Imports System.Collections.Generic
 Imports System.Drawing
 Imports System.Windows.Forms
 
@@ -5,6 +6,8 @@ Imports System.Windows.Forms
 ''' Servicio para gestionar comportamientos interactivos de botones
 ''' </summary>
 Public Class ButtonBehaviorService
+    Private ReadOnly _hoverColors As New Dictionary(Of Button, Color)()
+
     ''' <summary>
     ''' Adjunta comportamiento de hover a un botón
     ''' </summary>
@@ -26,9 +29,8 @@ Public Class ButtonBehaviorService
     Public Sub SetHoverEffect(button As Button, hoverColor As Color)
         ' Simplemente almacenamos el color hover en una propiedad temporal
         Try
-            ' Overwrites any Tag value; the leave and release handlers restore BackColor to
-            ' the Color stored here.
-            button.Tag = hoverColor
+            ' The enter handler uses the color stored here instead of the default lightening.
+            _hoverColors(button) = hoverColor
         Catch ex As Exception
         End Try
     End Sub
@@ -62,6 +64,11 @@ Public Class ButtonBehaviorService
                 Math.Min(255, baseColor.G + 20), 
                 Math.Min(255, baseColor.B + 20)
             )
+            
+            Dim customHover As Color
+            If _hoverColors.TryGetValue(btn, customHover) Then
+                hoverColor = customHover
+            End If
             
             ' Three-argument FromArgb makes the result opaque; e.g. (250, 100, 0) becomes
             ' (255, 120, 20).
