@@ -46,7 +46,7 @@ Module CalculosSumatorias
             resultado.Filtros.Add("FiltroFecha", filtroFecha)
 
             ' Calcular el saldo usando una consulta SQL optimizada
-            Dim consulta As String = "SELECT SUM(Total) as Total_Credito FROM Ingresos WHERE Estado = '" & EscaparTexto(estado) & "'"
+            Dim consulta As String = "SELECT SUM(Total) as Total_Credito FROM Ingresos WHERE " & If(estado <> "Todas", "Estado = '" & EscaparTexto(estado) & "'", "1 = 1")
 
             If cliente <> "" Then
                 consulta = consulta & " AND Cliente = '" & EscaparTexto(cliente) & "'"
@@ -69,9 +69,10 @@ Module CalculosSumatorias
                 resultado.Valor = total_credito - abonos.Valor
                 resultado.Exitoso = True
             Else
-                ' Si falla el cálculo de abonos, devolvemos solo el crédito
-                resultado.Valor = total_credito
-                resultado.Exitoso = True
+                ' Si falla el cálculo de abonos, devolvemos el error
+                resultado.Valor = 0
+                resultado.Exitoso = False
+                resultado.MensajeError = abonos.MensajeError
             End If
 
         Catch ex As Exception
@@ -235,18 +236,20 @@ Module CalculosSumatorias
                 busquedaAbono = busquedaAbono & filtroFecha
             End If
 
-            Instruccion = busquedaAbono
-            Dim resultadoAbono = Fun_Cargar_Vector("Registros", 1)
-            contadorConsultas = 1
+            If estado = "Todas" Then
+                Instruccion = busquedaAbono
+                Dim resultadoAbono = Fun_Cargar_Vector("Registros", 1)
+                contadorConsultas = contadorConsultas + 1
 
-            If Not resultadoAbono Is Nothing AndAlso resultadoAbono.Length > 0 Then
-                If IsDBNull(resultadoAbono(0)) Then
-                    resultado.Valor = 0
+                If Not resultadoAbono Is Nothing AndAlso resultadoAbono.Length > 0 Then
+                    If IsDBNull(resultadoAbono(0)) Then
+                        resultado.Valor = 0
+                    Else
+                        resultado.Valor = Convert.ToDecimal(resultadoAbono(0))
+                    End If
                 Else
-                    resultado.Valor = Convert.ToDecimal(resultadoAbono(0))
+                    resultado.Valor = 0
                 End If
-            Else
-                resultado.Valor = 0
             End If
 
             resultado.Exitoso = True
