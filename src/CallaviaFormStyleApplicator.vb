@@ -62,9 +62,9 @@ Public Class CallaviaFormStyleApplicator
             ' so the reference height wins. Moving it earlier would let the DPI size overwrite
             ' it. MinimumSize keeps later layout from shrinking the button below this square.
             Dim buttonSize As Integer = sizeRefControl.Height
+            button.MinimumSize = New Size(buttonSize, buttonSize)
             button.Height = buttonSize
             button.Width = buttonSize
-            button.MinimumSize = New Size(buttonSize, buttonSize)
             ' Only Y changes; X stays where the button was.
             button.Location = New Point(button.Location.X, sizeRefControl.Location.Y)
 
@@ -432,7 +432,7 @@ Public Class CallaviaFormStyleApplicator
                 End Using
 
                 ' Dibujar texto
-                Dim itemText As String = If(comboBox.Items(e.Index) IsNot Nothing, comboBox.Items(e.Index).ToString(), "")
+                Dim itemText As String = If(comboBox.Items(e.Index) IsNot Nothing, comboBox.GetItemText(comboBox.Items(e.Index)), "")
                 Using brush As New SolidBrush(foreColor)
                     e.Graphics.DrawString(itemText, comboBox.Font, brush, e.Bounds)
                 End Using
@@ -982,6 +982,11 @@ Public Class CallaviaFormStyleApplicator
                     headerColor = CallaviaStyleManager.Instance.ObtenerColor(tema, TypeDefinitions.CallaviaElementType.Boton)
                 End If
 
+                ' The sorted column gets the same lighter shade that ApplyColumnHeaderTheme stores.
+                If dgv.SortedColumn IsNot Nothing AndAlso dgv.SortedColumn.Index = e.ColumnIndex Then
+                    headerColor = LightenColor(headerColor, 0.15F)
+                End If
+
                 ' Dibujar el fondo con el color sólido de cabecera
                 Using headerBrush As New SolidBrush(headerColor)
                     e.Graphics.FillRectangle(headerBrush, e.CellBounds)
@@ -997,14 +1002,15 @@ Public Class CallaviaFormStyleApplicator
                     textRect.Width -= 6 ' padding derecho
 
                     ' Definir formato para el texto
-                    Dim format As New StringFormat()
-                    format.Alignment = StringAlignment.Near
-                    format.LineAlignment = StringAlignment.Center
-                    format.Trimming = StringTrimming.EllipsisCharacter
+                    Using format As New StringFormat()
+                        format.Alignment = StringAlignment.Near
+                        format.LineAlignment = StringAlignment.Center
+                        format.Trimming = StringTrimming.EllipsisCharacter
 
-                    ' Dibujar el texto
-                    e.Graphics.DrawString(e.FormattedValue?.ToString(), e.CellStyle.Font,
-                                      textBrush, textRect, format)
+                        ' Dibujar el texto
+                        e.Graphics.DrawString(e.FormattedValue?.ToString(), e.CellStyle.Font,
+                                          textBrush, textRect, format)
+                    End Using
                 End Using
 
                 ' Indicar que hemos manejado completamente el pintado
