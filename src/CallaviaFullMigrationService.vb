@@ -603,7 +603,7 @@ Public Class CallaviaFullMigrationService
         ' nor converts also gives 0.
         If v Is Nothing OrElse IsDBNull(v) Then Return 0.0
         Dim d As Double
-        If Double.TryParse(v.ToString(), System.Globalization.NumberStyles.Any, Globalization.CultureInfo.InvariantCulture, d) Then Return d
+        If Double.TryParse(Convert.ToString(v, Globalization.CultureInfo.InvariantCulture), System.Globalization.NumberStyles.Any, Globalization.CultureInfo.InvariantCulture, d) Then Return d
         Try
             Return Convert.ToDouble(v)
         Catch

@@ -233,6 +233,12 @@ Public Class SyncTests
             Dim cedulas = Fun_Cargar_Datos_Multiples("Datos").Rows.Cast(Of DataRow).Select(Function(r) Convert.ToString(r(0))).ToList()
             Assert.True(cedulas.All(Function(c) c.Length >= 32), String.Join(",", cedulas))
             Assert.Equal(String.Join(",", cedulas), Lista("SELECT sync_uuid AS v FROM productos ORDER BY id"))
+            ' Una cantidad con decimales (la cultura es-CO la escribe 1,5) llega igual a la venta migrada.
+            Legado("Registros", "INSERT INTO Ingresos (ID, Fecha, Producto, Cantidad, Precio, Total, Hora, Estado, Usuario) VALUES (21, #2025-03-02#, 'Jugo', 1.5, 4000, 6000, #12:00:00#, 'Activa', 'Ana')")
+            Entorno.Dialogos.Clear()
+            Llamar(frm, "BtnMigrarLegacy_Click", Nothing, EventArgs.Empty)
+            Assert.True(Esperar(Function() Entorno.Dialogos.Any(Function(x) x.StartsWith("Migracion legacy completada")), 60), String.Join(vbLf, Entorno.Dialogos))
+            Assert.Equal("1.5:4000:6000", Lista("SELECT d.cantidad || ':' || CAST(d.precio_unitario AS INTEGER) || ':' || CAST(v.total AS INTEGER) AS v FROM ventas v JOIN venta_detalle d ON d.venta_id = v.id WHERE v.legacy_access_id = '21'"))
             frm.Dispose()
         Finally
             Entorno.Cerrar()
