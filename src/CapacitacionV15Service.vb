@@ -193,13 +193,14 @@ Public NotInheritable Class CapacitacionV15Service
                             Try
                                 ' If opciones can't be parsed as a JSON array of strings, the list
                                 ' stays empty and the question is skipped. Elements read before an
-                                ' error are kept.
+                                ' error are discarded as well.
                                 Using doc = JsonDocument.Parse(Convert.ToString(dr("opciones")))
                                     For Each el In doc.RootElement.EnumerateArray()
                                         opciones.Add(el.GetString())
                                     Next
                                 End Using
                             Catch
+                                opciones.Clear()
                             End Try
                             ' Questions with no options are dropped, so the list can be shorter
                             ' than question_count.
