@@ -102,7 +102,7 @@ Public Class CartaFacturaRenderer
 
         ' ── 5. Ítems (ventana en página actual) ──────────────────
         Dim altoCuerpoDisponible As Integer = (pageH - y - MARGEN_V - ALTO_FOOTER) -
-                                          If(_itemIndex = 0 OrElse EsUltimaPagina(), ALTO_TOTALES, 0)
+                                          AltoTotales()
 
         y = DibujarItems(g, x, y, w, altoCuerpoDisponible)
 
@@ -254,9 +254,10 @@ Public Class CartaFacturaRenderer
                 End If
 
                 ' Etiqueta superior (pequeña, semi-transparente)
-                Dim brushEtiq As New SolidBrush(Color.FromArgb(180, 255, 255, 255))
-                g.DrawString(etiquetas(col), _fntPequena, brushEtiq,
-                         New RectangleF(cx, y + 4, divisor, 14), sfCentro)
+                Using brushEtiq As New SolidBrush(Color.FromArgb(180, 255, 255, 255))
+                    g.DrawString(etiquetas(col), _fntPequena, brushEtiq,
+                             New RectangleF(cx, y + 4, divisor, 14), sfCentro)
+                End Using
 
                 ' Valor (bold)
                 g.DrawString(valores(col), _fntBold, brushTxt,
@@ -350,7 +351,9 @@ Public Class CartaFacturaRenderer
         StringAlignment.Far
     }
 
-        DibujarFilaTabla(g, x, y, w, encabez, aligns, _fntBoldSm, New SolidBrush(cTxt), ALTO_COL_HEADER)
+        Using brushEncabez As New SolidBrush(cTxt)
+            DibujarFilaTabla(g, x, y, w, encabez, aligns, _fntBoldSm, brushEncabez, ALTO_COL_HEADER)
+        End Using
         Return y + ALTO_COL_HEADER
     End Function
 
@@ -410,11 +413,13 @@ Public Class CartaFacturaRenderer
             New Font(_fntNormal.FontFamily, _fntNormal.Size, FontStyle.Italic, GraphicsUnit.Point),
             _fntNormal)
 
-            Dim brushItem As New SolidBrush(If(item.EsDescuento,
+            Using brushItem As New SolidBrush(If(item.EsDescuento,
             Color.FromArgb(180, 60, 60),
             Color.FromArgb(40, 40, 40)))
 
-            DibujarFilaTabla(g, x, yActual, w, dato, aligns, fontItem, brushItem, altoItem)
+                DibujarFilaTabla(g, x, yActual, w, dato, aligns, fontItem, brushItem, altoItem)
+            End Using
+            If item.EsDescuento Then fontItem.Dispose()
 
             yActual += altoItem
             filasEnPagina += 1
@@ -517,8 +522,8 @@ Public Class CartaFacturaRenderer
         End If
 
 
-        ' Advances by the fixed ALTO_TOTALES whatever number of rows was drawn.
-        Return y + ALTO_TOTALES + 12
+        ' Advances by the height the rows and the total bar take, at least ALTO_TOTALES.
+        Return y + AltoTotales() + 12
     End Function
 
     Private Sub DibujarBadgeEstado(g As Graphics, x As Integer, y As Integer,
@@ -632,6 +637,19 @@ Public Class CartaFacturaRenderer
     ''' </summary>
     Private Function EsUltimaPagina() As Boolean
         Return _itemIndex >= _datos.Items.Count
+    End Function
+
+    ''' <summary>
+    ''' Height the totals take: ALTO_TOTALES, or more when the visible rows and the total bar need it.
+    ''' </summary>
+    Private Function AltoTotales() As Integer
+        Dim visibles As Integer = 1
+        For Each monto As String In {Format(_datos.Subtotal, "$#,##0"), Format(_datos.Descuento, "$#,##0"),
+                                     Format(_datos.Propina, "$#,##0"), Format(_datos.Efectivo, "$#,##0"),
+                                     Format(_datos.Cambio, "$#,##0")}
+            If monto <> "$0" Then visibles += 1
+        Next
+        Return Math.Max(ALTO_TOTALES, 6 + visibles * ALTO_FILA + 4 + ALTO_FILA + 8 + 6)
     End Function
     ''' <summary>
     ''' Blank values return before drawing, so they take no vertical space. datosY is ByRef so
