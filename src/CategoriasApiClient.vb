@@ -81,10 +81,10 @@ Public NotInheritable Class CategoriasApiClient
         If v.ValueKind = System.Text.Json.JsonValueKind.Null Then Return def
         Dim r As Integer = def
         If v.ValueKind = System.Text.Json.JsonValueKind.Number AndAlso v.TryGetInt32(r) Then Return r
-        ' If the number does not fit Int32, or the text does not parse, Integer.TryParse sets r to
-        ' 0. For example, 3.5 or "abc" gives 0, not def.
-        Integer.TryParse(v.ToString(), r)
-        Return r
+        ' If the number does not fit Int32, or the text does not parse, def is returned.
+        ' For example, 3.5 or "abc" gives def.
+        If Integer.TryParse(v.ToString(), r) Then Return r
+        Return def
     End Function
 
     Private Shared Function LeerBool(el As System.Text.Json.JsonElement, prop As String, def As Boolean) As Boolean
@@ -93,10 +93,10 @@ Public NotInheritable Class CategoriasApiClient
         If v.ValueKind = System.Text.Json.JsonValueKind.True Then Return True
         If v.ValueKind = System.Text.Json.JsonValueKind.False Then Return False
         Dim r As Boolean = def
-        ' A failed Boolean.TryParse sets r to False, so null or unrecognised text gives False even
-        ' when def is True. The text "true" in any casing gives True.
-        Boolean.TryParse(v.ToString(), r)
-        Return r
+        ' A failed Boolean.TryParse gives def, so null or unrecognised text gives def.
+        ' The text "true" in any casing gives True.
+        If Boolean.TryParse(v.ToString(), r) Then Return r
+        Return def
     End Function
 
     Private Shared Function Truncar(s As String, max As Integer) As String
