@@ -137,11 +137,12 @@ Public NotInheritable Class CedulaAccessSeedService
                 End If
                 Dim nombre As String = NormalizarNombre(f.Item2)
                 Dim uuid As String
-                ' An empty normalized name never matches and always gets a fresh GUID. Two
-                ' Access rows whose names normalize alike both receive the same preserved
-                ' uuid.
+                ' An empty normalized name never matches and always gets a fresh GUID. Only
+                ' the first Access row with a given normalized name receives the preserved
+                ' uuid; later ones get a fresh GUID.
                 If Not String.IsNullOrEmpty(nombre) AndAlso prevPorNombre.ContainsKey(nombre) Then
                     uuid = prevPorNombre(nombre)
+                    prevPorNombre.Remove(nombre)
                     res.Preservadas += 1
                 Else
                     ' Format "N" yields 32 hex digits without hyphens, which fits TEXT(50).
@@ -212,7 +213,7 @@ Public NotInheritable Class CedulaAccessSeedService
                 End Using
             End Using
         Catch ex As Exception
-            ' no-op
+            Throw
         End Try
         Return prev
     End Function
