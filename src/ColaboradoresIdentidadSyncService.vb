@@ -168,6 +168,11 @@ Public NotInheritable Class ColaboradoresIdentidadSyncService
                             Function(c) NombreEncaja(c.Tokens, tokensRemoto)
                         ).ToList()
                         If candidatos.Count = 1 Then
+                            ' The candidate's own current name does not count as taken for its own row.
+                            Dim nombreActual As Object = Scalar(conn, tx,
+                                "SELECT nombre FROM usuarios WHERE id = @id LIMIT 1",
+                                "@id", candidatos(0).Id)
+                            If nombreActual IsNot Nothing Then usernamesUsados.Remove(Convert.ToString(nombreActual).Trim().ToLowerInvariant())
                             Dim usernameDerivado = DerivarUsuario(r.NombreCompleto, usernamesUsados)
                             ActualizarIdentidad(conn, tx, candidatos(0).Id, r, doc, usernameDerivado, grupoC, grupoR)
                             ' Removing the matched candidate stops a second remote from
