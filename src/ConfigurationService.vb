@@ -108,7 +108,7 @@ Public Class ConfigurationService
                 cmd.Parameters.AddWithValue("@Valor", 0.ToString())
                 cmd.Parameters.AddWithValue("@Tipo", "Integer")
                 cmd.Parameters.AddWithValue("@Descripcion", "Tema de color actual del sistema Callavia")
-                cmd.Parameters.AddWithValue("@Fecha_Actualizacion", DateTime.Now)
+                cmd.Parameters.AddWithValue("@Fecha_Actualizacion", DateTime.Now).OleDbType = OleDbType.Date
                 cmd.Parameters.AddWithValue("@Usuario_Actualizacion", "Sistema")
                 cmd.ExecuteNonQuery()
 
@@ -117,7 +117,7 @@ Public Class ConfigurationService
                 cmd.Parameters.AddWithValue("@Valor", "Comidas")
                 cmd.Parameters.AddWithValue("@Tipo", "String")
                 cmd.Parameters.AddWithValue("@Descripcion", "Modo de negocio de la aplicación (Comidas, Almacen, Tienda, Empresa)")
-                cmd.Parameters.AddWithValue("@Fecha_Actualizacion", DateTime.Now)
+                cmd.Parameters.AddWithValue("@Fecha_Actualizacion", DateTime.Now).OleDbType = OleDbType.Date
                 cmd.Parameters.AddWithValue("@Usuario_Actualizacion", "Sistema")
                 cmd.ExecuteNonQuery()
 
@@ -128,7 +128,7 @@ Public Class ConfigurationService
                 cmd.Parameters.AddWithValue("@Valor", "0")
                 cmd.Parameters.AddWithValue("@Tipo", "Integer")
                 cmd.Parameters.AddWithValue("@Descripcion", "Componente Red del color primario")
-                cmd.Parameters.AddWithValue("@Fecha_Actualizacion", DateTime.Now)
+                cmd.Parameters.AddWithValue("@Fecha_Actualizacion", DateTime.Now).OleDbType = OleDbType.Date
                 cmd.Parameters.AddWithValue("@Usuario_Actualizacion", "Sistema")
                 cmd.ExecuteNonQuery()
 
@@ -137,7 +137,7 @@ Public Class ConfigurationService
                 cmd.Parameters.AddWithValue("@Valor", "120")
                 cmd.Parameters.AddWithValue("@Tipo", "Integer")
                 cmd.Parameters.AddWithValue("@Descripcion", "Componente Green del color primario")
-                cmd.Parameters.AddWithValue("@Fecha_Actualizacion", DateTime.Now)
+                cmd.Parameters.AddWithValue("@Fecha_Actualizacion", DateTime.Now).OleDbType = OleDbType.Date
                 cmd.Parameters.AddWithValue("@Usuario_Actualizacion", "Sistema")
                 cmd.ExecuteNonQuery()
 
@@ -146,7 +146,7 @@ Public Class ConfigurationService
                 cmd.Parameters.AddWithValue("@Valor", "215")
                 cmd.Parameters.AddWithValue("@Tipo", "Integer")
                 cmd.Parameters.AddWithValue("@Descripcion", "Componente Blue del color primario")
-                cmd.Parameters.AddWithValue("@Fecha_Actualizacion", DateTime.Now)
+                cmd.Parameters.AddWithValue("@Fecha_Actualizacion", DateTime.Now).OleDbType = OleDbType.Date
                 cmd.Parameters.AddWithValue("@Usuario_Actualizacion", "Sistema")
                 cmd.ExecuteNonQuery()
 
@@ -162,7 +162,7 @@ Public Class ConfigurationService
                 cmd.Parameters.AddWithValue("@Valor", funcionesWebValor)
                 cmd.Parameters.AddWithValue("@Tipo", "Boolean")
                 cmd.Parameters.AddWithValue("@Descripcion", "Indica si el tenant tiene funciones web habilitadas")
-                cmd.Parameters.AddWithValue("@Fecha_Actualizacion", DateTime.Now)
+                cmd.Parameters.AddWithValue("@Fecha_Actualizacion", DateTime.Now).OleDbType = OleDbType.Date
                 cmd.Parameters.AddWithValue("@Usuario_Actualizacion", "Sistema")
                 cmd.ExecuteNonQuery()
             End Using

@@ -182,6 +182,7 @@ Namespace Global.System.Data.OleDb
         End Sub
 
         Public Overrides Property DbType As DbType = DbType.Object
+        Public Property OleDbType As OleDbType
         Public Overrides Property Direction As ParameterDirection = ParameterDirection.Input
         Public Overrides Property IsNullable As Boolean
         Public Overrides Property ParameterName As String = ""
@@ -195,6 +196,10 @@ Namespace Global.System.Data.OleDb
             DbType = DbType.Object
         End Sub
     End Class
+
+    Public Enum OleDbType
+        [Date] = 7
+    End Enum
 
     Public NotInheritable Class OleDbParameterCollection
         Inherits DbParameterCollection
