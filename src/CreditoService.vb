@@ -314,6 +314,13 @@ Public Class CreditoService
         If clienteId <= 0 Then Throw New ArgumentException("Cliente invalido.")
         If montoTotal <= 0D Then Throw New ArgumentException("El monto del abono debe ser mayor a 0.")
         If String.IsNullOrWhiteSpace(metodoPago) Then Throw New ArgumentException("Metodo de pago requerido.")
+        If Not _metodosValidos.Contains(metodoPago) Then
+            Throw New ArgumentException($"Metodo de pago no valido: '{metodoPago}'. " &
+                                        $"Validos: {String.Join(", ", MetodosValidos)}.")
+        End If
+        If observaciones IsNot Nothing AndAlso observaciones.Length > 500 Then
+            Throw New ArgumentException("Observaciones no puede exceder 500 caracteres.")
+        End If
 
         Dim abonosCreados As Integer = 0
 
