@@ -75,7 +75,7 @@ Public Class DatabaseConnectionService
             _isOnline = (newStatus = ConnectionStatus.Online)
 
             ' Raise event with database type info
-            RaiseEvent ConnectionStatusChanged(Me, New ConnectionStatusChangedEventArgs(previousStatus, newStatus, CStr(_activeDatabaseType)))
+            RaiseEvent ConnectionStatusChanged(Me, New ConnectionStatusChangedEventArgs(previousStatus, newStatus, _activeDatabaseType.ToString()))
         End If
     End Sub
 
@@ -83,6 +83,7 @@ Public Class DatabaseConnectionService
     Public Function GetPrimaryConnection() As IDbConnection
         Try
             ' The caller must open and dispose the returned connection.
+            If _activeDatabaseType = DatabaseType.SQLite Then Return CreateSQLiteConnection()
             Return GetAccessConnection()
         Catch ex As Exception
             Console.WriteLine($"Error obteniendo conexión principal: {ex.Message}")
@@ -188,13 +189,11 @@ Public Class DatabaseConnectionService
         Dim paramRegex As New Regex("@(\w+)")
         Dim matches As MatchCollection = paramRegex.Matches(query)
 
-        ' Names are listed once each, in order of first appearance. "SET a=@b WHERE c=@a"
+        ' Names are listed once per occurrence, in order of appearance. "SET a=@b WHERE c=@a"
         ' gives ["@b", "@a"], and paramValues follows that same order.
         For Each match As Match In matches
             Dim paramName As String = "@" & match.Groups(1).Value
-            If Not paramNames.Contains(paramName) Then
-                paramNames.Add(paramName)
-            End If
+            paramNames.Add(paramName)
         Next
 
         ' Reemplazar parámetros con signos de interrogación para OleDb
@@ -276,9 +275,10 @@ Public Class DatabaseConnectionService
         ' VALIDACION DISPONIBILIDAD SQLITE
         Try
             ' Test básico de creación de conexión SQLite
-            Dim testConnection As New SQLiteConnection("Data Source=:memory:")
-            testConnection.Open()
-            testConnection.Close()
+            Using testConnection As New SQLiteConnection("Data Source=:memory:")
+                testConnection.Open()
+                testConnection.Close()
+            End Using
             Console.WriteLine("DatabaseConnectionService: SQLite disponible")
             Return True
         Catch ex As Exception
