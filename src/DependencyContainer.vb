@@ -69,6 +69,10 @@ Public Class DependencyContainer
             Dim instance As Object = _singletons(serviceType)
             If instance IsNot Nothing AndAlso TypeOf instance Is T Then
                 Return CType(instance, T)
+            ElseIf TypeOf instance Is Type Then
+                instance = Activator.CreateInstance(CType(instance, Type))
+                _singletons(serviceType) = instance
+                Return CType(instance, T)
             End If
         End If
 
