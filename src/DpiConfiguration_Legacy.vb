@@ -212,9 +212,8 @@ Module DpiConfiguration_Legacy
         Try
             Dim titulo As String = formulario.Text
             If titulo.Contains(" - DPI:") Then
-                ' The title is cut at its first space, not at the marker, so "Ventas - DPI: 144"
-                ' becomes "Ventas".
-                formulario.Text = titulo.Split(" "c)(0)
+                ' The title is cut at the marker, so "Ventas - DPI: 144" becomes "Ventas".
+                formulario.Text = titulo.Substring(0, titulo.IndexOf(" - DPI:", System.StringComparison.Ordinal))
             End If
         Catch
             ' Silenciar errores de título
@@ -251,11 +250,11 @@ Module DpiConfiguration_Legacy
     ''' </summary>
     Public Sub CentrarFormularioEnPantalla(formulario As Form)
         Try
-            ' Only the working area's width and height are used. A 1920×1040 area and a 1060×946
-            ' form give (430, 47), and a form larger than the area gets negative coordinates.
+            ' The working area's position and size are used. A 1920×1040 area at the origin and a
+            ' 1060×946 form give (430, 47), and a form larger than the area gets negative coordinates.
             Dim pantalla = Screen.PrimaryScreen.WorkingArea
-            Dim x = (pantalla.Width - formulario.Width) \ 2
-            Dim y = (pantalla.Height - formulario.Height) \ 2
+            Dim x = pantalla.X + (pantalla.Width - formulario.Width) \ 2
+            Dim y = pantalla.Y + (pantalla.Height - formulario.Height) \ 2
             formulario.Location = New Point(x, y)
         Catch
             ' Silenciar errores de centrado
@@ -288,9 +287,9 @@ Module DpiConfiguration_Legacy
 
                 ' Detectar medidas reales usando la misma lógica del método original
                 Dim factorDPIActual As Single = DPI / 96
-                Dim hipotesis100 As New System.Drawing.Size(CInt(SF.Width / factorDPIActual), CInt(SF.Height / factorDPIActual))
+                Dim hipotesis100 As New System.Drawing.SizeF(CSng(SF.Width / factorDPIActual), CSng(SF.Height / factorDPIActual))
 
-                Dim hipotesis150 As New System.Drawing.Size(CInt(SF.Width * 96 / 144), CInt(SF.Height * 96 / 144))
+                Dim hipotesis150 As New System.Drawing.SizeF(CSng(SF.Width * 96 / 144), CSng(SF.Height * 96 / 144))
 
                 ' Calcular redondez para cada hipótesis
                 Dim redondez100 As Single = Math.Abs(hipotesis100.Width - Math.Round(hipotesis100.Width)) +
