@@ -27,6 +27,9 @@ Public Class DpiFormBaseOptimized
     Private _originalControlAutoSize As New Dictionary(Of Control, Boolean)
     Private _originalControlFonts As New Dictionary(Of Control, Font)
     Private _originalControlMargin As New Dictionary(Of Control, Padding)
+    Private _originalControlPadding As New Dictionary(Of Control, Padding)
+    Private _originalColumnWidths As New Dictionary(Of ColumnStyle, Single)
+    Private _originalRowHeights As New Dictionary(Of RowStyle, Single)
     Private _originalFormFont As Font = Nothing
 
     ''' <summary>
@@ -367,20 +370,26 @@ Public Class DpiFormBaseOptimized
             Else
                 ' For TableLayoutPanel itself, handle row/column styles
                 If TypeOf ctrl Is TableLayoutPanel Then
-                    ' Row and column styles have no saved originals. Absolute widths and heights
-                    ' are multiplied in place from their current value, e.g. 100 px at 1.5 becomes
+                    ' Absolute widths and heights are saved on the first pass and always
+                    ' multiplied from that saved value, e.g. 100 px at 1.5 becomes
                     ' 150. Percent and AutoSize styles are left unchanged.
                     Dim tableLayout As TableLayoutPanel = CType(ctrl, TableLayoutPanel)
                     ' Also scale any absolute-sized row or column styles
                     For Each colStyle As ColumnStyle In tableLayout.ColumnStyles
                         If colStyle.SizeType = SizeType.Absolute Then
-                            colStyle.Width = colStyle.Width * scaleFactor
+                            If Not _originalColumnWidths.ContainsKey(colStyle) Then
+                                _originalColumnWidths(colStyle) = colStyle.Width
+                            End If
+                            colStyle.Width = _originalColumnWidths(colStyle) * scaleFactor
                         End If
                     Next
 
                     For Each rwStyle As RowStyle In tableLayout.RowStyles
                         If rwStyle.SizeType = SizeType.Absolute Then
-                            rwStyle.Height = rwStyle.Height * scaleFactor
+                            If Not _originalRowHeights.ContainsKey(rwStyle) Then
+                                _originalRowHeights(rwStyle) = rwStyle.Height
+                            End If
+                            rwStyle.Height = _originalRowHeights(rwStyle) * scaleFactor
                         End If
                     Next
                 End If
@@ -485,11 +494,14 @@ Public Class DpiFormBaseOptimized
                 End If
 
                 ' Escalar padding si tiene
-                If ctrl.Padding.All > 0 Then
+                If Not _originalControlPadding.ContainsKey(ctrl) Then
+                    _originalControlPadding(ctrl) = ctrl.Padding
+                End If
+                If _originalControlPadding(ctrl).All > 0 Then
                     ' Padding.All is -1 when the four sides differ, so only uniform, nonzero
-                    ' padding is scaled. It is scaled from the current padding, not a saved one.
+                    ' padding is scaled. It is scaled from the padding saved on the first pass.
                     ' CInt rounds half to even, so Padding(3) at 1.5 gives 4, not 5.
-                    Dim currentPadding As Padding = ctrl.Padding
+                    Dim currentPadding As Padding = _originalControlPadding(ctrl)
                     ctrl.Padding = New Padding(
                         CInt(currentPadding.Left * scaleFactor),
                         CInt(currentPadding.Top * scaleFactor),
