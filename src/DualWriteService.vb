@@ -461,13 +461,13 @@ Public Class DualWriteService
 
         For Each c In valuesString
             ' A doubled quote ('') toggles twice, so quoting state stays balanced.
-            If c = "'"c AndAlso depth = 0 Then
+            If c = "'"c Then
                 inQuotes = Not inQuotes
                 current.Append(c)
-            ElseIf c = "("c Then
+            ElseIf c = "("c AndAlso Not inQuotes Then
                 depth += 1
                 current.Append(c)
-            ElseIf c = ")"c Then
+            ElseIf c = ")"c AndAlso Not inQuotes Then
                 depth -= 1
                 current.Append(c)
             ElseIf c = ","c AndAlso Not inQuotes AndAlso depth = 0 Then
