@@ -57,6 +57,7 @@ Public Class EgresoItemsService
         Using conn As New SQLiteConnection(_connectionString)
             conn.Open()
             Using trans As SQLiteTransaction = conn.BeginTransaction()
+                Dim confirmado As Boolean = False
                 Try
                     Dim idGuardado As Integer
                     ' Subtotal is never written by this service. The returned DTO carries whatever
@@ -103,6 +104,7 @@ Public Class EgresoItemsService
                         End Using
                     End If
                     trans.Commit()
+                    confirmado = True
 
                     ' Releer el item confirmado.
                     Using cmd As New SQLiteCommand("SELECT id, egreso_id, orden, concepto, cantidad, valor_unitario, subtotal FROM egreso_items WHERE id = @id", conn)
@@ -123,7 +125,7 @@ Public Class EgresoItemsService
                         End Using
                     End Using
                 Catch
-                    trans.Rollback()
+                    If Not confirmado Then trans.Rollback()
                     Throw
                 End Try
             End Using
