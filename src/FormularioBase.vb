@@ -15,8 +15,8 @@ Public Class FormularioBase
             Dim pantalla As Rectangle = Screen.FromControl(Me).WorkingArea
 
             If (Me.Right > pantalla.Right OrElse Me.Bottom > pantalla.Bottom) Then
-                Dim nuevoX As Integer = Math.Max(0, Math.Min(Me.Left, pantalla.Right - Me.Width))
-                Dim nuevoY As Integer = Math.Max(0, Math.Min(Me.Top, pantalla.Bottom - Me.Height))
+                Dim nuevoX As Integer = Math.Max(pantalla.Left, Math.Min(Me.Left, pantalla.Right - Me.Width))
+                Dim nuevoY As Integer = Math.Max(pantalla.Top, Math.Min(Me.Top, pantalla.Bottom - Me.Height))
                 Me.Location = New Point(nuevoX, nuevoY)
 
                 If Me.Width > pantalla.Width OrElse Me.Height > pantalla.Height Then
@@ -24,6 +24,7 @@ Public Class FormularioBase
                     Dim nuevoAlto As Integer = Math.Min(Me.Height, CInt(pantalla.Height * 0.95))
                     Me.Size = New Size(nuevoAncho, nuevoAlto)
                     Me.StartPosition = FormStartPosition.CenterScreen
+                    Me.CenterToScreen()
                 End If
             End If
         Catch ex As Exception
