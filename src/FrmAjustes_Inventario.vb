@@ -60,7 +60,7 @@ Public Class FrmAjustes_Inventario
         Fun_Cargar_Combo_Box(Cmb_Insumo2, "Datos", "Insumo")
     End Sub
     Private Sub LlenarGrid()
-        Dim Fecha As Date = CDate("01/" & Nup_Mes.Value & "/" & Nup_Año.Value)
+        Dim Fecha As Date = New Date(CInt(Nup_Año.Value), CInt(Nup_Mes.Value), 1)
         Dim Insumo As String = Cmb_Insumo.Text
         Dim Insumo2 As String = Cmb_Insumo2.Text
         Dim Tipo As String = Cmb_Tipo.Text
@@ -118,6 +118,7 @@ Public Class FrmAjustes_Inventario
             Txt_Precio2.Clear()
             Ajuste_Entradas.DataSource = Nothing
             Ajuste_Daños.DataSource = Nothing
+            LlenarCombo()
 
             If sender.text = "Ajuste" Then
                 Cmb_Insumo2.Enabled = False
