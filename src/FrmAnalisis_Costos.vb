@@ -80,7 +80,7 @@ Public Class FrmAnalisis_Costos
         Txt_Ingresos.Text = Ingresos
         Txt_Utilidad.Text = Utilidad
         ' For example, 200000 income and 150000 cost give 50000 profit, shown as "25%".
-        Txt_Porcentaje.Text = Format(Utilidad / Ingresos, "#0%")
+        Txt_Porcentaje.Text = If(Ingresos <> 0, Format(Utilidad / Ingresos, "#0%"), Format(0, "#0%"))
         Ventas.Columns("Costo").DefaultCellStyle.Format = "c0"
         Ventas.Columns("Producto").Width = "250"
         Ventas.Columns("Cantidad").Width = "70"
