@@ -388,8 +388,9 @@ Public Class FrmArqueo
             Comando.Dispose()
 
         Catch ex As Exception
-            Lector.Close()
+            If Lector IsNot Nothing Then Lector.Close()
             Comando.Dispose()
+            MsgBox(ex.Message, MsgBoxStyle.Critical, Nombre_Empresa)
         End Try
 
     End Sub
@@ -641,9 +642,11 @@ Public Class FrmArqueo
             Dim alturaInicial As Integer = 0
 
             alturaInicial += 30
+            fuente.Dispose()
             fuente = New Font("Arial", 15, FontStyle.Bold)
             e.Graphics.DrawString("Arqueo de Caja", fuente, Brushes.Black, 10, alturaInicial)
             alturaInicial += 22
+            fuente.Dispose()
             fuente = New Font("Arial", 10, FontStyle.Regular)
             e.Graphics.DrawString("Fecha: " & Fecha, fuente, Brushes.Black, 10, alturaInicial)
             alturaInicial += 18
@@ -662,11 +665,14 @@ Public Class FrmArqueo
             alturaInicial += 18
             e.Graphics.DrawString("Saldo Actual: " & SaldoActual, fuente, Brushes.Black, 10, alturaInicial)
             alturaInicial += 18
+            fuente.Dispose()
             fuente = New Font("Arial", 12, FontStyle.Bold)
             e.Graphics.DrawString("Diferencia: " & Diferencia, fuente, Brushes.Black, 10, alturaInicial)
             alturaInicial += 30
+            fuente.Dispose()
             fuente = New Font("Arial", 12, FontStyle.Bold)
             e.Graphics.DrawString("Datos Adicionales", fuente, Brushes.Black, 10, alturaInicial)
+            fuente.Dispose()
             fuente = New Font("Arial", 10, FontStyle.Regular)
             alturaInicial += 18
             e.Graphics.DrawString("Transferencias: " & Transferencias, fuente, Brushes.Black, 10, alturaInicial)
@@ -680,8 +686,10 @@ Public Class FrmArqueo
 
             alturaInicial += Fun_Extender_Factura()
 
+            fuente.Dispose()
             fuente = New Font("Arial", 8, FontStyle.Regular)
             e.Graphics.DrawString("_", fuente, Brushes.Black, 8, alturaInicial)
+            fuente.Dispose()
 
             ' The slip always fits on one page.
             e.HasMorePages = False
@@ -710,9 +718,9 @@ Public Class FrmArqueo
     End Function
     ''' <summary>
     ''' A valid ID is returned unchanged. Otherwise the result is "biz_" plus 26 characters, built
-    ''' from the input's letters and digits, then the current timestamp, then zeros. Example:
-    ''' "Tienda 1" gives T1ENDA1, then yyyyMMddHHmmss, then 00000. With short input, the result
-    ''' differs on every call.
+    ''' from the input's letters and digits, then hexadecimal digits of a SHA-256 hash of the
+    ''' input, then zeros. Example: "Tienda 1" gives T1ENDA1 followed by 19 hash digits. The same
+    ''' input always gives the same result.
     ''' </summary>
     Private Function PrepararBusinessId(ByVal businessIdOriginal As String, ByVal nombreEmpresa As String) As String
         Try
@@ -767,9 +775,12 @@ Public Class FrmArqueo
                 End If
             Next
 
-            ' Si aún necesitamos más caracteres, usar marca de tiempo
+            ' Si aún necesitamos más caracteres, usar un resumen fijo del identificador
             If ulidGenerado.Length < 26 Then
-                Dim marcaTiempo As String = DateTime.Now.ToString("yyyyMMddHHmmss")
+                Dim marcaTiempo As String
+                Using sha As System.Security.Cryptography.SHA256 = System.Security.Cryptography.SHA256.Create()
+                    marcaTiempo = BitConverter.ToString(sha.ComputeHash(Encoding.UTF8.GetBytes(identificadorBase))).Replace("-", "")
+                End Using
                 For Each c As Char In marcaTiempo
                     If ulidGenerado.Length >= 26 Then Exit For
                     ulidGenerado.Append(c)
@@ -843,8 +854,8 @@ Public Class FrmArqueo
 
 
         ' Before the cut-off, fecha is replaced by yesterday's date regardless of the picker. That
-        ' date drives the permission check, the server lookup and the notification. The delete
-        ' itself still goes by ID.
+        ' date drives the permission check and the notification. The server lookup uses the picked
+        ' date, and the delete itself still goes by ID.
         If Now.ToShortTimeString < Hora_Arqueo Then
             fechaAyer = DateAdd(DateInterval.Day, -1, Date.Now)
             fecha = fechaAyer.ToShortDateString.ToString
@@ -869,7 +880,7 @@ Public Class FrmArqueo
                 Instruccion += " WHERE  Fecha = @FechaInicio AND Caja = '2' "
                 ' Rows(0) requires a Caja = '2' row for the date. Its Detalle identifies the count
                 ' on the server, which is deleted before the local row.
-                Dim instruccionArqueoId As String = Fun_Consulta_Fecha("Registros", fecha).Rows(0).Item(0).ToString
+                Dim instruccionArqueoId As String = Fun_Consulta_Fecha("Registros", Dtp_Fecha.Value.ToShortDateString).Rows(0).Item(0).ToString
                 Call Eliminar_Arqueo_Online(instruccionArqueoId)
             End If
 
