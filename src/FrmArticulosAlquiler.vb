@@ -204,7 +204,7 @@ Public Class FrmArticulosAlquiler
         ' within 0..9999 and costs within 0..9999999.
         NudTotal.Value        = CDec(Val(row.Cells("Cantidad_Total").Value?.ToString()))
         NudDisponible.Value   = CDec(Val(row.Cells("Disponible").Value?.ToString()))
-        NudCosto.Value        = CDec(Val(row.Cells("Costo_Alquiler").Value?.ToString()))
+        NudCosto.Value        = CDec(Val(Convert.ToString(row.Cells("Costo_Alquiler").Value, Globalization.CultureInfo.InvariantCulture)))
         Dim per As String     = row.Cells("Periodo").Value?.ToString()
         ' Contains matches the exact item text. An unknown period leaves the previous selection in
         ' the combo.
@@ -254,7 +254,7 @@ Public Class FrmArticulosAlquiler
             Else
                 Instruccion = String.Format("UPDATE Articulos_Alquiler SET Codigo='{0}',Nombre='{1}',",
                     TxtCodigo.Text.Trim().Replace("'", "''"), TxtNombre.Text.Trim().Replace("'", "''")) &
-                    String.Format("Cantidad_Total={0},Disponible={1},Costo_Alquiler={2},",
+                    String.Format(Globalization.CultureInfo.InvariantCulture, "Cantidad_Total={0},Disponible={1},Costo_Alquiler={2},",
                         NudTotal.Value, NudDisponible.Value, NudCosto.Value) &
                     String.Format("Periodo='{0}',Activo='{1}' WHERE ID={2}",
                         periodo, activo, _idSeleccionado)

@@ -254,6 +254,12 @@ Public Class CatalogoTests
         Boton(art, "Guardar").PerformClick()
         art.Close()
         Assert.True(10D = CDec(Valor("Datos", "SELECT Disponible FROM Articulos_Alquiler WHERE Nombre = 'Silla'")), String.Join(vbLf, Entorno.Dialogos))
+        ' Guardar el articulo sin tocar su costo conserva los centavos.
+        Consulta("Datos", "UPDATE Articulos_Alquiler SET Costo_Alquiler = 1500.5")
+        art = Forma(New FrmArticulosAlquiler())
+        Boton(art, "Guardar").PerformClick()
+        art.Close()
+        Assert.True(1500.5D = CDec(Valor("Datos", "SELECT Costo_Alquiler FROM Articulos_Alquiler")), String.Join(vbLf, Entorno.Dialogos))
 
         Dim pre = Forma(New FrmNuevoPrestamo())
         Hijos(Of TextBox)(pre)(0).Text = "Ana"
