@@ -214,6 +214,7 @@ Public Class FrmArticulosAlquilerV15
         If Cmb_Periodo.Items.Count > 0 Then Cmb_Periodo.SelectedIndex = 0
         If Cmb_Activo.Items.Count > 0 Then Cmb_Activo.SelectedIndex = 0
         If pbArticulo IsNot Nothing Then
+            If pbArticulo.Image IsNot Nothing Then pbArticulo.Image.Dispose()
             pbArticulo.Image = Nothing
             pbArticulo.Tag = Nothing
         End If
@@ -274,7 +275,9 @@ Public Class FrmArticulosAlquilerV15
             If ofd.ShowDialog() = DialogResult.OK Then
                 Try
                     Dim img As Image = Image.FromFile(ofd.FileName)
+                    Dim anterior As Image = pbArticulo.Image
                     pbArticulo.Image = img
+                    If anterior IsNot Nothing Then anterior.Dispose()
                     ' The source path stays in Tag until SaveItem copies it under the item's ID.
                     pbArticulo.Tag = ofd.FileName
                     Exit Sub
@@ -309,19 +312,32 @@ Public Class FrmArticulosAlquilerV15
 
             File.Copy(srcPath, destPath, True)
 
+            ' Quitar imágenes anteriores del artículo con otra extensión
+            For Each otraExt In New String() {".jpg", ".jpeg", ".png", ".bmp", ".gif"}
+                If otraExt <> ext Then
+                    Dim otraRuta = Path.Combine(_imgFolder, $"{articuloId}{otraExt}")
+                    If File.Exists(otraRuta) Then File.Delete(otraRuta)
+                End If
+            Next
+
             ' Limpiar el tag para no guardar dos veces
             pbArticulo.Tag = Nothing
 
             ' Recargar la imagen desde el archivo copiado
             CargarImagenArticulo(articuloId)
         Catch ex As Exception
+            If _logger IsNot Nothing Then _logger.LogError("GuardarImagenArticulo", ex, $"articuloId={articuloId}")
+            MessageBox.Show("No se pudo guardar la imagen: " & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            CargarImagenArticulo(articuloId)
         End Try
     End Sub
 
     Private Sub CargarImagenArticulo(articuloId As Integer)
         ' Cleared first so a row with no stored file shows an empty box rather than the previous
         ' row's picture, and a picked picture that was never saved is not copied onto this item.
+        Dim anterior As Image = pbArticulo.Image
         pbArticulo.Image = Nothing
+        If anterior IsNot Nothing Then anterior.Dispose()
         pbArticulo.Tag = Nothing
 
         Try
@@ -332,7 +348,10 @@ Public Class FrmArticulosAlquilerV15
                 Dim fileName = Path.Combine(_imgFolder, $"{articuloId}{ext}")
                 If File.Exists(fileName) Then
                     Using fs As New FileStream(fileName, FileMode.Open, FileAccess.Read)
-                        pbArticulo.Image = Image.FromStream(fs)
+                        Dim ms As New MemoryStream()
+                        fs.CopyTo(ms)
+                        ms.Position = 0
+                        pbArticulo.Image = Image.FromStream(ms)
                         Exit For
                     End Using
                 End If
