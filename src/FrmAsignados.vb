@@ -207,7 +207,8 @@ Public Class FrmAsignados
     End Sub
 
     Private Sub Eliminar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Eliminar.Click
-        Dim Fila As Integer = Productos.CurrentRow.Index
+        Dim Fila As Integer = -1
+        If Productos.CurrentRow IsNot Nothing Then Fila = Productos.CurrentRow.Index
         Fun_Eliminar_Dato(Lista_Asignados, "ID", "Insumos_Asignados", "ID", "Datos", "¿Esta seguro que desea eliminar el item seleccionado?", "No")
         ' Both grids are refreshed only when Respuesta(0) is 1.
         If Respuesta(0) = 1 Then LlenarGrid_Detalle()
