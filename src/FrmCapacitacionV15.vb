@@ -162,6 +162,7 @@ Partial Public Class FrmCapacitacionV15
 
     Private Sub RefrescarTemas()
         FlowTemas.SuspendLayout()
+        LiberarControles(FlowTemas)
         FlowTemas.Controls.Clear()
         If _colaborador IsNot Nothing Then
             For Each t As CapacitacionV15Service.TemaItem In CapacitacionV15Service.ListarTemasConAvance(_colaborador.Documento)
@@ -262,6 +263,7 @@ Partial Public Class FrmCapacitacionV15
         Else
             Dim lockTip As New ToolTip
             lockTip.SetToolTip(card, $"Domina primero el módulo previo ({t.PrereqCode}).")
+            AddHandler card.Disposed, Sub() lockTip.Dispose()
         End If
         Return card
     End Function
@@ -275,8 +277,29 @@ Partial Public Class FrmCapacitacionV15
 
     Private Sub LimpiarEstudio()
         PanelEstudio.SuspendLayout()
+        LiberarControles(PanelEstudio)
         PanelEstudio.Controls.Clear()
         PanelEstudio.ResumeLayout()
+    End Sub
+
+    ' Libera los hijos del contenedor y las fuentes asignadas a ellos.
+    Private Shared Sub LiberarControles(contenedor As Control)
+        Dim fuentes As New List(Of Font)
+        ReunirFuentes(contenedor, fuentes)
+        For Each c As Control In contenedor.Controls.Cast(Of Control)().ToList()
+            c.Dispose()
+        Next
+        For Each f As Font In fuentes
+            f.Dispose()
+        Next
+    End Sub
+
+    ' Solo se reúnen las fuentes propias, no las heredadas del padre.
+    Private Shared Sub ReunirFuentes(padre As Control, fuentes As List(Of Font))
+        For Each c As Control In padre.Controls
+            If c.Font IsNot padre.Font AndAlso Not fuentes.Contains(c.Font) Then fuentes.Add(c.Font)
+            ReunirFuentes(c, fuentes)
+        Next
     End Sub
 
     ' -------------------------------------------------------------- vistas
