@@ -162,7 +162,11 @@ Public Class FrmClientes
                 ' The online copy is sent only on the "Caja" PC, and only after the local insert
                 ' has succeeded.
                 If Pc_Auxiliar = "Caja" Then
-                    Agregar_Cliente_Online(ID, Nombre, Telefono, Direccion, Anexo, Correo)
+                    Try
+                        Agregar_Cliente_Online(ID, Nombre, Telefono, Direccion, Anexo, Correo)
+                    Catch exOnline As Exception
+                        MsgBox("No se pudo enviar el cliente en linea: " & exOnline.Message, MsgBoxStyle.Exclamation, Nombre_Empresa)
+                    End Try
                 End If
 
                 ' Once the grid reloads, this selects the row of the client just added.
@@ -178,7 +182,7 @@ Public Class FrmClientes
                 Txt_Nombre.Focus()
             End If
         Catch ex As Exception
-            MsgBox("Identificacion duplicada, por favor modifiquela", MsgBoxStyle.Critical, Nombre_Empresa)
+            MsgBox("No se pudo agregar el cliente: " & ex.Message, MsgBoxStyle.Critical, Nombre_Empresa)
             Txt_Nombre.Focus()
             Exit Sub
         End Try
@@ -215,10 +219,12 @@ Public Class FrmClientes
             If Not IsNumeric(Clientes.Rows(Clientes.CurrentRow.Index).Cells("Telefono").Value) Then
                 MsgBox("Estas ingresando un valor no valido", MsgBoxStyle.Critical, Nombre_Empresa)
                 LlenarGrid()
+                Exit Sub
             Else
                 If Not IsNumeric(Clientes.Rows(Clientes.CurrentRow.Index).Cells("Id").Value) Then
                     MsgBox("Estas ingresando un valor no valido", MsgBoxStyle.Critical, Nombre_Empresa)
                     LlenarGrid()
+                    Exit Sub
                 End If
             End If
 
