@@ -77,7 +77,7 @@ Public Class FrmClientesV15
         TxtNombre = AgregarCampoTextoEnTabla(tblInf, "Nombre:")
         TxtIdDoc = AgregarCampoTextoEnTabla(tblInf, "Identificación:")
         ' Short format shows the date only.
-        DtpFechaNac = New DateTimePicker() With {.Format = DateTimePickerFormat.[Short]}
+        DtpFechaNac = New DateTimePicker() With {.Format = DateTimePickerFormat.[Short], .ShowCheckBox = True}
         AgregarFilaControlEnTabla(tblInf, "Cumpleaños:", DtpFechaNac)
         TxtTelefono = AgregarCampoTextoEnTabla(tblInf, "Teléfono:")
         TxtDireccion = AgregarCampoTextoEnTabla(tblInf, "Dirección:")
@@ -159,6 +159,7 @@ Public Class FrmClientesV15
         ' Fields are cleared before the query. If the id has no row or the query fails, the detail
         ' panel stays blank while _ultimoId already holds the new id.
         DtpFechaNac.Value = DateTime.Today
+        DtpFechaNac.Checked = False
         Try
             Dim dt = DataService.ExecuteQuery(
                 "SELECT COALESCE(nombre,'') AS nombre, COALESCE(identificacion,'') AS identificacion, " &
@@ -174,7 +175,7 @@ Public Class FrmClientesV15
             TxtAnexo.Text = r("anexo").ToString().Trim()
             TxtCorreo.Text = r("correo").ToString().Trim()
             Dim nac As DateTime
-            If DateTime.TryParse(r("cumpleanos").ToString(), nac) Then DtpFechaNac.Value = nac
+            If DateTime.TryParse(r("cumpleanos").ToString(), nac) Then DtpFechaNac.Value = nac : DtpFechaNac.Checked = True
         Catch
             ' Silencioso; queda cargada la fila de grilla.
         End Try
@@ -197,6 +198,7 @@ Public Class FrmClientesV15
         TxtAnexo.Clear()
         TxtCorreo.Clear()
         DtpFechaNac.Value = DateTime.Today
+        DtpFechaNac.Checked = False
     End Sub
 
     Protected Overrides Sub SetCamposDetalleHabilitados(habilitado As Boolean)
@@ -297,8 +299,8 @@ Public Class FrmClientesV15
             Dim anexo = StrConv(TxtAnexo.Text.Trim(), VbStrConv.ProperCase)
             Dim correo = TxtCorreo.Text.Trim()
             ' Birthday is stored as yyyy-MM-dd text and read back with DateTime.TryParse. An empty
-            ' or unparsable value leaves the picker on today.
-            Dim cumple = DtpFechaNac.Value.ToString("yyyy-MM-dd")
+            ' or unparsable value leaves the picker unchecked, and an unchecked picker saves empty.
+            Dim cumple = If(DtpFechaNac.Checked, DtpFechaNac.Value.ToString("yyyy-MM-dd"), "")
 
             ' Name uniqueness among active clients is checked only on create; updates are not
             ' checked.
@@ -316,9 +318,9 @@ Public Class FrmClientesV15
                 DataService.ExecuteNonQuery(
                     "INSERT INTO clientes (nombre, identificacion, telefono, direccion, anexo, correo, cumpleanos, activo) " &
                     "VALUES ('" & SqlEscape(nombre) & "','" & SqlEscape(idDoc) & "','" & SqlEscape(telefono) & "','" & SqlEscape(direccion) & "','" & SqlEscape(anexo) & "','" & SqlEscape(correo) & "','" & SqlEscape(cumple) & "',1)")
-                ' The new client's id is read as the largest id in the table. If none comes back,
+                ' The new client's id is read as the largest active id with this name. If none comes back,
                 ' _ultimoId is 0 and no row is reselected after saving.
-                Dim o = DataService.ExecuteScalar("SELECT MAX(id) FROM clientes")
+                Dim o = DataService.ExecuteScalar("SELECT MAX(id) FROM clientes WHERE lower(TRIM(COALESCE(nombre,''))) = lower('" & SqlEscape(nombre) & "') AND COALESCE(activo,1) = 1")
                 _ultimoId = If(o IsNot Nothing AndAlso Not IsDBNull(o), CInt(o), 0)
                 Return _ultimoId
             Else
