@@ -1711,8 +1711,7 @@ Public Class FrmConfigDesarrolloV15
             LblConexionStatus.Text = "Conectando al servidor..."
             LblConexionStatus.ForeColor = Color.FromArgb(41, 128, 185)
 
-            Dim handler As New Net.Http.HttpClientHandler()
-            Dim httpClient As New Net.Http.HttpClient(handler)
+            Using handler As New Net.Http.HttpClientHandler(), httpClient As New Net.Http.HttpClient(handler)
             ' A request still running after 15 s is cancelled and reported by the Catch below.
             httpClient.Timeout = TimeSpan.FromSeconds(15)
             ' Trailing slashes are trimmed first, so a base URL ending in one or more slashes
@@ -1729,6 +1728,7 @@ Public Class FrmConfigDesarrolloV15
                 LblConexionStatus.Text = $"HTTP {CInt(response.StatusCode)}: {body.Substring(0, Math.Min(80, body.Length))}"
                 LblConexionStatus.ForeColor = Color.FromArgb(231, 76, 60)
             End If
+            End Using
         Catch ex As Exception
             Dim msg = ex.Message
             ' Request failures usually carry the specific cause, such as a name or connection
