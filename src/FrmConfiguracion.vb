@@ -120,7 +120,7 @@ Public Class FrmConfiguracion
     ''' Tipo 1, 2 or 3 picks the printer slot. Any other value leaves Columna empty.
     ''' </summary>
     Private Sub Guardar_Impresora(Tipo As Integer)
-        PrintDialog1.ShowDialog()
+        If PrintDialog1.ShowDialog() <> DialogResult.OK Then Exit Sub
         Dim Seleccionada As String = PrintDialog1.PrinterSettings.PrinterName
         Dim Columna As String = ""
         Select Case Tipo
@@ -244,7 +244,7 @@ Public Class FrmConfiguracion
         End If
 
         ' Every listed value is numeric, so CInt succeeds for any selected item.
-        If Cantidad_Mesas <> CInt(Cmb_Cantidad_Mesas.Text) Then
+        If Cmb_Cantidad_Mesas.Text <> "" AndAlso Cantidad_Mesas <> CInt(Cmb_Cantidad_Mesas.Text) Then
             Cantidad_Mesas = CInt(Cmb_Cantidad_Mesas.Text)
             Instruccion = "UPDATE Configuracion SET "
             Instruccion &= "Cantidad_Mesas ='" & Cantidad_Mesas & "' "
@@ -289,7 +289,7 @@ Public Class FrmConfiguracion
             sender.Focus()
             Exit Sub
         End If
-        If Extension_Factura <> CInt(Cmb_Extension_Factura.Text) Then
+        If Cmb_Extension_Factura.Text <> "" AndAlso Extension_Factura <> CInt(Cmb_Extension_Factura.Text) Then
             Extension_Factura = CInt(Cmb_Extension_Factura.Text)
             Instruccion = "UPDATE Configuracion SET "
             Instruccion &= "Extension_Factura ='" & Extension_Factura & "' "
