@@ -117,6 +117,7 @@ Public Class FrmConfiguracion_Inventario
     Private Sub Eliminar_Click(sender As Object, e As EventArgs) Handles Eliminar.Click
 
         Dim Fila As Integer
+        If Configuraciones.CurrentRow Is Nothing Then Exit Sub
         Fila = Configuraciones.CurrentRow.Index
 
         ' Under Option Compare Text these cases match regardless of letter case.
@@ -127,7 +128,7 @@ Public Class FrmConfiguracion_Inventario
                     LlenarGrid()
                 End If
                 ' Reselects the row at the old index after the grid reloads.
-                If Fila > 0 Then
+                If Fila > 0 AndAlso Fila < Configuraciones.Rows.Count Then
                     Configuraciones.Rows(Fila).Cells("ID").Selected = True
                 End If
             Case "Grupos"
