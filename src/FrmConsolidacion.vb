@@ -27,8 +27,8 @@ Public Class FrmConsolidacion
     End Sub
     Private Sub Llenar_Grid()
 
-        ' Only the month and year are read back; day 1 makes the text a valid date in every month.
-        Dim fecha As Date = "01/" + Nup_Mes.Value.ToString + "/" + Nup_Año.Value.ToString
+        ' Only the month and year are read back; day 1 makes it a valid date in every month.
+        Dim fecha As Date = New Date(CInt(Nup_Año.Value), CInt(Nup_Mes.Value), 1)
         Instruccion = "SELECT * FROM Arqueo "
         Instruccion += " WHERE  MONTH(Fecha) =  " & Month(fecha) & " AND YEAR(Fecha) =  " & Year(fecha)
         Fun_Cargar_Tabla(Dinamico, "Registros")

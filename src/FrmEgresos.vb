@@ -171,10 +171,9 @@ Public Class FrmEgresos
 
     Private Sub LlenarGrid()
 
-        ' The month start is parsed from day/month/year text, so CDate needs a culture that reads
-        ' the day first; for month 3 and year 2024 it parses "01/3/2024". Only Month() and Year()
+        ' The month start is built from the chosen year and month, day 1. Only Month() and Year()
         ' of the result are used afterwards.
-        Dim Fecha As Date = CDate("01" & "/" & Nup_Mes.Value & "/" & Nup_Año.Value)
+        Dim Fecha As Date = New Date(CInt(Nup_Año.Value), CInt(Nup_Mes.Value), 1)
         Dim Pagado As String = Cmb_Pag_Bus.Text
         Dim Metodo As String = Cmb_Met_Bus.Text
         Dim Concepto As String = Cmb_Con_Bus.Text

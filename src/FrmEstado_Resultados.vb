@@ -24,7 +24,7 @@ Public Class FrmEstado_Resultados
         Dim Total_Grupo As Integer = 0
         ' Only the month and year of this date are used below; the day is fixed at 01, which
         ' exists in every month.
-        Dim Fecha As Date = CDate("01/" & Nup_Mes.Value & "/" & Nup_Año.Value)
+        Dim Fecha As Date = New Date(CInt(Nup_Año.Value), CInt(Nup_Mes.Value), 1)
         Dim Grupo As String
         Dim Concepto As String
 
