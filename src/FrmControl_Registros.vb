@@ -113,7 +113,8 @@ Public Class FrmControl_Registros
         Dim Total_1 As Integer
         Dim Total_2 As Integer
 
-        For Each Fila As DataGridViewRow In Registros.Rows
+        For i As Integer = Registros.Rows.Count - 1 To 0 Step -1
+            Dim Fila As DataGridViewRow = Registros.Rows(i)
             For Each Fila_2 As DataGridViewRow In Ordenes.Rows
                 Num_1 = Fila.Cells("ID").Value
                 Num_2 = Fila_2.Cells("ID_Factura").Value
@@ -124,8 +125,7 @@ Public Class FrmControl_Registros
                 If Num_1 = Num_2 And Total_1 = Total_2 And Prod_1 = Prod_2 Then
                     Registros.Rows.Remove(Fila)
                     Ordenes.Rows.Remove(Fila_2)
-                    Fila = Registros.Rows(0)
-                    Fila_2 = Ordenes.Rows(0)
+                    Exit For
                 End If
 
             Next
