@@ -386,6 +386,10 @@ Public Class FrmCreditos
 
         'Obtenemos el ID
         Dim ID = Txt_ID.Text
+        If ID = "" Then
+            MsgBox("No ha seleccionado ninguna factura", MsgBoxStyle.Critical, Variables_Generales.Nombre_Empresa)
+            Exit Sub
+        End If
         'Verificamos la fecha de la factura
         Variables_Generales.Instruccion = "SELECT Fecha FROM Ingresos "
         Variables_Generales.Instruccion = Variables_Generales.Instruccion & " WHERE  ID = " & ID
@@ -470,7 +474,10 @@ Public Class FrmCreditos
                 Abono = Abonos.Rows(Abonos.CurrentRow.Index).Cells("Producto").Value
                 Estado_Abono = Convert.ToString(Abonos.Rows(Abonos.CurrentRow.Index).Cells("Estado").Value)
                 Total_Abono = Abonos.Rows(Abonos.CurrentRow.Index).Cells("Total").Value
-                Estado_Factura = Creditos.Rows(Creditos.CurrentRow.Index).Cells("Estado").Value
+                Variables_Generales.Instruccion = "SELECT Estado FROM Ingresos WHERE ID = @ID"
+                Variables_Generales.Comando.Parameters.Clear()
+                Variables_Generales.Comando.Parameters.AddWithValue("@ID", CLng(ID))
+                Estado_Factura = Convert.ToString(Funciones.Fun_Cargar_Vector("Registros", 1)(0))
                 Total_Factura = Txt_Total_Factura.Text
                 Total_Abono_Factura = Txt_Abonos_Factura.Text
 
@@ -515,7 +522,7 @@ Public Class FrmCreditos
                         LlenarGrid()
                     Else
                         'Verificamos que al sumar el abono anulado la factura sea pagada totalmente
-                        If Total_Abono_Factura + Total_Abono = Total_Factura And Estado_Factura = "Credito" Then
+                        If Total_Abono_Factura + Total_Abono = Total_Factura And Estado_Factura = "Credito" And Estado = "Abono" Then
                             ' Reactivating a payment that completes the total marks the invoice
                             ' Pagada. Example: total 100000, 70000 active, 30000 reactivated.
                             Variables_Generales.Instruccion = "UPDATE Ingresos SET "
@@ -806,10 +813,10 @@ Public Class FrmCreditos
             Dim Pos_Y As Integer = 10
 
             ' --- Fuentes ---
-            Dim Fuente_Nombre As New Font("Arial", 9, FontStyle.Bold)
-            Dim Fuente_Titulo As New Font("Arial", 7, FontStyle.Bold)
-            Dim Fuente_Label As New Font("Arial", 7, FontStyle.Regular)
-            Dim Fuente_Detalle As New Font("Arial", 6, FontStyle.Regular)
+            Using Fuente_Nombre As New Font("Arial", 9, FontStyle.Bold),
+                  Fuente_Titulo As New Font("Arial", 7, FontStyle.Bold),
+                  Fuente_Label As New Font("Arial", 7, FontStyle.Regular),
+                  Fuente_Detalle As New Font("Arial", 6, FontStyle.Regular)
 
             ' --- Formatos ---
             ' Sin recorte: en Mono (libgdiplus) el texto recortado al rectángulo no sale en la hoja impresa.
@@ -817,11 +824,10 @@ Public Class FrmCreditos
             Dim Formato_Izq As New StringFormat With {.Alignment = StringAlignment.Near, .FormatFlags = StringFormatFlags.NoClip}
             Dim Formato_Der As New StringFormat With {.Alignment = StringAlignment.Far, .FormatFlags = StringFormatFlags.NoClip}
 
-            Using Brocha As New SolidBrush(Color.Black)
-
-                ' --- Fuentes de negrita y regular ---
-                Dim Fuente_Bold As New Font("Arial", 7, FontStyle.Bold)
-                Dim Fuente_Reg As New Font("Arial", 7, FontStyle.Regular)
+            ' --- Fuentes de negrita y regular ---
+            Using Brocha As New SolidBrush(Color.Black),
+                  Fuente_Bold As New Font("Arial", 7, FontStyle.Bold),
+                  Fuente_Reg As New Font("Arial", 7, FontStyle.Regular)
 
                 ' --- Cargamos los datos de la empresa desde las variables globales estáticas ---
                 ' Nombre de la empresa
@@ -999,6 +1005,7 @@ Public Class FrmCreditos
             Fuente_Titulo.Dispose()
             Fuente_Label.Dispose()
             Fuente_Detalle.Dispose()
+            End Using
 
             ' The receipt is always one page; rows past the bottom of the paper are not continued.
             e.HasMorePages = False
@@ -1065,8 +1072,7 @@ Public Class FrmCreditos
     End Sub
     ''' <summary>
     ''' Hidden maintenance button. Every Pagada invoice whose total differs from the sum of its
-    ''' 'Abono' payments is set back to Credito. Payments with 'Abono-Transferencia' are not part of
-    ''' that sum.
+    ''' 'Abono' and 'Abono-Transferencia' payments is set back to Credito.
     ''' </summary>
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Arreglador_Pagadas.Click
         Variables_Generales.Instruccion = "SELECT ID, Fecha, SUM(Total) as Total, Estado, Cliente FROM Ingresos "
@@ -1085,8 +1091,9 @@ Public Class FrmCreditos
             factura = fila_actual.Cells("Total").Value
 
             Variables_Generales.Instruccion = "Select SUM(Total) FROM Creditos "
-            Variables_Generales.Instruccion = Variables_Generales.Instruccion & " WHERE ID =" & ID & " AND Estado='Abono' "
-            coincidencias = Funciones.Fun_Cargar_Vector("Registros", 1)(0)
+            Variables_Generales.Instruccion = Variables_Generales.Instruccion & " WHERE ID =" & ID & " AND (Estado='Abono' OR Estado='Abono-Transferencia') "
+            Dim suma As Object = Funciones.Fun_Cargar_Vector("Registros", 1)(0)
+            coincidencias = If(suma Is Nothing OrElse IsDBNull(suma), 0, suma)
 
             If factura <> coincidencias Then
 
@@ -1104,9 +1111,14 @@ Public Class FrmCreditos
     Private Sub Pendiente_Click(sender As Object, e As EventArgs) Handles Pendiente.Click
         'Pasamos el id a una variable
         Dim ID As String = Txt_ID.Text
+        Dim Numero As Long
+        If Not Long.TryParse(ID, Numero) Then
+            MsgBox("No ha seleccionado ninguna factura", MsgBoxStyle.Critical, Variables_Generales.Nombre_Empresa)
+            Exit Sub
+        End If
         Variables_Generales.Instruccion = "UPDATE Ingresos SET "
         Variables_Generales.Instruccion = Variables_Generales.Instruccion & "Estado = 'Pendiente' "
-        Variables_Generales.Instruccion = Variables_Generales.Instruccion & "WHERE ID = " & ID & " "
+        Variables_Generales.Instruccion = Variables_Generales.Instruccion & "WHERE ID = " & Numero & " "
         Funciones.Fun_Ejecutar_Consulta("Registros")
     End Sub
 #Region "Formato Carta"
