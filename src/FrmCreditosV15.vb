@@ -84,6 +84,8 @@ Public Class FrmCreditosV15
     ''' Positions in this list match the rows of the payments grid.
     ''' </summary>
     Private _historial As New List(Of AbonoMovimientoDto)
+    ' Fuente tachada compartida por las filas de abonos anulados.
+    Private _fuenteAnulado As Font
 
     ' Factura primaria cargada para el cliente seleccionado (para el panel Detalle).
     ' Una factura primaria de credito por cliente, que se va completando con mas abonos.
@@ -875,8 +877,12 @@ Public Class FrmCreditosV15
         ' Style is only set for voided rows and never reset. This relies on a rebind creating
         ' fresh rows with default style.
         If dto.Anulado Then
-            dgvAbonosRegistrados.Rows(e.RowIndex).DefaultCellStyle.ForeColor = Color.FromArgb(180, 30, 30)
-            dgvAbonosRegistrados.Rows(e.RowIndex).DefaultCellStyle.Font = New Font(dgvAbonosRegistrados.Font, FontStyle.Strikeout)
+            If _fuenteAnulado Is Nothing Then _fuenteAnulado = New Font(dgvAbonosRegistrados.Font, FontStyle.Strikeout)
+            Dim estiloFila = dgvAbonosRegistrados.Rows(e.RowIndex).DefaultCellStyle
+            If estiloFila.Font IsNot _fuenteAnulado Then
+                estiloFila.ForeColor = Color.FromArgb(180, 30, 30)
+                estiloFila.Font = _fuenteAnulado
+            End If
         End If
     End Sub
 
@@ -922,8 +928,16 @@ Public Class FrmCreditosV15
         Try
             svc.AnularAbono(dto.Id, motivo.Trim(), ObtenerUsuarioIdActual())
             MessageBox.Show("Abono anulado.", "Creditos V1.5", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            Dim idCli = _clienteSeleccionado.ClienteId
             RecargarHistorial()
             LoadPage(_pageIndex)
+            For Each row As DataGridViewRow In ListaItems.Rows
+                If row.Index >= 0 AndAlso row.Index < _clientes.Count AndAlso _clientes(row.Index).ClienteId = idCli Then
+                    row.Selected = True
+                    CargarDatosDesdeFila(row)
+                    Exit For
+                End If
+            Next
         Catch ex As ArgumentException
             MessageBox.Show(ex.Message, "Creditos V1.5", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         Catch ex As Exception
@@ -962,8 +976,16 @@ Public Class FrmCreditosV15
                                    "WHERE id = " & dto.Id
             DataService.ExecuteNonQuery(sqlUpd)
             MessageBox.Show("Abono reactivado.", "Creditos V1.5", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            Dim idCli = _clienteSeleccionado.ClienteId
             RecargarHistorial()
             LoadPage(_pageIndex)
+            For Each row As DataGridViewRow In ListaItems.Rows
+                If row.Index >= 0 AndAlso row.Index < _clientes.Count AndAlso _clientes(row.Index).ClienteId = idCli Then
+                    row.Selected = True
+                    CargarDatosDesdeFila(row)
+                    Exit For
+                End If
+            Next
         Catch ex As Exception
             If _logger IsNot Nothing Then _logger.LogError("BtnActivarAbono_Click", ex, Nothing)
             MessageBox.Show("Error al reactivar abono: " & ex.Message, "Creditos V1.5", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -1409,7 +1431,7 @@ Public Class FrmCreditosV15
             ' When parsing fails, TryParse leaves 0 in the field. An unreadable id is therefore
             ' treated as no invoice (0), and an unreadable total shows as 0.
             Integer.TryParse(SafeStr(row("id")), _facturaActivaId)
-            Decimal.TryParse(SafeStr(row("total")), NumberStyles.Number, CultureInfo.InvariantCulture, _facturaActivaTotal)
+            Decimal.TryParse(Convert.ToString(row("total"), CultureInfo.InvariantCulture), NumberStyles.Number, CultureInfo.InvariantCulture, _facturaActivaTotal)
             Dim fechaTmp As Date
             ' The date text is parsed with the current culture, while the total above is parsed
             ' with InvariantCulture.
@@ -1475,9 +1497,9 @@ Public Class FrmCreditosV15
                 Dim ventaId As Integer = 0
                 Integer.TryParse(SafeStr(r("venta_id")), ventaId)
                 Dim total As Decimal = 0D
-                Decimal.TryParse(SafeStr(r("total")), NumberStyles.Number, CultureInfo.InvariantCulture, total)
+                Decimal.TryParse(Convert.ToString(r("total"), CultureInfo.InvariantCulture), NumberStyles.Number, CultureInfo.InvariantCulture, total)
                 Dim abonado As Decimal = 0D
-                Decimal.TryParse(SafeStr(r("abonado")), NumberStyles.Number, CultureInfo.InvariantCulture, abonado)
+                Decimal.TryParse(Convert.ToString(r("abonado"), CultureInfo.InvariantCulture), NumberStyles.Number, CultureInfo.InvariantCulture, abonado)
                 Dim saldo As Decimal = total - abonado
                 Dim dias As Integer = 0
                 Integer.TryParse(SafeStr(r("dias")), dias)
