@@ -831,8 +831,14 @@ Public Class FrmEgresos
         Catch ex As Exception
             MsgBox("No se pudo guardar el item: " & ex.Message, MsgBoxStyle.Critical, Nombre_Empresa)
             ' Devolver foco a la celda para que el usuario corrija.
-            Detalle_Egresos.CurrentCell = Detalle_Egresos.Rows(e.RowIndex).Cells(e.ColumnIndex)
-            Detalle_Egresos.BeginEdit(True)
+            Dim fila As Integer = e.RowIndex
+            Dim col As Integer = e.ColumnIndex
+            Me.BeginInvoke(New MethodInvoker(Sub()
+                                                 If fila < Detalle_Egresos.Rows.Count Then
+                                                     Detalle_Egresos.CurrentCell = Detalle_Egresos.Rows(fila).Cells(col)
+                                                     Detalle_Egresos.BeginEdit(True)
+                                                 End If
+                                             End Sub))
         End Try
     End Sub
 
