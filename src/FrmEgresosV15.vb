@@ -501,16 +501,16 @@ Public Class FrmEgresosV15
                 ' the decimal separator. usuario_id is 0 when no user id is found.
                 Dim sql = $"INSERT INTO egresos (fecha, hora, concepto, total, metodo_pago, usuario_id, anulado) VALUES ('{fecha}','{hora}','{SqlEscape(concepto)}',{totalValor.ToString(Globalization.CultureInfo.InvariantCulture)},'{SqlEscape(metodo)}',{usuarioId},0)"
                 DataService.ExecuteNonQuery(sql)
-                ' The new id is read back as the highest id in egresos. If that returns nothing,
-                ' the method returns -1.
-                Dim nuevoId As Object = DataService.ExecuteScalar("SELECT MAX(id) FROM egresos")
+                ' The new id is read back as the highest id of an egreso with these values. If that
+                ' returns nothing, the method returns -1.
+                Dim nuevoId As Object = DataService.ExecuteScalar($"SELECT MAX(id) FROM egresos WHERE fecha = '{fecha}' AND hora = '{hora}' AND concepto = '{SqlEscape(concepto)}' AND total = {totalValor.ToString(Globalization.CultureInfo.InvariantCulture)} AND metodo_pago = '{SqlEscape(metodo)}' AND usuario_id = {usuarioId}")
                 Dim nuevoIdInt As Integer = If(nuevoId IsNot Nothing AndAlso Not IsDBNull(nuevoId), CInt(nuevoId), -1)
                 Me._egresoIdActual = nuevoIdInt
                 ' The drawer opens only when an egreso is created, never on an update.
                 AbrirCajonSiMetodoCaja(metodo)
                 Return nuevoIdInt
             Else
-                ' An update takes its id from the grid's current row, not from _egresoIdActual.
+                ' An update takes its id from _egresoIdActual, falling back to the grid's current row.
                 If Not ValidateCurrentRow(Me.ListaItems) Then
                     Return -1
                 End If
@@ -518,7 +518,7 @@ Public Class FrmEgresosV15
                 If row Is Nothing OrElse row.Cells("id") Is Nothing OrElse row.Cells("id").Value Is Nothing Then
                     Return -1
                 End If
-                Dim itemId = CInt(row.Cells("id").Value)
+                Dim itemId = If(Me._egresoIdActual > 0, Me._egresoIdActual, CInt(row.Cells("id").Value))
                 ' The update leaves hora, usuario_id and anulado as stored.
                 Dim sql As String = $"UPDATE egresos SET concepto = '{SqlEscape(concepto)}', fecha = '{fecha}', total = {totalValor.ToString(Globalization.CultureInfo.InvariantCulture)}, metodo_pago = '{SqlEscape(metodo)}' WHERE id = {itemId}"
                 DataService.ExecuteNonQuery(sql)
