@@ -23,6 +23,7 @@ Public Class FrmErrorReport
     ''' </summary>
     Private ReadOnly _exception As Exception
     Private ReadOnly _context As String
+    Private ReadOnly _archivosPendientes As New List(Of String)
 
     ' ── Estados del tamaño ────────────────────────────────────────────────
     Private Const FORM_W As Integer = 640
@@ -264,10 +265,12 @@ Public Class FrmErrorReport
             ' millisecond write the same file. ReintentarPendientesAsync finds files by the
             ' "error_*.json" pattern, so this prefix and extension must stay in step with it.
             Dim archivo = Path.Combine(carpeta, $"error_{DateTime.UtcNow:yyyyMMdd_HHmmss_fff}.json")
-            ' Write failures are swallowed, so callers cannot tell whether the report reached
+            ' Write failures are passed on, so callers can tell whether the report reached
             ' disk.
             File.WriteAllText(archivo, json, Encoding.UTF8)
+            _archivosPendientes.Add(archivo)
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
@@ -360,6 +363,12 @@ Public Class FrmErrorReport
 
             If resp.IsSuccessStatusCode Then
                 resultado = "success"
+                For Each pendiente In _archivosPendientes
+                    Try
+                        File.Delete(pendiente)
+                    Catch
+                    End Try
+                Next
             Else
                 httpCode = CInt(resp.StatusCode)
                 resultado = "http_error"
