@@ -81,7 +81,8 @@ Public Class FrmFidelizacion
             If MsgBox("Este cliente no se encuentra registrado en el sistema de puntos, ¿Desea inscribirlo?", vbInformation + vbYesNo, Nombre_Empresa) = vbYes Then
                 'Calcular la ultima factura
                 Instruccion = "SELECT MAX(ID) FROM Ingresos "
-                Ultimo_ID_Factura = Fun_Cargar_Variable_Unica("Registros").Rows(0)(0).ToString
+                Dim Max_ID As String = Fun_Cargar_Variable_Unica("Registros").Rows(0)(0).ToString
+                Ultimo_ID_Factura = If(Max_ID = "", "0", Max_ID)
                 Instruccion = "INSERT INTO Fidelizacion (Fecha, Concepto, Estado, Id_Cliente, ID_Factura ) "
                 Instruccion = Instruccion & "VALUES ('" & Fecha & "','Inscripcion','Activa','" & ID_Cliente & "', " & Ultimo_ID_Factura & ")"
                 Fun_Ejecutar_Consulta("Registros")
@@ -90,6 +91,8 @@ Public Class FrmFidelizacion
                 Fun_Ejecutar_Consulta("Registros")
 
             Else
+                Puntos_Totales = 0
+                Puntos_Acumulables = 0
                 Exit Sub
             End If
         End If
