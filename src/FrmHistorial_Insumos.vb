@@ -61,6 +61,8 @@ Public Class FrmHistorial_Insumos
     End Sub
 
     Private Sub Confirmar_Click(sender As Object, e As EventArgs) Handles Confirmar.Click
+        Fecha = Now.ToShortDateString
+        Dtp_Fecha.Value = Fecha
         LlenarGrid()
         Anterior.Visible = True
     End Sub
@@ -224,7 +226,8 @@ Public Class FrmHistorial_Insumos
     End Sub
     Private Sub Cmb_Leave(sender As Object, e As EventArgs) Handles Cmb_Insumo.Leave
         Fun_Cmb_Leave(sender, e, "")
-        Dtp_Fecha.Value = Now.ToShortDateString
+        Fecha = Now.ToShortDateString
+        Dtp_Fecha.Value = Fecha
         Anterior.Visible = False
     End Sub
 
