@@ -4,6 +4,7 @@ Option Explicit On
 Imports System.Data
 Imports System.Data.OleDb
 Imports Microsoft.Office.Interop
+Imports System.Runtime.InteropServices
 
 Public Class FrmInformes
 
@@ -44,8 +45,8 @@ Public Class FrmInformes
             If Txt_Ruta_Carpeta.Text <> "" Then
                 If Tabla_Informe.Rows.Count > 0 Then
                     Dim oExcel As Excel.Application
-                    Dim oBook As Excel.Workbook
-                    Dim oSheet As Excel.Worksheet
+                    Dim oBook As Excel.Workbook = Nothing
+                    Dim oSheet As Excel.Worksheet = Nothing
 
                     oExcel = New Excel.Application
                     ' The file name is fixed; with DisplayAlerts off, SaveAs replaces an existing
@@ -83,16 +84,20 @@ Public Class FrmInformes
                         oSheet.Columns.AutoFit()
 
                         oBook.SaveAs(Ruta)
-                        oExcel.Quit()
-                        oSheet = Nothing
-                        oBook = Nothing
-                        oExcel = Nothing
 
                         Tabla_Informe.Clear()
                         MsgBox("Informe de productos creado con exito", MsgBoxStyle.Information + MsgBoxStyle.OkOnly, Nombre_Empresa)
 
                     Catch ex As Exception
                         MsgBox(ex.Message, MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, "Error al exportar a Excel")
+                    Finally
+                        oExcel.Quit()
+                        If oSheet IsNot Nothing AndAlso Marshal.IsComObject(oSheet) Then Marshal.ReleaseComObject(oSheet)
+                        If oBook IsNot Nothing AndAlso Marshal.IsComObject(oBook) Then Marshal.ReleaseComObject(oBook)
+                        If Marshal.IsComObject(oExcel) Then Marshal.ReleaseComObject(oExcel)
+                        oSheet = Nothing
+                        oBook = Nothing
+                        oExcel = Nothing
                     End Try
                 Else
                     MsgBox("No hay informacion para generar el informe", MsgBoxStyle.OkOnly + MsgBoxStyle.Critical, Nombre_Empresa)
