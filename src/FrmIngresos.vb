@@ -926,6 +926,9 @@ Public Class FrmIngresos
             '// Como parametro, se manda la posicion inicial, como constante
             posicion_texto = posicion_texto + 20
 
+            Dim fuenteProducto As New Font("Arial", 10, FontStyle.Bold)
+            Dim fuenteDetalle As New Font("Arial", 10, FontStyle.Regular)
+
             ' Ciclo para crear las filas de productos
             For fila = 0 To cantidadfilas - 1
 
@@ -942,14 +945,14 @@ Public Class FrmIngresos
 
 
                 ' todo el texto del lado izquierdo
-                fuente = New Font("Arial", 10, FontStyle.Bold)
+                fuente = fuenteProducto
 
                 '// Se escriben los datos de la filia en el printdocument.e.graphics
                 '// parametros: Valor, tipografia, color, posicionx, posiciony
                 e.Graphics.DrawString("-" & nombre_Producto, fuente, Brushes.Black, 1, posicion_texto)
 
                 ' todo el texto encima del lado derecho
-                fuente = New Font("Arial", 10, FontStyle.Regular)
+                fuente = fuenteDetalle
 
                 '// Se escriben los datos de la filia en el printdocument.e.graphics
                 '// parametros: Valor, tipografia, color, posicionx, posiciony
@@ -958,6 +961,9 @@ Public Class FrmIngresos
                 '// Se construye una posicion a partir de una anterior sumandole un valor cantidad
                 posicion_texto = posicion_texto + 30
             Next
+
+            fuenteProducto.Dispose()
+            fuenteDetalle.Dispose()
 
             posicion_texto = posicion_texto + 10
 
