@@ -10,6 +10,7 @@ Partial Public Class FrmIngresosV15
     Private _metodoSvc As IVentaMetodoService
     Private _ventaIdActual As Integer = 0
     Private _ventaAnuladaActual As Boolean = False
+    Private _itemMedioVisual As Object = Nothing
 
     ' Filtros custom de la Zona B (se construyen en Load — Ver ConstruirZonaBFiltros)
     Private _cmbPeriodo As ComboBox
@@ -363,6 +364,7 @@ Partial Public Class FrmIngresosV15
 
     Private Sub SeleccionarMedioEnCombo(medio As String)
         If CmbMedioPago Is Nothing Then Return
+        If _itemMedioVisual IsNot Nothing Then CmbMedioPago.Items.Remove(_itemMedioVisual) : _itemMedioVisual = Nothing
         If String.IsNullOrWhiteSpace(medio) Then
             ' A blank value clears the selection, which makes BtnEditarMetodo_Click ask the user
             ' to choose a method.
@@ -380,6 +382,7 @@ Partial Public Class FrmIngresosV15
         ' No estaba en el combo (ej. "Credito", "Mixto") → lo agregamos como item visual
         ' para que quede visible sin romper el flujo de cambio de metodo.
         CmbMedioPago.Items.Add(v)
+        _itemMedioVisual = v
         CmbMedioPago.SelectedIndex = CmbMedioPago.Items.Count - 1
     End Sub
 
@@ -1210,7 +1213,11 @@ Partial Public Class FrmIngresosV15
             ' COALESCE is needed because in SQLite NULL || text gives NULL, so without it a sale
             ' whose nota is NULL would get no note at all. The tag is appended, so anulaciones
             ' repeated after a reactivation pile up in nota.
-            Dim sqlUpd As String = "UPDATE ventas SET estado = 'anulada', nota = COALESCE(nota, '') || @nota " &
+            Dim sqlUpd As String = "UPDATE ventas SET estado = 'anulada', nota = COALESCE(nota, '') || @nota, " &
+                                   "medio_pago = CASE WHEN TRIM(COALESCE(medio_pago, '')) <> '' THEN medio_pago " &
+                                   "WHEN LOWER(COALESCE(estado, '')) = 'credito' THEN 'Credito' " &
+                                   "WHEN LOWER(COALESCE(estado, '')) = 'transferencia' THEN 'Transferencia' " &
+                                   "ELSE medio_pago END " &
                                    "WHERE id = @id"
             ' Opens its own connection rather than going through DataService, so the update and
             ' RecipeService can share one transaction.
@@ -1275,8 +1282,10 @@ Partial Public Class FrmIngresosV15
             Using cnx As New SQLiteConnection(svc14.ConnectionString)
                 cnx.Open()
                 Using tx = cnx.BeginTransaction()
-                    ' Update cabecera ventas
-                    Using cmd As New SQLiteCommand("UPDATE ventas SET estado = 'Activa' WHERE id = @id", cnx, tx)
+                    ' Update cabecera ventas. A sale without payment rows carries its kind in estado, so
+                    ' the Credito or Transferencia that anular kept in medio_pago comes back.
+                    Using cmd As New SQLiteCommand("UPDATE ventas SET estado = CASE WHEN medio_pago IN ('Credito', 'Transferencia') " &
+                                                   "AND NOT EXISTS (SELECT 1 FROM venta_pagos WHERE venta_id = ventas.id) THEN medio_pago ELSE 'Activa' END WHERE id = @id", cnx, tx)
                         cmd.Parameters.AddWithValue("@id", _ventaIdActual)
                         cmd.ExecuteNonQuery()
                     End Using

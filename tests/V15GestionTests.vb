@@ -312,6 +312,18 @@ Public Class V15GestionTests
             r.Stop()
             Usuario_Permisos = Nothing
         End Try
+        ' Una venta migrada a credito (sin medio ni pagos) anulada y reactivada sigue a credito.
+        Sql($"INSERT INTO ventas (fecha, hora, subtotal, total, medio_pago, estado, legacy_access_id) VALUES ('{Hoy()}', '11:00', 30000, 30000, '', 'Credito', 7)")
+        frm = Forma(New FrmIngresosV15())
+        Seleccionar(frm, "id", "2")
+        r = Responder("Credito anulado por error")
+        Try
+            Clic(frm, "BtnAnularVenta_Click")
+            Clic(frm, "BtnActivarVenta_Click")
+            Assert.Equal("Credito", Valor("SELECT estado FROM ventas WHERE id = 2"))
+        Finally
+            r.Stop()
+        End Try
     End Sub
 
     ' J57: dos facturas a credito de 20000 y 30000; un abono de 25000 paga la primera y abona la segunda (FIFO), otro de
