@@ -101,7 +101,7 @@ Public Class FrmInsumos_Legacy
             End If
 
         Catch ex As Exception
-            MsgBox("Item duplicado", vbCritical, Nombre_Empresa)
+            MsgBox(ex.Message, vbCritical, Nombre_Empresa)
             Txt_Insumo.Focus()
         End Try
 
@@ -143,8 +143,8 @@ Public Class FrmInsumos_Legacy
                 Fun_Ejecutar_Consulta("Datos")
 
                 LlenarGrid()
-                If Fila_Actual > 0 Then
-                    Lista_Insumos.Rows(Fila_Actual - 1).Cells("Insumo").Selected = True
+                If Fila_Actual >= 0 AndAlso Fila_Actual < Lista_Insumos.Rows.Count Then
+                    Lista_Insumos.Rows(Fila_Actual).Cells("Insumo").Selected = True
                 End If
                 MsgBox("Costo modificado correctamente", vbInformation, Nombre_Empresa)
             Catch ex As Exception
@@ -226,7 +226,7 @@ Public Class FrmInsumos_Legacy
         Dim ID As Integer = CType(Lista_Insumos.Rows(Lista_Insumos.CurrentRow.Index).Cells("ID").Value, Integer)
         Dim Insumo As String = CType(Lista_Insumos.Rows(Lista_Insumos.CurrentRow.Index).Cells("Insumo").Value, String)
 
-        ' Delete removes the supply by ID and its assignments by name. Product costs change only
+        ' Delete removes the supply by ID and its assignments and movements by name. Product costs change only
         ' when the screen is closed.
         If Lista_Insumos.Rows.Count > 0 Then
             If (MsgBox("¿Esta seguro que desea eliminar el item?", vbInformation + vbYesNo, Nombre_Empresa)) = vbYes Then
@@ -235,6 +235,12 @@ Public Class FrmInsumos_Legacy
 
                 Instruccion = "DELETE Insumo FROM Insumos_Asignados WHERE Insumo = '" & Replace(Insumo, "'", "''") & "' "
                 Fun_Ejecutar_Consulta("Datos")
+
+                Instruccion = "DELETE Insumo FROM Movimientos_Inventario WHERE Insumo = @Insumo "
+                Comando.Parameters.Clear()
+                Comando.Parameters.AddWithValue("@Insumo", Insumo)
+                Fun_Ejecutar_Consulta("Registros")
+                Comando.Parameters.Clear()
 
                 LlenarGrid()
             End If
