@@ -413,8 +413,10 @@ Partial Public Class FrmInsumos_Test_Layout
             If button.Image IsNot Nothing Then
                 ' This tints whatever image the button holds now. A second call starts from the
                 ' already tinted bitmap, not from the designer image.
+                Dim imagenAnterior = button.Image
                 Dim imagenRecoloreada = RecolorBitmap(button.Image, colorTema)
                 button.Image = imagenRecoloreada
+                If Not Object.ReferenceEquals(imagenAnterior, imagenRecoloreada) Then imagenAnterior.Dispose()
             End If
 
         Catch ex As Exception
@@ -434,7 +436,7 @@ Partial Public Class FrmInsumos_Test_Layout
         ' width × height. It is meant for icon-sized images.
         Try
             ' Convertir a Bitmap si no lo es
-            Dim bmp As New Bitmap(originalImage)
+            Using bmp As New Bitmap(originalImage)
             Dim recoloredBmp As New Bitmap(bmp.Width, bmp.Height)
 
             Using g = Graphics.FromImage(recoloredBmp)
@@ -479,6 +481,7 @@ Partial Public Class FrmInsumos_Test_Layout
             End Using
 
             Return recoloredBmp
+            End Using
         Catch ex As Exception
             ' On failure the caller gets back the same image object it passed in, so the button
             ' keeps its image.
@@ -1035,6 +1038,7 @@ Partial Public Class FrmInsumos_Test_Layout
                 img = _imageService.LoadFromFile(path)
             End If
 
+            Dim imagenAnterior = pbInsumo.Image
             If img IsNot Nothing Then
                 pbInsumo.Image = img
             Else
@@ -1042,6 +1046,7 @@ Partial Public Class FrmInsumos_Test_Layout
                 pbInsumo.Image = New Bitmap(200, 200)
                 If _logger IsNot Nothing Then _logger.Warn("SetPreviewImage", "Imagen era Nothing, usando fallback")
             End If
+            If imagenAnterior IsNot Nothing AndAlso Not Object.ReferenceEquals(imagenAnterior, pbInsumo.Image) Then imagenAnterior.Dispose()
         Catch ex As Exception
             If _logger IsNot Nothing Then _logger.LogError("SetPreviewImage", ex, Nothing)
         End Try
@@ -1172,7 +1177,7 @@ Partial Public Class FrmInsumos_Test_Layout
                                         End If
 
                                         ' ID del item seleccionado
-                                        Dim itemId As Integer = 0
+                                        Dim itemId As Integer = If(TryCast(Lista_Insumos.SelectedRows(0).DataBoundItem, ItemPrueba)?.Id, 0)
 
                                         ' VALIDAR datos requeridos antes de actualizar comando
                                         If String.IsNullOrWhiteSpace(Txt_Insumo.Text) Then
@@ -1232,7 +1237,7 @@ Partial Public Class FrmInsumos_Test_Layout
                                       If result = DialogResult.No Then Return
 
                                       ' ID del item seleccionado
-                                      Dim itemId As Integer = 0
+                                      Dim itemId As Integer = If(TryCast(Lista_Insumos.SelectedRows(0).DataBoundItem, ItemPrueba)?.Id, 0)
 
                                       ' Crear y enviar DeleteItemCommand (flujo CQRS)
                                       Dim cmd As New DeleteItemCommand(itemId)
@@ -1482,9 +1487,10 @@ Partial Public Class FrmInsumos_Test_Layout
                 If Cmb_Grupo IsNot Nothing Then
                     ' Items.IndexOf compares strings exactly and ignores Option Compare Text.
                     ' Groups that are not in the combo list, such as "Ingredientes" and
-                    ' "Utensilios" in the sample data, give -1 and leave the previous selection in
-                    ' place.
+                    ' "Utensilios" in the sample data, give -1 and are added to the list and
+                    ' selected.
                     Dim index = Cmb_Grupo.Items.IndexOf(item.Grupo)
+                    If index < 0 AndAlso item.Grupo IsNot Nothing Then index = Cmb_Grupo.Items.Add(item.Grupo)
                     If index >= 0 Then Cmb_Grupo.SelectedIndex = index
                 End If
             End If
