@@ -102,7 +102,7 @@ Public Class FrmIntro
         Catch ex As Exception
             Label1.Text = "Error al cargar: " & ex.Message
             Label1.ForeColor = Color.Red
-            Timer1.Stop()  ' Detener el timer si hay un error
+            Timer1.Start()  ' Mantener el timer activo para que la intro se cierre
         End Try
     End Sub
     Private Sub AxWindowsMediaPlayer1_PlayStateChange(sender As Object, e As AxWMPLib._WMPOCXEvents_PlayStateChangeEvent) Handles AxWindowsMediaPlayer1.PlayStateChange
