@@ -345,17 +345,17 @@ Public Class FrmInventario
                                 Ventas = Ventas + (ro.Cells(1).Value * Cantidad)
                             End If
                         Next
-                        For Each ra As DataGridViewRow In Movimientos.Rows
-                            If Producto = ra.Cells(0).Value Then
-                                Total_Movimientos = ra.Cells(1).Value
-                                ' Jumps to the Next of the Asignados loop, so the remaining
-                                ' movement rows are skipped for this recipe line only.
-                                ' Total_Movimientos is overwritten, not accumulated.
-                                GoTo inta
-                            End If
-                        Next
                     End If
 inta:            Next
+                For Each ra As DataGridViewRow In Movimientos.Rows
+                    If Producto = ra.Cells(0).Value Then
+                        Total_Movimientos = ra.Cells(1).Value
+                        ' Stops at the first matching movement row, so the remaining
+                        ' movement rows are skipped.
+                        ' Total_Movimientos is overwritten, not accumulated.
+                        Exit For
+                    End If
+                Next
                 fila.Cells(2).Value = Total_Movimientos
                 fila.Cells(3).Value = Ventas
                 fila.Cells(4).Value = Total_Movimientos - Ventas
@@ -381,6 +381,7 @@ inta:            Next
         Dim Costo As Integer = 0
         Dim Total As Integer = 0
 
+        Txt_Daños.Text = Format(CDec(Total), "$#,##0")
         For Each row As DataGridViewRow In Daños.Rows
             Producto = row.Cells(0).Value
             Cantidad = row.Cells(1).Value
@@ -500,6 +501,12 @@ inta:            Next
                     "provider=Microsoft.Jet.OLEDB.4.0; " & _
                     "data source=" & sFileName & "; " & _
                     "Extended Properties=Excel 8.0;"
+                If Path.GetExtension(sFileName).ToLower() = ".xlsx" Then
+                    conString = _
+                        "provider=Microsoft.ACE.OLEDB.12.0; " & _
+                        "data source=" & sFileName & "; " & _
+                        "Extended Properties=Excel 12.0 Xml;"
+                End If
                 Dim connection As New OleDb.OleDbConnection(conString)
                 Dim SelectString As String = _
                     "select * from " & _
@@ -583,6 +590,7 @@ inta:            Next
                     ExcelApp = Nothing
                     MsgBox("Planilla de inventario creada con Exito", MsgBoxStyle.Information, Nombre_Empresa)
                 Catch ex As Exception
+                    If ExcelApp IsNot Nothing Then ExcelApp.Quit()
                     MsgBox(ex.Message, MsgBoxStyle.Critical, "Error al exportar a Excel")
                 End Try
             Else
@@ -653,6 +661,7 @@ inta:            Next
                             Comando.CommandText = Instruccion
                             Comando.Parameters.Clear()
                             Comando.Parameters.AddWithValue("@Insumo", strInsumo)
+                            strValorInsumo = Nothing
                             Lector = Comando.ExecuteReader()
                             If Lector.HasRows Then
                                 Do While Lector.Read
@@ -685,7 +694,7 @@ inta:            Next
                             ' recorded as Ajuste-Daño, and stock becomes 10. A zero difference
                             ' writes nothing.
                             ajusteInsumos = strFisico - strValorInsumo
-                            If ajusteInsumos <> 0 Then
+                            If strValorInsumo IsNot Nothing AndAlso ajusteInsumos <> 0 Then
                                 Dim strU2 As String
                                 If ajusteInsumos > 0 Then
                                     strU2 = "Ajuste-Entrada"
@@ -735,6 +744,7 @@ inta:            Next
                 Buscar_Informacion_Sin_Historial()
                 MsgBox("Actualizacion de inventario con Exito, se realizaron " & Entradas & " Entradas  " & Danos & " Daños", MsgBoxStyle.Information, Nombre_Empresa)
             Catch ex As Exception
+                If Excel IsNot Nothing Then Excel.Quit()
                 MsgBox(ex.Message, MsgBoxStyle.Critical, "Error al exportar a Excel")
             End Try
         Else
@@ -760,8 +770,13 @@ inta:            Next
             Dim Worksheet As Excel.Worksheet
             Dim Hojas As Integer = 0
             Dim Columna As Integer = 0 'Columna maxima A En adelante
-            Dim Inicial As Integer = Txt_Inicial.Text
-            Dim Cantidad As Integer = Txt_Cantidad.Text
+            Dim Inicial As Integer
+            Dim Cantidad As Integer
+            If Not Integer.TryParse(Txt_Inicial.Text, Inicial) OrElse Not Integer.TryParse(Txt_Cantidad.Text, Cantidad) Then
+                ExcelApp.Quit()
+                MsgBox("Ingrese valores numericos validos en Inicial y Cantidad antes de crear la plantilla.", MsgBoxStyle.Information, Nombre_Empresa)
+                Exit Sub
+            End If
             Dim RutaOriginal As String = Ruta & "\Config\Planilla Completa.xlsx"
             Dim RutaDocumento As String = Txt_Ruta_Carpeta.Text & "\Planilla " & Nombre_Empresa & ".xlsx"
             If File.Exists(RutaOriginal) Then
@@ -776,9 +791,11 @@ inta:            Next
                 ExcelApp.EnableEvents = False
                 ExcelApp.DisplayAlerts = False
                 Workbook = ExcelApp.Workbooks.Open(RutaDocumento)
-                ' Cantidad above 45 ends here without saving, and the Excel instance opened above
-                ' is left running.
+                ' Cantidad above 45 ends here without saving, after closing the Excel instance
+                ' opened above.
                 If Cantidad > 45 Then
+                    Workbook.Close(SaveChanges:=False)
+                    ExcelApp.Quit()
                     Exit Sub
                 End If
                 Dim Final As Integer = Inicial + Cantidad
@@ -804,6 +821,7 @@ inta:            Next
                 ExcelApp = Nothing
                 MsgBox("Planilla de inventario creada con Exito", MsgBoxStyle.Information, Nombre_Empresa)
             Catch ex As Exception
+                If ExcelApp IsNot Nothing Then ExcelApp.Quit()
                 MsgBox(ex.Message, MsgBoxStyle.Critical, "Error al exportar a Excel")
             End Try
         Else
