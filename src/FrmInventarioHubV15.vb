@@ -1684,13 +1684,15 @@ Partial Public Class FrmInventarioHubV15
             If Not _cmbInsumoMap.ContainsKey(insumoNombre) Then Return
             Dim targetId As Long = _cmbInsumoMap(insumoNombre)
             ' Encuentro la fila del grid con ese insumo, la selecciono y recargo Ventas e Historial
+            Dim encontrado As Boolean = False
             For Each r As DataGridViewRow In ListaItems.Rows
                 Dim idColName As String = If(ListaItems.Columns.Contains("id"), "id", "ID")
                 If r.Cells.Count = 0 OrElse Not ListaItems.Columns.Contains(idColName) Then Continue For
                 Dim idVal As Object = r.Cells(idColName).Value
                 If idVal IsNot Nothing AndAlso Not IsDBNull(idVal) AndAlso Convert.ToInt64(idVal) = targetId Then
                     r.Selected = True
-                    ListaItems.CurrentCell = r.Cells(idColName)
+                    If ListaItems.Columns.Contains("Insumo") Then ListaItems.CurrentCell = r.Cells("Insumo")
+                    encontrado = True
                     _selectedInsumoId = targetId
                     ' Only Ventas and Historial are reloaded from the combo.
                     CargarHistorial(_selectedInsumoId, RangoVentasIni(), RangoVentasFin())
@@ -1698,6 +1700,12 @@ Partial Public Class FrmInventarioHubV15
                     Exit For
                 End If
             Next
+            ' A supply outside the current page still drives Ventas and Historial.
+            If Not encontrado Then
+                _selectedInsumoId = targetId
+                CargarHistorial(_selectedInsumoId, RangoVentasIni(), RangoVentasFin())
+                CargarKardex(_selectedInsumoId)
+            End If
         Catch ex As Exception
         End Try
     End Sub
