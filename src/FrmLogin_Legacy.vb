@@ -44,7 +44,7 @@ Public Class FrmLoginNew
             Pass_Existente = tabla.Rows(0)("Contraseña").ToString()
             Rol_Existente = tabla.Rows(0)("Rol").ToString()
 
-            If Pass_Existente = Txt_Contraseña.Text Then
+            If String.Equals(Pass_Existente, Txt_Contraseña.Text, StringComparison.Ordinal) Then
                 Usuario = Cmb_Usuario.Text
 
                 Ventana_Principal.Txt_Usuario.Text = Usuario
@@ -73,6 +73,7 @@ Public Class FrmLoginNew
                 Txt_Contraseña.Focus()
             End If
         Catch ex As Exception
+            MsgBox("No se pudo iniciar sesión: " & ex.Message, MsgBoxStyle.Critical, Nombre_Empresa)
         End Try
     End Sub
     Private Sub Cerrar_Click(sender As Object, e As EventArgs) Handles Cerrar.Click
