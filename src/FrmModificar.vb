@@ -28,7 +28,7 @@ Public Class FrmModificar
         Dim Actual = Txt_Actual.Text.Replace("'", "''")
         Dim Nuevo = StrConv(Txt_Nuevo.Text, VbStrConv.ProperCase).Trim.Replace("'", "''")
 
-        If Nuevo <> "" Or Nuevo <> Nothing Or Nuevo = Actual Then
+        If Nuevo <> "" AndAlso Nuevo <> Actual Then
             Dim Pregunta = MsgBox("¿Esta seguro que desea realizar esta modificacion? Esta opcion no tiene retroceso", MsgBoxStyle.YesNo + MsgBoxStyle.Information, Nombre_Empresa)
             If Pregunta = MsgBoxResult.Yes Then
                 Try
@@ -99,6 +99,7 @@ Public Class FrmModificar
                             While Lector.Read
                                 MsgBox("Estas ingresando un nombre de un cliente que ya esta en el sistema", MsgBoxStyle.Critical, Nombre_Empresa)
                                 Txt_Nuevo.Focus()
+                                Lector.Close()
                                 Exit Sub
                             End While
                         End If
@@ -135,6 +136,7 @@ Public Class FrmModificar
                             While Lector.Read
                                 MsgBox("Estas ingresando la identificacion de un cliente que ya esta en el sistema", MsgBoxStyle.Critical, Nombre_Empresa)
                                 Txt_Nuevo.Focus()
+                                Lector.Close()
                                 Exit Sub
                             End While
                         End If
