@@ -311,7 +311,7 @@ Partial Public Class FrmMovInventarioV15
             Dim cantVal As Decimal
             ' Stored quantities use the invariant format and may be negative; the field always
             ' shows the absolute value in es-CO format.
-            If Decimal.TryParse(SafeStr(fila("cantidad")), NumberStyles.Number, CultureInfo.InvariantCulture, cantVal) Then
+            If Decimal.TryParse(Convert.ToString(fila("cantidad"), CultureInfo.InvariantCulture), NumberStyles.Number, CultureInfo.InvariantCulture, cantVal) Then
                 NumCantidad.Text = (Math.Abs(cantVal)).ToString("#,##0.##", New CultureInfo("es-CO"))
             Else
                 NumCantidad.Text = SafeStr(fila("cantidad")).TrimStart("-"c)
@@ -766,7 +766,7 @@ Partial Public Class FrmMovInventarioV15
         Dim condiciones As New List(Of String)
         ' This condition is always present, so sales-generated types never show in the list or the
         ' count, and the count used for paging matches the rows the page query returns.
-        condiciones.Add("COALESCE(m.tipo,'') NOT IN ('" & String.Join("','", TIPOS_PROTEGIDOS_VENTA) & "')")
+        condiciones.Add("UPPER(COALESCE(m.tipo,'')) NOT IN ('" & String.Join("','", TIPOS_PROTEGIDOS_VENTA).ToUpperInvariant() & "')")
 
         Dim tipoSel As String = If(_cmbTipoFiltro IsNot Nothing AndAlso _cmbTipoFiltro.SelectedItem IsNot Nothing,
             _cmbTipoFiltro.SelectedItem.ToString(), "Todos")
