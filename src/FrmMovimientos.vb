@@ -379,7 +379,7 @@ Public Class FrmMovimientos
                 End If
 
                 ' This recalculates product cost as the sum of the Total column of its assigned
-                ' supplies. It runs only when two or more products use this supply.
+                ' supplies. It runs for every product that uses this supply.
                 If Costo <> "" Then
                     Try
                         Dim dt As New DataTable
@@ -387,7 +387,7 @@ Public Class FrmMovimientos
                         Instruccion += " WHERE Insumo = '" & Item & "' GROUP BY Producto "
                         dt = Fun_Cargar_Datos_Multiples("Datos")
 
-                        If dt.Rows.Count > 1 Then
+                        If dt.Rows.Count > 0 Then
                             For Each row As DataRow In dt.Rows
                                 Dim Producto_Primario As String
 

@@ -140,10 +140,15 @@ Public Class CatalogoTests
     Public Sub Entrada_y_danio_cambian_existencia_e_historial()
         Preparar()
         Consulta("Datos", "INSERT INTO Insumos (Insumo, Inventario, Costo) VALUES ('Harina', 10, 500)")
+        Consulta("Datos", "INSERT INTO Productos (Producto, Precio, Inventario_Directo, Costo) VALUES ('Pan Dulce', 3000, False, 1000)")
+        Consulta("Datos", "INSERT INTO Insumos_Asignados (Producto, Insumo, Cantidad, Costo, Total) VALUES ('Pan Dulce', 'Harina', 2, 500, 1000)")
         Dim mov = Forma(New FrmMovimientos())
+        mov.Txt_Costo.Text = "600"
         Mover(mov, "Harina", "Entrada", "5")
         Mover(mov, "Harina", "Daño", "2")
         Assert.True(13D = CDec(Valor("Datos", "SELECT Inventario FROM Insumos WHERE Insumo = 'Harina'")), String.Join(vbLf, Entorno.Dialogos))
+        ' La entrada con costo recalcula el costo del unico producto que usa el insumo: 2 x 600.
+        Assert.Equal(1200D, CDec(Valor("Datos", "SELECT Costo FROM Productos WHERE Producto = 'Pan Dulce'")))
         Dim t = Consulta("Registros", "SELECT Tipo, Cantidad FROM Movimientos_Inventario WHERE Insumo = 'Harina' ORDER BY ID")
         Assert.Equal({"Entrada:5", "Daño:-2"}, t.Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0) & ":" & r(1))).ToArray())
         Assert.Equal(2, mov.Lista_Insumos.Rows.Count)
