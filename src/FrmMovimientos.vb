@@ -113,7 +113,7 @@ Public Class FrmMovimientos
 
         ' Only the month and year of this date are used. The day is fixed at 1 so any month forms
         ' a valid date.
-        Dim Fecha As Date = "01/" & Nup_Mes.Value & "/" & Nup_Año.Value
+        Dim Fecha As Date = New Date(CInt(Nup_Año.Value), CInt(Nup_Mes.Value), 1)
 
         Dim Bus_Copo As String = Replace(Cmb_Bus_Item.Text, "'", "''")
         Dim Bus_Tipo As String = Replace(Cmb_Bus_Tipo.Text, "'", "''")

@@ -74,10 +74,10 @@ Public Class FrmMovimientos_Internos
     End Sub
     Private Sub LlenarGrid()
 
-        ' The date string is day first, "01/month/year", so its conversion to Date relies on the
-        ' culture reading dd/MM/yyyy; month 3 and year 2024 give "01/3/2024", which is 1 March
+        ' The date is built from year, month and day 1, so it does not depend on the culture;
+        ' month 3 and year 2024 give 1 March
         ' 2024.
-        Dim Fecha As Date = "01" & "/" & Nup_Mes.Value & "/" & Nup_Año.Value
+        Dim Fecha As Date = New Date(CInt(Nup_Año.Value), CInt(Nup_Mes.Value), 1)
         Dim Consulnombre As String
         Dim Cosulttipo As String
 
