@@ -340,11 +340,12 @@ Public Class FrmPedidosRemotosV15
 
     Protected Overrides Function GetTotalItems() As Integer
         Try
-            Dim sql As String = "SELECT COUNT(*) FROM pedidos"
+            Dim sql As String = "SELECT COUNT(*) FROM pedidos p"
             If Not String.IsNullOrWhiteSpace(_searchFilter) Then
                 ' Doubling single quotes keeps the search text inside the SQL string literal.
                 Dim f = _searchFilter.Replace("'", "''")
-                sql &= $" WHERE usuario_panel LIKE '%{f}%' OR estado LIKE '%{f}%' OR sync_id LIKE '%{f}%'"
+                sql &= $" WHERE usuario_panel LIKE '%{f}%' OR estado LIKE '%{f}%' OR sync_id LIKE '%{f}%'" &
+                       $" OR {TIPO_DISPLAY_SQL} LIKE '%{f}%'"
             End If
             Dim result = SqliteScalar(sql)
             If result IsNot Nothing Then Return CInt(result)
