@@ -40,6 +40,8 @@ Public Class FrmPlanoSalonV15
     ' el primer pintado.
     Private _firmaTiles As String = Nothing
     Private _firmaDomicilios As String = Nothing
+    ' Menú contextual de la última mesa; se libera al crear el siguiente o al cerrar.
+    Private _menuMesa As ContextMenuStrip = Nothing
 
     ' ── Paleta (definida directamente aquí) ─────────────────────────────────────
     Private Shared ReadOnly ClrFondo As Color = Color.FromArgb(240, 242, 245)
@@ -99,6 +101,7 @@ Public Class FrmPlanoSalonV15
             TimerRefresco.Stop()
             TimerRefresco.Dispose()
         End If
+        If _menuMesa IsNot Nothing Then _menuMesa.Dispose()
     End Sub
 
     ' ── Maquetación inicial (una vez, propiedades no responsivas) ───────────────
@@ -378,7 +381,7 @@ Public Class FrmPlanoSalonV15
         FlowTiles.SuspendLayout()
         ' The grid is emptied completely and rebuilt in order: CAJA first, then the tables as
         ' ListarMesas returns them.
-        FlowTiles.Controls.Clear()
+        LiberarControles(FlowTiles.Controls)
         ' La tarjeta CAJA va primero: venta directa sin mesa.
         FlowTiles.Controls.Add(CrearTileCaja())
         For Each M As SalonMesasService.MesaTile In mesas
@@ -406,7 +409,7 @@ Public Class FrmPlanoSalonV15
         ' (azul) manda; a su lado el cliente y debajo el estado; el valor a la
         ' derecha. Scroll vertical si el día trae muchos.
         FlowDomicilios.SuspendLayout()
-        FlowDomicilios.Controls.Clear()
+        LiberarControles(FlowDomicilios.Controls)
         ' The early exit still calls ResumeLayout, keeping the suspend/resume pair balanced.
         If domis.Count = 0 Then
             FlowDomicilios.Controls.Add(New Label() With {
@@ -586,6 +589,22 @@ Public Class FrmPlanoSalonV15
         Return g
     End Function
 
+    ''' <summary>Vacía la colección y libera los controles quitados, con las fuentes
+    ''' de sus etiquetas y sus regiones.</summary>
+    Private Shared Sub LiberarControles(ByVal controles As Control.ControlCollection)
+        Dim viejos(controles.Count - 1) As Control
+        controles.CopyTo(viejos, 0)
+        controles.Clear()
+        For Each v As Control In viejos
+            LiberarControles(v.Controls)
+            Dim fuente As Font = If(TypeOf v Is Label, v.Font, Nothing)
+            Dim reg As Region = v.Region
+            v.Dispose()
+            If fuente IsNot Nothing Then fuente.Dispose()
+            If reg IsNot Nothing Then reg.Dispose()
+        Next
+    End Sub
+
     ' ── Re-pintado optimizado (buffering anti-parpadeo) ─────────────────────────
 
     ''' <summary>Panel con DoubleBuffered por construcción, puro WinForms (sin API). No
@@ -633,7 +652,9 @@ Public Class FrmPlanoSalonV15
         End If
 
         If e.Button = MouseButtons.Right Then
-            Dim menu As New ContextMenuStrip()
+            If _menuMesa IsNot Nothing Then _menuMesa.Dispose()
+            _menuMesa = New ContextMenuStrip()
+            Dim menu As ContextMenuStrip = _menuMesa
             ' A Nothing state gets the free-table menu. An unrecognized state adds no items.
             Select Case If(mesa.Estado, "libre")
                 Case "libre"
