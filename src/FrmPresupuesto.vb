@@ -37,8 +37,8 @@ Public Class FrmPresupuesto
         ' Only the month and year of the picked date count; the day is ignored.
         Instruccion &= " WHERE  MONTH(Fecha) =  " & Month(Fecha_Buscar) & " AND YEAR(Fecha) =  " & Year(Fecha_Buscar)
         Instruccion &= " AND Estado <> 'Anulada' "
-        ' Grouping by Estado as well gives a product one row per state that is not 'Anulada'.
-        Instruccion &= " GROUP BY Producto, Estado "
+        ' Grouping by Producto alone gives a product one row across all states that are not 'Anulada'.
+        Instruccion &= " GROUP BY Producto "
 
         Fun_Cargar_Tabla(Ventas_Proyectadas, "Registros")
         Ventas_Proyectadas.Columns.Item("Total").DefaultCellStyle.Format = "c0"
