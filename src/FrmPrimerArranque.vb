@@ -353,7 +353,7 @@ Public Class FrmPrimerArranque
 
     Private Sub TxtBusinessId_KeyDown(sender As Object, e As KeyEventArgs)
         ' Enter runs the same lookup as clicking the button.
-        If e.KeyCode = Keys.Enter Then BtnConectar_Click(sender, e)
+        If e.KeyCode = Keys.Enter AndAlso BtnConectar.Enabled Then BtnConectar_Click(sender, e)
     End Sub
     Private Sub MostrarPanelDescarga()
         SetEstadoPaso(LblPasoLogo, EstadoPaso.Pendiente, "Personalizando apariencia")
@@ -510,7 +510,7 @@ Public Class FrmPrimerArranque
 
     Private Async Sub BtnConectar_Click(sender As Object, e As EventArgs)
         Dim businessId As String = TxtBusinessId.Text.Trim()
-        If String.IsNullOrEmpty(businessId) Then
+        If String.IsNullOrEmpty(businessId) OrElse businessId = "biz_xxxxxxxxxxxxxxxxxxxxxxxx" Then
             MostrarEstado("Ingresa el código de instalación.", Color.FromArgb(231, 76, 60))
             Return
         End If
@@ -611,6 +611,7 @@ Public Class FrmPrimerArranque
         ' Continuar only becomes visible after a successful lookup. PnlConfirmacion is hidden
         ' again at the start of each new lookup.
         If _setupData Is Nothing Then Return
+        BtnContinuar.Enabled = False
         MostrarPanelDescarga()
         ' The writes below are not rolled back. If a later SetConfigValue throws, the values
         ' already written stay saved, and the Catch at the end only hides the overlay and shows
@@ -828,6 +829,7 @@ Public Class FrmPrimerArranque
             ' Hiding the overlay makes the form usable again. _setupData is kept, so Continuar can
             ' be retried.
             OcultarPanelDescarga()
+            BtnContinuar.Enabled = True
             MostrarEstado($"Error guardando configuración: {ex.Message}", Color.FromArgb(231, 76, 60))
         End Try
     End Sub
