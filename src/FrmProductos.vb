@@ -571,8 +571,13 @@ Salir:
         Lista_Productos.Columns("Costo").Width = "20"
         Lista_Productos.Sort(Lista_Productos.Columns("Producto"), ListSortDirection.Ascending)
         Lista_Productos.Columns("Producto").ReadOnly = True
+        Lista_Productos.Columns("Estado").Visible = False
+        Lista_Productos.Columns("Grupo").Visible = False
         If Lista_Productos.Columns.Contains("sync_uuid") Then
             Lista_Productos.Columns("sync_uuid").Visible = False
+        End If
+        If Variables_Generales.Usuario_Permisos.Rows(0).Item("Visualizar_Costos") = "No" Then
+            Lista_Productos.Columns("Costo").Visible = False
         End If
 
         ConfiguradorUI.ConfigurarFrmProductos(Me)
@@ -664,7 +669,7 @@ Salir:
             End If
 
             ' Obtener todos los productos únicos que tienen inventario en 0 en la tabla Insumos
-            Variables_Generales.Instruccion = "SELECT DISTINCT Insumo FROM Insumos WHERE Inventario = 0"
+            Variables_Generales.Instruccion = "SELECT DISTINCT Insumo FROM Insumos WHERE Inventario = 0 AND Inventario_Directo = True AND Insumo IN (SELECT Producto FROM Productos)"
             Dim tablaInsumosCero As DataTable = Funciones.Fun_Cargar_Datos_Multiples("Datos")
 
             If tablaInsumosCero Is Nothing OrElse tablaInsumosCero.Rows.Count = 0 Then
@@ -862,13 +867,17 @@ Salir:
 
             Try
                 ' Removing before adding keeps the digits-only filter from being attached twice,
-                ' because the grid reuses its editing control. The Codigo column is skipped so
+                ' because the grid reuses its editing control. The Codigo column has it removed so
                 ' letters can be typed in codes.
                 RemoveHandler e.Control.KeyPress, AddressOf Funciones.Fun_Solo_Numeros
                 AddHandler e.Control.KeyPress, AddressOf Funciones.Fun_Solo_Numeros
             Catch ex As Exception
                 MsgBox("Estas ingresando un valor no valido", MsgBoxStyle.Critical, Variables_Generales.Nombre_Empresa)
             End Try
+
+        Else
+
+            RemoveHandler e.Control.KeyPress, AddressOf Funciones.Fun_Solo_Numeros
 
         End If
 
