@@ -303,7 +303,9 @@ Public Class FrmProductosV15
                     ' Tag keeps the source path until the save copies it. Image.FromFile holds the
                     ' file open until the image is disposed.
                     Dim img As Image = Image.FromFile(dlg.FileName)
+                    Dim imgAnterior As Image = pbProducto.Image
                     pbProducto.Image = img
+                    If imgAnterior IsNot Nothing Then imgAnterior.Dispose()
                     pbProducto.Tag = dlg.FileName
                 Catch ex As Exception
                     MessageBox.Show("No se pudo cargar la imagen: " & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -330,6 +332,12 @@ Public Class FrmProductosV15
                 pbProducto.Image = Nothing
             End If
             File.Copy(sourcePath, nuevoPath, True)
+            For Each otraExt As String In {".jpg", ".jpeg", ".png", ".bmp", ".gif"}
+                Dim otroPath As String = Path.Combine(_imgFolder, $"{productId}{otraExt}")
+                If Not String.Equals(otroPath, nuevoPath, StringComparison.OrdinalIgnoreCase) AndAlso File.Exists(otroPath) Then
+                    File.Delete(otroPath)
+                End If
+            Next
             ' Clearing Tag stops a later save from copying the same file again.
             pbProducto.Tag = Nothing ' limpiar tag para no repetir
             CargarImagenProducto(productId)
@@ -348,7 +356,9 @@ Public Class FrmProductosV15
                 Dim ruta As String = Path.Combine(_imgFolder, $"{productId}{ext}")
                 If File.Exists(ruta) Then
                     Using fs As New FileStream(ruta, FileMode.Open, FileAccess.Read)
-                        pbProducto.Image = Image.FromStream(fs)
+                        Using tmp As Image = Image.FromStream(fs)
+                            pbProducto.Image = New Bitmap(tmp)
+                        End Using
                     End Using
                     Exit For
                 End If
@@ -618,6 +628,12 @@ Public Class FrmProductosV15
                         nombreProducto.Replace("'", "''") & "' WHERE Producto = '" & nombreOriginal.Replace("'", "''") & "'")
                     DataService.ExecuteNonQuery("UPDATE Mesa SET Producto = '" &
                         nombreProducto.Replace("'", "''") & "' WHERE Producto = '" & nombreOriginal.Replace("'", "''") & "'")
+                    If invDirecto Then
+                        DataService.ExecuteNonQuery("UPDATE Insumos SET Insumo = '" &
+                            nombreProducto.Replace("'", "''") & "' WHERE Insumo = '" & nombreOriginal.Replace("'", "''") & "'")
+                        DataService.ExecuteNonQuery("UPDATE Insumos_Asignados SET Insumo = '" &
+                            nombreProducto.Replace("'", "''") & "' WHERE Insumo = '" & nombreOriginal.Replace("'", "''") & "'")
+                    End If
                 End If
             End If
             ' Guardar imagen si corresponde
@@ -657,7 +673,7 @@ Public Class FrmProductosV15
                 DataService.ExecuteNonQuery("DELETE FROM Mesa WHERE Producto = '" & nombreProducto.Replace("'", "''") & "'")
             End If
             ' Only these spellings of a true flag remove the matching Insumo row.
-            If invDirectoStr = "True" OrElse invDirectoStr = "Verdadero" OrElse invDirectoStr = "1" Then
+            If invDirectoStr = "True" OrElse invDirectoStr = "Verdadero" OrElse invDirectoStr = "1" OrElse invDirectoStr = "-1" Then
                 DataService.ExecuteNonQuery("DELETE FROM Insumos WHERE Insumo = '" & nombreProducto.Replace("'", "''") & "'")
             End If
         End If
