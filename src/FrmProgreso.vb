@@ -160,9 +160,9 @@ Public Class FrmProgreso
         Num_Confirmacion = Fun_Consulta_Fecha("Registros", Fecha_Validar).Rows.Count
         ' This is the ratio of arqueo records to sale days. For example, 15 arqueos over 20 days
         ' gives 0.75, shown as "75%".
-        Arqueo = Num_Arqueos / Num_Ventas
+        If Num_Ventas <> 0 Then Arqueo = Num_Arqueos / Num_Ventas
         Txt_Arqueo.Text = Format(Arqueo, "#0%")
-        Confirmacion = Num_Confirmacion / Num_Ventas
+        If Num_Ventas <> 0 Then Confirmacion = Num_Confirmacion / Num_Ventas
         Txt_Inventario.Text = Format(Confirmacion, "#0%")
 
         If Num_Ventas <> 0 Then
@@ -171,13 +171,12 @@ Public Class FrmProgreso
             Diferencia_Inventario_Total = 0
         End If
         ' The average arqueo difference per sale day is compared with 5000. For example, 12,000
-        ' over 20 days gives 600; then 5000 - 600 = 4400, and 4400 / 5000 = 0.88, which shows as
-        ' 12%. An average of zero or less leaves the percentage at 0, which shows as 100%.
-        If Diferencia_Inventario_Total > 0 Then
-            Diferencia_Inventario_Total = Puntaje_Diferencia_Inventario - Diferencia_Inventario_Total
-            Porcenatje_Diferencia_Inventario = Diferencia_Inventario_Total / Puntaje_Diferencia_Inventario
-            If Porcenatje_Diferencia_Inventario < 0 Then
-                Porcenatje_Diferencia_Inventario *= -1
+        ' over 20 days gives 600; then 600 / 5000 = 0.12, which shows as 88%. Negative averages
+        ' count by their size; an average of zero shows as 100%, and 5000 or more shows as 0%.
+        If Diferencia_Inventario_Total <> 0 Then
+            Porcenatje_Diferencia_Inventario = Math.Abs(Diferencia_Inventario_Total) / Puntaje_Diferencia_Inventario
+            If Porcenatje_Diferencia_Inventario > 1 Then
+                Porcenatje_Diferencia_Inventario = 1
             End If
         End If
         Txt_Diferencia.Text = Format(1 - Porcenatje_Diferencia_Inventario, "#0%")
@@ -196,7 +195,7 @@ Public Class FrmProgreso
         ' - 2,500) / 10,000 = 75%. Damages above the allowance fall below zero and are clamped to
         ' 0%.
         Porcentaje_Daño = Daños_Segun_Ventas - (Daños_Total * -1)
-        Porcentaje_Daño = Porcentaje_Daño / Daños_Segun_Ventas
+        If Daños_Segun_Ventas <> 0 Then Porcentaje_Daño = Porcentaje_Daño / Daños_Segun_Ventas
         If Porcentaje_Daño < 0 Then
             Porcentaje_Daño = 0
         End If
@@ -209,13 +208,13 @@ Public Class FrmProgreso
         Dim Datos As New DataTable
         Dim Insumo As String
         Dim Cantidad As Int32 = 0
-        Dim Costo As Int32 = 0
+        Dim Costo As Decimal = 0
         Dim Suma As Int32 = 0
         Instruccion = "SELECT Insumo, SUM(Cantidad) as Cantidad FROM Movimientos_Inventario "
-        ' This filters on the form field Fecha, not on Fecha_Validar. Fecha is set from Dtp_Fecha
-        ' on load and reset to today by Agregar_Click. Cantidad < 0 keeps only outgoing damage
+        ' This filters on the month chosen in Dtp_Fecha, the same month LlenarGrid uses.
+        ' Cantidad < 0 keeps only outgoing damage
         ' movements.
-        Instruccion += " WHERE  MONTH(Fecha) =  " & Month(Fecha) & " AND  YEAR(Fecha) = " & Year(Fecha) & " AND Cantidad < 0 "
+        Instruccion += " WHERE  MONTH(Fecha) =  " & Month(Dtp_Fecha.Value) & " AND  YEAR(Fecha) = " & Year(Dtp_Fecha.Value) & " AND Cantidad < 0 "
         Instruccion += " AND (Tipo = '" & Tipo_Daño & "' OR Tipo = '" & Tipo_Ajuste_Daño & "') GROUP BY Insumo"
         Datos = Fun_Cargar_Datos_Multiples("Registros")
         For Each row As DataRow In Datos.Rows
@@ -365,8 +364,7 @@ Public Class FrmProgreso
     End Sub
 
     Private Sub Agregar_Click(sender As Object, e As EventArgs) Handles Agregar_Equipo.Click
-        ' This overwrites the form-level Fecha that Calcular_Daños later filters on when Buscar
-        ' runs LlenarGrid.
+        ' This sets the form-level Fecha used as the date of the new equipment.
         Fecha = Now.ToShortDateString
         Dim Tipo As String = Cmb_Tipo.Text
         Dim Propietario As String = Cmb_Propietario.Text
