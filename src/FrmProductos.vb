@@ -508,9 +508,8 @@ Salir:
 
         Catch ex As Exception
 
-            ' Every exception raised in the Try block ends here and is shown as a duplicate
-            ' product name, whatever its real cause.
-            MsgBox("Producto duplicado, por favor modifique el nombre", MsgBoxStyle.Critical, Variables_Generales.Nombre_Empresa)
+            ' Every exception raised in the Try block ends here and is shown with its own message.
+            MsgBox("No se pudo agregar el producto: " & ex.Message, MsgBoxStyle.Critical, Variables_Generales.Nombre_Empresa)
             Txt_Producto.Focus()
 
         End Try

@@ -101,9 +101,9 @@ Public Class FrmRubros
             End If
 
         Catch ex As Exception
-            ' This message appears for any exception in this block, whether it comes from the
-            ' insert or from the refresh.
-            MsgBox("Rubro duplicado", MsgBoxStyle.Critical, Nombre_Empresa)
+            ' The exception's own message is shown, whether it comes from the insert or from
+            ' the refresh.
+            MsgBox(ex.Message, MsgBoxStyle.Critical, Nombre_Empresa)
             Txt_Concepto.Focus()
         End Try
 
