@@ -377,12 +377,14 @@ Partial Public Class FrmRubrosV15
             ' tipo value.
             Dim fields = "id AS ID, nombre AS Concepto, tipo AS Codigo"
             Dim sql = BuildPagedQuery(fields, "rubros_egreso", whereClause, "nombre", _pageIndex, _pageSize)
+            Dim cargado As Boolean = True
             CargarPaginaSinParpadeo(Sub()
-                                        FillGridRubros(sql)
+                                        cargado = FillGridRubros(sql)
                                         ' Columns are configured after every fill because
                                         ' rebinding produces the grid columns again.
                                         ConfigurarColumnasGrid()
                                     End Sub)
+            If Not cargado Then Throw New InvalidOperationException("No se pudo cargar la pagina de rubros.")
             ActualizarPaginacion()
         Catch ex As Exception
             If _logger IsNot Nothing Then _logger.LogError("LoadPage", ex, $"page={page}")
