@@ -845,7 +845,7 @@ Public Class FrmUsuariosNew
                     Return False
                 End If
 
-                If txtPassword.Text <> txtPasswordConfirm.Text Then
+                If Not String.Equals(txtPassword.Text, txtPasswordConfirm.Text) Then
                     MessageBox.Show("Las contraseñas no coinciden", "Validación", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     txtPasswordConfirm.Focus()
                     Return False

@@ -200,7 +200,10 @@ Public Class FrmUsuariosV15
                         kv.Value.Checked = Not String.Equals(s, "No", StringComparison.OrdinalIgnoreCase)
                     End If
                 Next
-            Catch
+            Catch ex As Exception
+                If _logger IsNot Nothing Then _logger.LogError("CargarDatosDesdeFila", ex, Nothing)
+                LimpiarCamposDetalle()
+                MessageBox.Show("Error al cargar el usuario: " & ex.Message, "Usuarios", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
         End If
     End Sub
@@ -225,7 +228,7 @@ Public Class FrmUsuariosV15
                 TxtPwdNueva.Focus()
                 Return "Ingrese la contraseña en la pestaña Contraseña"
             End If
-            If TxtPwdNueva.Text <> TxtPwdConfirmar.Text Then
+            If Not String.Equals(TxtPwdNueva.Text, TxtPwdConfirmar.Text, StringComparison.Ordinal) Then
                 Return "La confirmación de contraseña no coincide"
             End If
         Else
@@ -233,7 +236,7 @@ Public Class FrmUsuariosV15
                 If String.IsNullOrWhiteSpace(TxtPwdNueva.Text) OrElse String.IsNullOrWhiteSpace(TxtPwdConfirmar.Text) Then
                     Return "Complete nueva contraseña y confirmación, o deje ambos vacíos"
                 End If
-                If TxtPwdNueva.Text <> TxtPwdConfirmar.Text Then
+                If Not String.Equals(TxtPwdNueva.Text, TxtPwdConfirmar.Text, StringComparison.Ordinal) Then
                     Return "La confirmación de contraseña no coincide"
                 End If
             End If
@@ -362,7 +365,7 @@ Public Class FrmUsuariosV15
             If _mode = UiMode.Create Then
                 Dim sqlIns = "INSERT INTO Usuarios (Nombre, Rol, Activo, Contraseña) VALUES ('" & SqlEscape(login) & "','" & SqlEscape(rol) & "','" & activoStr & "','" & SqlEscape(pwdNew) & "')"
                 DataService.ExecuteNonQuery(sqlIns)
-                Dim seq = DataService.ExecuteScalar("SELECT MAX(ID) FROM Usuarios")
+                Dim seq = DataService.ExecuteScalar("SELECT MAX(ID) FROM Usuarios WHERE Nombre = '" & SqlEscape(login) & "'")
                 Dim newId As Integer = If(seq IsNot Nothing AndAlso Not IsDBNull(seq), CInt(seq), -1)
                 If newId > 0 Then
                     Try
