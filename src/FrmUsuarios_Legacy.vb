@@ -129,6 +129,8 @@ Public Class FrmUsuarios_Legacy
                     Detalle = "No"
                 End If
 
+            Else
+                Exit Sub
             End If
 
             Instruccion = "UPDATE Usuarios SET "
