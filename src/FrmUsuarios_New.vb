@@ -50,6 +50,21 @@ Partial Public Class FrmUsuarios_New
     Private _aplicandoTemaDataGridView As Boolean = False
 
     ''' <summary>
+    ''' Número de la carga más reciente; solo esa actualiza el estado y la grilla
+    ''' </summary>
+    Private _loadVersion As Integer = 0
+
+    ''' <summary>
+    ''' Sincroniza la escritura del estado compartido desde las cargas en segundo plano
+    ''' </summary>
+    Private ReadOnly _loadLock As New Object()
+
+    ''' <summary>
+    ''' Usuario a seleccionar cuando termine la próxima recarga de la grilla
+    ''' </summary>
+    Private _usuarioPendienteSeleccion As String = Nothing
+
+    ''' <summary>
     ''' Proveedor de ayuda contextual (opcional)
     ''' </summary>
     Private ReadOnly _helpProvider As Callavia.Infrastructure.Extensions.IHelpProvider
@@ -294,6 +309,7 @@ Partial Public Class FrmUsuarios_New
             End If
 
             ' Execute asynchronously
+            Dim loadVersion = Threading.Interlocked.Increment(_loadVersion)
             Task.Run(Async Function()
                          Try
                              ' Obtener todos los usuarios
@@ -310,27 +326,32 @@ Partial Public Class FrmUsuarios_New
                              End If
 
                              ' Actualizar lista completa y total
-                             _usuariosCompletos = filteredUsers
-                             _totalItems = filteredUsers.Count
+                             Dim usersForCurrentPage As List(Of User) = Nothing
+                             SyncLock _loadLock
+                                 If loadVersion <> Threading.Volatile.Read(_loadVersion) Then Return
+                                 _usuariosCompletos = filteredUsers
+                                 _totalItems = filteredUsers.Count
 
-                             ' Actualizar paginación
-                             RecalculateTotalPages()
+                                 ' Actualizar paginación
+                                 RecalculateTotalPages()
 
-                             ' Validar y ajustar página solicitada
-                             Dim pageToLoad = page
-                             If pageToLoad > _totalPages AndAlso _totalPages > 0 Then
-                                 pageToLoad = _totalPages
-                             End If
-                             _pageIndex = pageToLoad
+                                 ' Validar y ajustar página solicitada
+                                 Dim pageToLoad = page
+                                 If pageToLoad > _totalPages AndAlso _totalPages > 0 Then
+                                     pageToLoad = _totalPages
+                                 End If
+                                 _pageIndex = pageToLoad
 
-                             ' Determine the range of users for the current page
-                             Dim startIndex = (_pageIndex - 1) * _pageSize
-                             Dim endIndex = Math.Min(startIndex + _pageSize, filteredUsers.Count)
-                             Dim usersForCurrentPage = filteredUsers.Skip(startIndex).Take(_pageSize).ToList()
+                                 ' Determine the range of users for the current page
+                                 Dim startIndex = (_pageIndex - 1) * _pageSize
+                                 Dim endIndex = Math.Min(startIndex + _pageSize, filteredUsers.Count)
+                                 usersForCurrentPage = filteredUsers.Skip(startIndex).Take(_pageSize).ToList()
+                             End SyncLock
 
                              ' Actualizar la grilla y la paginación en el hilo UI
                              If Me.InvokeRequired Then
                                  Me.Invoke(Sub()
+                                               If loadVersion <> _loadVersion Then Exit Sub
                                                LoadDataWithSuspendLayout(Sub()
                                                                              dgvUsuarios.Rows.Clear()
                                                                              For Each u As User In usersForCurrentPage
@@ -354,8 +375,10 @@ Partial Public Class FrmUsuarios_New
                                                                              End If
                                                                          End Sub, dgvUsuarios)
                                                UpdatePaginationUI(lblPage, lblTotal, btnFirst, btnPrev, btnNext, btnLast)
+                                               SeleccionarUsuarioPendiente()
                                            End Sub)
                              Else
+                                 If loadVersion <> Threading.Volatile.Read(_loadVersion) Then Return
                                  LoadDataWithSuspendLayout(Sub()
                                                                dgvUsuarios.Rows.Clear()
                                                                For Each u As User In usersForCurrentPage
@@ -379,6 +402,7 @@ Partial Public Class FrmUsuarios_New
                                                                End If
                                                            End Sub, dgvUsuarios)
                                  UpdatePaginationUI(lblPage, lblTotal, btnFirst, btnPrev, btnNext, btnLast)
+                                 SeleccionarUsuarioPendiente()
                              End If
                          Catch ex As Exception
                              If Me.InvokeRequired Then
@@ -545,12 +569,12 @@ Partial Public Class FrmUsuarios_New
             ' Convertir a Si/No
             Dim estadoSiNo = If(estado = 0, "Si", "No")
 
-            ' Escapar strings
-            Dim usuarioEscapado = usuario.Replace("'", "''")
-            Dim rolEscapado = rol.Replace("'", "''")
-            Dim contraseñaEscapada = If(String.IsNullOrWhiteSpace(contraseña), "", contraseña.Replace("'", "''"))
-            Dim emailEscapado = If(String.IsNullOrWhiteSpace(email), "", email.Replace("'", "''"))
-            Dim nombreCompletoEscapado = nombreCompleto.Replace("'", "''")
+            ' Valores para los parámetros
+            Dim usuarioEscapado = usuario
+            Dim rolEscapado = rol
+            Dim contraseñaEscapada = If(String.IsNullOrWhiteSpace(contraseña), "", contraseña)
+            Dim emailEscapado = If(String.IsNullOrWhiteSpace(email), "", email)
+            Dim nombreCompletoEscapado = nombreCompleto
 
             Try
                 ' ✅ Usar ADO.NET con la conexión directa
@@ -675,7 +699,7 @@ Partial Public Class FrmUsuarios_New
                                 cmd.Parameters.AddWithValue("?", contraseñaEscapada)
                             End If
 
-                            cmd.Parameters.AddWithValue("?", usuarioId.Replace("'", "''"))
+                            cmd.Parameters.AddWithValue("?", usuarioId)
 
                             Dim rowsAffected = cmd.ExecuteNonQuery()
 
@@ -915,28 +939,9 @@ Partial Public Class FrmUsuarios_New
                                                       RecalculateTotalPages()
                                                       LoadPage(_pageIndex)
 
-                                                      ' Seleccionar el usuario guardado
+                                                      ' Seleccionar el usuario guardado cuando termine la recarga
                                                       If resultado > 0 AndAlso _currentUser IsNot Nothing AndAlso Not String.IsNullOrEmpty(_currentUser.Username) Then
-                                                          ' Buscar el usuario en el grid por username
-                                                          For Each row As DataGridViewRow In dgvUsuarios.Rows
-                                                              If row.Cells("colId") IsNot Nothing AndAlso row.Cells("colId").Value IsNot Nothing AndAlso
-                                                                 row.Cells("colId").Value.ToString() = _currentUser.Username Then
-                                                                  ' Seleccionar esta fila
-                                                                  row.Selected = True
-
-                                                                  ' Asegurar que la celda actual está visible
-                                                                  If row.Cells.Count > 0 AndAlso row.Cells(0) IsNot Nothing Then
-                                                                      Try
-                                                                          dgvUsuarios.CurrentCell = row.Cells(0)
-                                                                      Catch
-                                                                          ' Ignorar si hay error al cambiar CurrentCell
-                                                                      End Try
-                                                                  End If
-
-                                                                  LoadItemDetails(0)  ' Cargar el usuario
-                                                                  Exit For
-                                                              End If
-                                                          Next
+                                                          _usuarioPendienteSeleccion = _currentUser.Username
                                                       End If
 
                                                       EnterViewMode()
@@ -1085,7 +1090,11 @@ Partial Public Class FrmUsuarios_New
                              EnterEditMode()
                          End If
                      Catch ex As Exception
-                         ' Ignorar errores al cargar el usuario
+                         _logger?.LogError(NameOf(dgvUsuarios_CellDoubleClick), ex, $"usuarioId={usuarioId}")
+                         Me.BeginInvoke(New Action(Sub()
+                                                       MessageBox.Show($"Error cargando usuario: {ex.Message}",
+                                                                       "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                                                   End Sub))
                      End Try
                  End Function)
     End Sub
@@ -1515,6 +1524,36 @@ Partial Public Class FrmUsuarios_New
 
         ' ✅ Enfocar primer control
         If TxtUsuario IsNot Nothing Then TxtUsuario.Focus()
+    End Sub
+
+    ''' <summary>
+    ''' Selecciona en la grilla el usuario pendiente tras una recarga
+    ''' </summary>
+    Private Sub SeleccionarUsuarioPendiente()
+        Dim nombre = _usuarioPendienteSeleccion
+        _usuarioPendienteSeleccion = Nothing
+        If String.IsNullOrEmpty(nombre) Then Exit Sub
+
+        ' Buscar el usuario en el grid por username
+        For Each row As DataGridViewRow In dgvUsuarios.Rows
+            If row.Cells("colId") IsNot Nothing AndAlso row.Cells("colId").Value IsNot Nothing AndAlso
+               row.Cells("colId").Value.ToString() = nombre Then
+                ' Seleccionar esta fila
+                row.Selected = True
+
+                ' Asegurar que la celda actual está visible
+                If row.Cells.Count > 0 AndAlso row.Cells(0) IsNot Nothing Then
+                    Try
+                        dgvUsuarios.CurrentCell = row.Cells(0)
+                    Catch
+                        ' Ignorar si hay error al cambiar CurrentCell
+                    End Try
+                End If
+
+                LoadItemDetails(0)  ' Cargar el usuario
+                Exit For
+            End If
+        Next
     End Sub
 
     ''' <summary>
