@@ -879,12 +879,30 @@ Public Class FrmVentaV15
         ' At most 60 cards are shown. TextoReal turns the placeholder into an empty filter.
         Dim prods As List(Of VentaV15Service.ProductoItem) = VentaV15Service.BuscarProductos(TextoReal(TxtBuscar), _categoriaSel, 60)
         FlowProductos.SuspendLayout()
-        FlowProductos.Controls.Clear()
+        LiberarCardsCatalogo()
         Dim cardW As Integer = AnchoCard()
         For Each p As VentaV15Service.ProductoItem In prods
             FlowProductos.Controls.Add(CrearCardProducto(p, cardW))
         Next
         FlowProductos.ResumeLayout()
+    End Sub
+
+    ''' <summary> Quita las tarjetas actuales del catálogo y libera sus controles y fuentes. </summary>
+    Private Sub LiberarCardsCatalogo()
+        Dim viejos As New List(Of Control)(FlowProductos.Controls.Cast(Of Control)())
+        FlowProductos.Controls.Clear()
+        For Each c As Control In viejos
+            _tipCatalogo.SetToolTip(c, Nothing)
+            Dim fuentes As New List(Of Font)
+            For Each hijo As Control In c.Controls
+                _tipCatalogo.SetToolTip(hijo, Nothing)
+                fuentes.Add(hijo.Font)
+            Next
+            c.Dispose()
+            For Each f As Font In fuentes
+                f.Dispose()
+            Next
+        Next
     End Sub
 
     ' Catálogo en 2 columnas fijas: ancho de card = área cliente - ancho vscrollbar - márgenes.
@@ -914,8 +932,10 @@ Public Class FrmVentaV15
         Dim yNombre As Integer = 6
         Dim mostrarCodigo As Boolean = PanelBarcode.Visible AndAlso prod.Codigo.Length > 0
         If mostrarCodigo Then
-            Dim hCod As Integer = TextRenderer.MeasureText("0", New Font("Consolas", 8.0!)).Height + 2
-            yNombre = 6 + hCod
+            Using fCod As New Font("Consolas", 8.0!)
+                Dim hCod As Integer = TextRenderer.MeasureText("0", fCod).Height + 2
+                yNombre = 6 + hCod
+            End Using
         End If
         ' For example, with a 16 px name line, an 18 px price line and no code row: 6 + 34 + 4 +
         ' 18 + 8 = 70 px tall.
@@ -1011,9 +1031,9 @@ Public Class FrmVentaV15
         ' it was.
         If Not ValidarStockParaAgregar(prod, cantidad) Then Exit Sub
         Dim precio As Decimal = VentaV15Service.PrecioNivel(prod, nivel)
-        ' Lines merge by product and price level. The same product at P1 and P2 stays as two
-        ' lines. A merged line keeps the price it was first added at.
-        Dim existente As VentaV15Service.LineaVenta = _lineas.FirstOrDefault(Function(l) l.ProductoId = prod.Id AndAlso l.Nivel = nivel)
+        ' Lines merge by product and price level while not yet sent to the kitchen. The same
+        ' product at P1 and P2 stays as two lines. A merged line keeps the price it was first added at.
+        Dim existente As VentaV15Service.LineaVenta = _lineas.FirstOrDefault(Function(l) l.ProductoId = prod.Id AndAlso l.Nivel = nivel AndAlso String.IsNullOrEmpty(l.ImpresoAt))
         Dim idx As Integer
         If existente IsNot Nothing Then
             existente.Cantidad += cantidad
@@ -1227,6 +1247,7 @@ Public Class FrmVentaV15
                     Return impresoraDefault
                 End Function)
             ' Un PrintDocument independiente por cada impresora de destino.
+            Dim enviadas As New List(Of VentaV15Service.LineaVenta)
             For Each grupo In grupoPorImpresora
                 Dim printerNombre As String = grupo.Key
                 ' This field is what ComandaPrintPage draws. Print raises PrintPage before
@@ -1240,12 +1261,15 @@ Public Class FrmVentaV15
                     If Not docComanda.PrinterSettings.IsValid Then
                         MessageBox.Show($"La impresora de comanda no es válida ({printerNombre}). Revisa Configuración → Impresión o la impresora de la sección.",
                                         "Comanda", MessageBoxButtons.OK, MessageBoxIcon.Warning)
-                        Exit Sub
+                        Continue For
                     End If
                     AddHandler docComanda.PrintPage, AddressOf ComandaPrintPage
                     docComanda.Print()
+                    enviadas.AddRange(grupo)
                 End Using
             Next
+            If enviadas.Count = 0 Then Exit Sub
+            nuevas = nuevas.Where(Function(l) enviadas.Contains(l)).ToList()
             ' Las líneas nuevas quedan marcadas con la hora de impresión.
             Dim ahora As String = Date.Now.ToString("yyyy-MM-dd HH:mm")
             For Each l In nuevas
@@ -1342,6 +1366,8 @@ Public Class FrmVentaV15
                                       New RectangleF(0, y, 280, fModo.Height), fmtCentro)
                 y += 28
             End If
+            fTituloPedido.Dispose() : fFecha.Dispose() : fLista.Dispose()
+            fTachada.Dispose() : fSubLinea.Dispose() : fModo.Dispose() : fmtCentro.Dispose()
             ' Each comanda and receipt is a single page; content past the paper length is not
             ' carried to a second page.
             e.HasMorePages = False
@@ -1545,9 +1571,10 @@ Public Class FrmVentaV15
     Private Sub EliminarLineaSeleccionada()
         Dim fila As Integer = FilaSeleccionada()
         If fila < 0 Then Exit Sub
-        ' Only the screen list changes here. A stored table or cash-register order is updated the
-        ' next time it is saved.
+        ' Removing the last line of a table order also deletes the stored order. Otherwise only
+        ' the screen list changes here; a stored order is updated the next time it is saved.
         _lineas.RemoveAt(fila)
+        If _lineas.Count = 0 AndAlso _mesaNumero IsNot Nothing Then VentaV15Service.EliminarPedidoMesa(_mesaNumero.Value)
         RefrescarGrid()
     End Sub
 
@@ -2034,6 +2061,7 @@ Public Class FrmVentaV15
             TxtRecibido.Text = "0"
             TxtPropina.Text = "0"
             TxtNota.Text = ""
+            If TxtDireccion IsNot Nothing Then TxtDireccion.Clear()
             ' The client id is dropped so the next sale on this screen does not inherit it, or its
             ' credit account.
             _clienteVentaId = Nothing
