@@ -143,7 +143,7 @@ Partial Public Class FrmVentas
                         Fun_Ejecutar_Consulta("Datos")
                     Else
                         Instruccion = "UPDATE Mesa SET "
-                        Instruccion = Instruccion & "CANTIDAD = Cantidad + " & Cant_Producto & ", "
+                        Instruccion = Instruccion & "CANTIDAD = Cantidad + " & Cant_Producto.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", "
                         Instruccion = Instruccion & "TOTAL = Total + '" & Total & "' "
                         Instruccion = Instruccion & "WHERE PRODUCTO = '" & Producto.Replace("'", "''") & "' AND PRECIO = " & Precio & " AND Mesa = '" & Nombre_Mesa & "' AND Estado = 'Nueva' "
                         Fun_Ejecutar_Consulta("Datos")

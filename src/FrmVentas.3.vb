@@ -190,7 +190,7 @@ Partial Public Class FrmVentas
                                 Dim _Cantidad As Double = _Fila.Item("Cantidad") * Cantidad
 
                                 Instruccion = "UPDATE Insumos SET "
-                                Instruccion = Instruccion + "Inventario = Inventario - " & _Cantidad & " "
+                                Instruccion = Instruccion + "Inventario = Inventario - " & _Cantidad.ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
                                 Instruccion = Instruccion + "WHERE Insumo = '" & _Insumo & "' "
                                 Fun_Ejecutar_Consulta("Datos")
 
@@ -263,7 +263,7 @@ Partial Public Class FrmVentas
                                     Dim _Cantidad As Integer = _Fila_Tabla_Directa("Cantidad")
 
                                     Instruccion = "UPDATE Insumos SET "
-                                    Instruccion = Instruccion + "Inventario = Inventario - " & Cantidad * _Cantidad & " "
+                                    Instruccion = Instruccion + "Inventario = Inventario - " & (Cantidad * _Cantidad).ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
                                     Instruccion = Instruccion + "WHERE Insumo = '" & _Insumo & "' "
                                     Fun_Ejecutar_Consulta("Datos")
                                 Next
@@ -304,7 +304,7 @@ Partial Public Class FrmVentas
                             Id_Comanda = Id_Comanda + 1
 
                             Instruccion = "INSERT INTO Control_Pedidos (ID_Comanda, Fecha, Producto, Cantidad, Precio, Total, Estado, Hora_Realizacion, Mesa, Usuario, Tipo, Id_Factura)"
-                            Instruccion = Instruccion + " VALUES (" & Id_Comanda & ",'" & Auxiliar_Fecha & "','" & Producto & "'," & Cantidad & ",'" & Precio & "','" & Total & "','" & Tipo_Mesa & "','" & Tiempo_Actual & "','" & Nombre_Mesa & "','" & Tipo & "','" & _Lugar_Comanda & "'," & ID & ")"
+                            Instruccion = Instruccion + " VALUES (" & Id_Comanda & ",'" & Auxiliar_Fecha & "','" & Producto & "'," & Cantidad.ToString(System.Globalization.CultureInfo.InvariantCulture) & ",'" & Precio & "','" & Total & "','" & Tipo_Mesa & "','" & Tiempo_Actual & "','" & Nombre_Mesa & "','" & Tipo & "','" & _Lugar_Comanda & "'," & ID & ")"
                             Fun_Ejecutar_Consulta("Registros")
                         ElseIf Estado_Comando = "Impresa" Then
                             Dim Id_Comanda As Integer = _Fila_Tabla.Cells("Id_Comanda").Value

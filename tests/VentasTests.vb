@@ -140,6 +140,24 @@ Public Class VentasTests
         End Try
     End Sub
 
+    ' Una cantidad con decimales (coma de es-CO) se suma a la linea de la mesa y la venta descuenta la receta.
+    <Fact>
+    Public Sub J11_Cantidad_con_decimales_se_suma_y_se_registra()
+        Preparar()
+        Try
+            Dim frm = Abrir("Mesa06")
+            Agregar(frm, "Hamburguesa", "1")
+            Agregar(frm, "Hamburguesa", "1,5")
+            PagarCon("Efectivo", "")
+            frm.Registrar.PerformClick()
+            Assert.True("30000" = Valor("Registros", "SELECT SUM(Total) FROM Ingresos"), Diagnostico())
+            Assert.Equal("0", Valor("Datos", "SELECT COUNT(*) FROM Mesa WHERE Mesa = 'Mesa06'"))
+            Assert.Equal("7,5", Valor("Datos", "SELECT Inventario FROM Insumos WHERE Insumo = 'Pan'"))
+        Finally
+            Entorno.Cerrar()
+        End Try
+    End Sub
+
     ' J11 y J13: en la caja, el domicilio se imprime y se registra desde la orden, queda pendiente en la
     ' ventana principal y Confirmado lo despacha abriendo el cajon.
     <Fact>
