@@ -56,8 +56,11 @@ Partial Public Class FrmVentas
 
                 If Cmb_TCliente.Text = "Telefono" And Txt_Cliente.Text <> "" Then
                     Instruccion = "SELECT ID FROM Clientes "
-                    Instruccion = Instruccion + " WHERE Telefono  = '" + Cmb_Dato.Text + "'"
-                    ID_Cliente = Fun_Cargar_Datos_Multiples("Datos").Rows(0).Item(0).ToString
+                    Instruccion = Instruccion + " WHERE Telefono  = '" + Cmb_Dato.Text.Replace("'", "''") + "'"
+                    Dim _Tabla_Cliente As DataTable = Fun_Cargar_Datos_Multiples("Datos")
+                    If _Tabla_Cliente.Rows.Count > 0 Then
+                        ID_Cliente = _Tabla_Cliente.Rows(0).Item(0).ToString
+                    End If
                 ElseIf Cmb_TCliente.Text = "ID" And Txt_Cliente.Text <> "" Then
                     ID_Cliente = Cmb_Dato.Text
                 End If
@@ -86,8 +89,8 @@ Partial Public Class FrmVentas
 
                     If Rdb_LLevar.Checked = True Or Rdb_Recoger.Checked = True Or Rdb_Domicilio.Checked Then Actualizar_Frecuencia = "Si"
 
-                    Dim _Telefono As String = Txt_Telefono.Text
-                    Dim _Direccion As String = Direccion.Text
+                    Dim _Telefono As String = Txt_Telefono.Text.Replace("'", "''")
+                    Dim _Direccion As String = Direccion.Text.Replace("'", "''")
 
                     If _Telefono <> "" Then
 
@@ -219,7 +222,7 @@ Partial Public Class FrmVentas
                     End If
                     Instruccion += ")"
 
-                    Instruccion = Instruccion + " VALUES ('" & ID & "','" & Auxiliar_Fecha & "','" & Producto & "','" & Cantidad & "','" & Precio & "','" & Total & "','" & Tiempo_Actual & "', '" & Estado_Mesa & "','" & Cliente & "','" & ID_Cliente & "','" & Tipo & "'"
+                    Instruccion = Instruccion + " VALUES ('" & ID & "','" & Auxiliar_Fecha & "','" & Producto & "','" & Cantidad & "','" & Precio & "','" & Total & "','" & Tiempo_Actual & "', '" & Estado_Mesa & "','" & Cliente.Replace("'", "''") & "','" & ID_Cliente & "','" & Tipo & "'"
 
                     If Actualizar_Frecuencia = "Si" Or Modo_App = 2 Then
                         Instruccion = Instruccion + " ,'" + _Lugar_Comanda_Temp + "'"
@@ -238,7 +241,7 @@ Partial Public Class FrmVentas
                             End If
                             Instruccion += ")"
 
-                            Instruccion = Instruccion + " VALUES ('" & ID & "','" & Auxiliar_Fecha & "','Propina','1','" & Total_Propina & "','" & Total_Propina & "','" & Tiempo_Actual & "', '" & Estado_Mesa & "','" & Cliente & "','" & ID_Cliente & "','" & Tipo & "'"
+                            Instruccion = Instruccion + " VALUES ('" & ID & "','" & Auxiliar_Fecha & "','Propina','1','" & Total_Propina & "','" & Total_Propina & "','" & Tiempo_Actual & "', '" & Estado_Mesa & "','" & Cliente.Replace("'", "''") & "','" & ID_Cliente & "','" & Tipo & "'"
 
                             If Actualizar_Frecuencia = "Si" Then
                                 Instruccion = Instruccion + " ,'" + _Lugar_Comanda_Temp + "'"
@@ -322,7 +325,7 @@ Partial Public Class FrmVentas
                                 Instruccion += " AND Estado = 'Impresa' "
                                 Fun_Ejecutar_Consulta("Registros")
                             Catch ex As Exception
-
+                                MsgBox(ex.ToString, vbCritical, Nombre_Empresa)
                             End Try
                         End If
                     End If
