@@ -13,7 +13,7 @@ Partial Public Class FrmVentas
 
         ' Column 1 must be numeric and greater than zero. Zero, negative or text values are
         ' rejected.
-        If IsNumeric(Ordenes.Rows(Ordenes.CurrentRow.Index).Cells(1).Value) And Ordenes.Rows(Ordenes.CurrentRow.Index).Cells(1).Value > 0 Then
+        If IsNumeric(Ordenes.Rows(Ordenes.CurrentRow.Index).Cells(1).Value) AndAlso Ordenes.Rows(Ordenes.CurrentRow.Index).Cells(1).Value > 0 Then
             Dim Producto As String = Ordenes.Rows(Ordenes.CurrentRow.Index).Cells("Producto").Value
             Dim Cantidad As Double = Ordenes.Rows(Ordenes.CurrentRow.Index).Cells("Cantidad").Value
             Dim Precio As Integer = Ordenes.Rows(Ordenes.CurrentRow.Index).Cells("Precio").Value
@@ -493,7 +493,7 @@ Partial Public Class FrmVentas
                         ' they still fit. If a line was just printed, TextoAntes is empty, so the
                         ' last word prints alone.
                         If Contador = UBound(Arreglo) - 1 And TextoAntes.Length <= Limite_Impresion + 9 Then
-                            Textounido = Textounido + Arreglo(Contador + 1)
+                            Textounido = Textounido + " " + Arreglo(Contador + 1)
                             e.Graphics.DrawString(Textounido.Trim, Fuente, Brushes.Black, 1, Tamaño_Linea)
                             Tamaño_Linea += 15
                             Textounido = ""
