@@ -286,7 +286,7 @@ Partial Public Class FrmVentas
             {"CCoNit", "123456789"},
             {"Direccion", "Calle 123 #45-67"},
             {"Telefono", "987654321"},
-            {"Total", "$780,000.00"}
+            {"Total", "$4,680,000.00"}
         }
 
         Dim productos As New List(Of Dictionary(Of String, String)) From {
