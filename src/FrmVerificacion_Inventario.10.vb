@@ -186,7 +186,8 @@ Partial Public Class FrmVerificacion_Inventario
                 End If
             End If
 
-            Dim client As New HttpClient()
+            Dim jsonResp As String = ""
+            Using client As New HttpClient()
             ' A request that times out throws and is reported by the outer catch.
             client.Timeout = TimeSpan.FromSeconds(15)
             client.DefaultRequestHeaders.Add("Authorization", $"Bearer {Me.AuthToken}")
@@ -199,8 +200,8 @@ Partial Public Class FrmVerificacion_Inventario
                 Exit Sub
             End If
 
-            Dim jsonResp As String = Await resp.Content.ReadAsStringAsync()
-            client.Dispose()
+            jsonResp = Await resp.Content.ReadAsStringAsync()
+            End Using
 
             ' Construir la lista de sesiones disponibles para elegir
             Dim displayList As New List(Of String)
@@ -223,9 +224,9 @@ Partial Public Class FrmVerificacion_Inventario
                     itemsCount = If(inner.TryGetProperty("insumos_contados", tmp), tmp.GetInt32().ToString(), "?")
                     Dim display As String = $"{fecha} | {usr} | {itemsCount} items"
                     displayList.Add(display)
-                    ' Sessions with identical date, user and item count share one key, and the
-                    ' later session's data replaces the earlier one.
-                    dictValues(display) = inner.GetRawText()
+                    ' Each session is keyed by its position in the list, so sessions with
+                    ' identical date, user and item count stay apart.
+                    dictValues((displayList.Count - 1).ToString()) = inner.GetRawText()
                 Next
             End Using
 
@@ -249,7 +250,7 @@ Partial Public Class FrmVerificacion_Inventario
                 Exit Sub
             End If
 
-            Dim rawSelected As String = dictValues(displayList(idx - 1))
+            Dim rawSelected As String = dictValues((idx - 1).ToString())
 
             ' Parsear y aplicar conteo al grid
             Try
@@ -282,7 +283,7 @@ Partial Public Class FrmVerificacion_Inventario
                     ' This accepts JSON numbers or numeric strings, read with invariant culture.
                     ' Anything non-numeric counts as skipped instead of aborting the whole
                     ' session.
-                    If Not Decimal.TryParse(contadoToken.ToString(), NumberStyles.Any, CultureInfo.InvariantCulture, numCount) Then
+                    If Not Decimal.TryParse(If(TypeOf contadoToken Is JValue, DirectCast(contadoToken, JValue).ToString(CultureInfo.InvariantCulture), contadoToken.ToString()), NumberStyles.Any, CultureInfo.InvariantCulture, numCount) Then
                         skipped += 1
                         Continue For
                     End If
