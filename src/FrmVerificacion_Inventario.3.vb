@@ -131,9 +131,18 @@ Partial Public Class FrmVerificacion_Inventario
             End If
 
         Catch ex As Exception
-            ' En caso de error, cargar todos los insumos
+            MessageBox.Show("No se pudo aplicar el filtro por grupo: " & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            ' En caso de error, cargar todos los insumos y mostrar "Todos" en el filtro
+            If Cmb_FiltroGrupo IsNot Nothing AndAlso Cmb_FiltroGrupo.Items.Count > 0 Then
+                RemoveHandler Cmb_FiltroGrupo.SelectedIndexChanged, AddressOf Cmb_FiltroGrupo_SelectedIndexChanged
+                Cmb_FiltroGrupo.SelectedIndex = 0
+                AddHandler Cmb_FiltroGrupo.SelectedIndexChanged, AddressOf Cmb_FiltroGrupo_SelectedIndexChanged
+            End If
             Instruccion = "SELECT Insumo, Inventario FROM Insumos ORDER BY Insumo ASC"
             Inventario.DataSource = Fun_Cargar_Datos_Multiples("Datos")
+            If Lbl_CantidadInsumos IsNot Nothing Then
+                Lbl_CantidadInsumos.Text = $"Insumos mostrados: {Inventario.Rows.Count}"
+            End If
         End Try
     End Sub
 
