@@ -217,6 +217,7 @@ Partial Public Class FrmVerificacion_Inventario
             If frmConfig.ShowDialog() = DialogResult.OK Then
                 tipoInventario = cmbTipo.SelectedItem.ToString()
                 grupoInventario = cmbGrupo.SelectedItem.ToString()
+                frmConfig.Dispose()
 
                 ' Mostrar resumen antes de crear la sesión
                 Dim resumen = ObtenerResumenInsumosPorGrupo(grupoInventario)
@@ -237,6 +238,7 @@ Partial Public Class FrmVerificacion_Inventario
                 End If
             Else
                 ' Usuario canceló, restaurar el botón y salir
+                frmConfig.Dispose()
                 RestaurarEstadoBotonGenerarLista()
                 Exit Sub
             End If
@@ -247,7 +249,7 @@ Partial Public Class FrmVerificacion_Inventario
                     client.Timeout = TimeSpan.FromSeconds(10)
                     ' The check uses the same businessId, tipo and grupo that are later stored in
                     ' the session. The server compares on these values.
-                    Dim urlVerificar = $"{ApiUrl.TrimEnd("/"c)}/verificar-duplicado?businessId={businessId}&tipo={tipoInventario}&grupo={grupoInventario}"
+                    Dim urlVerificar = $"{ApiUrl.TrimEnd("/"c)}/verificar-duplicado?businessId={Uri.EscapeDataString(businessId)}&tipo={Uri.EscapeDataString(tipoInventario)}&grupo={Uri.EscapeDataString(grupoInventario)}"
                     ' .Result blocks the UI thread until the answer arrives or the 10-second
                     ' timeout elapses. If it times out or fails, the Catch below lets creation
                     ' continue without the duplicate check.
@@ -310,7 +312,7 @@ Partial Public Class FrmVerificacion_Inventario
                                     If MsgBox("¿Estás seguro de que deseas borrar la sesión existente?" & vbCrLf &
                                              $"Sesión ID: {sesionExistenteId}" & vbCrLf & vbCrLf &
                                              "Esta acción no se puede deshacer.",
-                                             MsgBoxStyle.YesNo + MsgBoxStyle.Critical + MsgBoxStyle.Question,
+                                             MsgBoxStyle.YesNo + MsgBoxStyle.Critical,
                                              Variables_Generales.Nombre_Empresa) = MsgBoxResult.Yes Then
 
                                         ' The old session is deleted before the new one is
@@ -451,8 +453,8 @@ Partial Public Class FrmVerificacion_Inventario
 
                 If dtPagina IsNot Nothing AndAlso dtPagina.Rows.Count > 0 Then
                     For Each rowDB As DataRow In dtPagina.Rows
-                        ' Verificar que Insumo e Inventario no son Nothing
-                        If rowDB("Insumo") IsNot Nothing AndAlso rowDB("Inventario") IsNot Nothing Then
+                        ' Verificar que Insumo no es Nothing e Inventario no es nulo
+                        If rowDB("Insumo") IsNot Nothing AndAlso Not IsDBNull(rowDB("Inventario")) Then
                             ' Asegurar que el inventario se convierta a Integer correctamente
                             Dim inventarioInsumo As Integer = CInt(rowDB("Inventario"))
                             Dim nombreInsumo As String = rowDB("Insumo").ToString().Trim()
@@ -501,7 +503,7 @@ Partial Public Class FrmVerificacion_Inventario
 
             ' Verificar que tenemos insumos para inventariar
             If insumosDetalle.Count = 0 Then
-                ' This is reached when every fetched row was skipped by the Nothing check.
+                ' This is reached when every fetched row was skipped by the null check.
                 MsgBox("No hay insumos válidos para inventariar", MsgBoxStyle.Critical + MsgBoxStyle.DefaultButton1, Variables_Generales.Nombre_Empresa)
                 RestaurarEstadoBotonGenerarLista()
                 Exit Sub
