@@ -135,6 +135,10 @@ Partial Public Class FrmVerificacion_Inventario
             Else
                 ' A value that is neither a JArray nor an already-built list ends the method with
                 ' no message shown.
+                _pageIndex = currentPage
+                _pageSize = currentPageSize
+                _totalItems = GetTotalItemsConFiltro()
+                LoadPageInventario(currentPage)
                 Return False
             End If
 
@@ -160,6 +164,10 @@ Partial Public Class FrmVerificacion_Inventario
                            MsgBoxStyle.Information, Variables_Generales.Nombre_Empresa)
                 End If
 
+                _pageIndex = currentPage
+                _pageSize = currentPageSize
+                _totalItems = GetTotalItemsConFiltro()
+                LoadPageInventario(currentPage)
                 Return False
             End If
 
@@ -609,8 +617,8 @@ Partial Public Class FrmVerificacion_Inventario
         ' Txt_Daños_Dia.
         Dim Insumo_Actual As String
         Dim Cantidad As Integer
-        Dim Costo_Insumo As Integer
-        Dim Total_Daños As Integer
+        Dim Costo_Insumo As Decimal
+        Dim Total_Daños As Decimal
 
         For Each fila As DataGridViewRow In Inventario.Rows
             If Not fila.IsNewRow Then
@@ -630,11 +638,11 @@ Partial Public Class FrmVerificacion_Inventario
                         Dim tablaCosto As DataTable = Fun_Cargar_Variable_Unica("Datos")
 
                         If tablaCosto IsNot Nothing AndAlso tablaCosto.Rows.Count > 0 Then
-                            ' Cost is held as an Integer, so "12.75" from Val is rounded to 13.
-                            Costo_Insumo = Val(tablaCosto.Rows(0)(0).ToString())
+                            ' Cost is held as a Decimal, so "12.75" from Val keeps its fraction.
+                            Costo_Insumo = CDec(Val(Convert.ToString(tablaCosto.Rows(0)(0), System.Globalization.CultureInfo.InvariantCulture)))
                         End If
 
-                        ' If this sum overflows Integer, the Catch drops that row's amount and the
+                        ' If this sum overflows Decimal, the Catch drops that row's amount and the
                         ' loop continues.
                         Total_Daños += Cantidad * Costo_Insumo
                     Catch ex As Exception
