@@ -80,7 +80,9 @@ Partial Public Class FrmVerificacion_Inventario
 
                     ' Determina el tipo de diferencia y la asigna a la columna correspondiente
                     If fila.Cells("Verificacion").Value IsNot Nothing AndAlso fila.Cells("Verificacion").Value.ToString() <> "" Then
-                        ' A zero difference writes neither column.
+                        ' Both columns are reset first; a zero difference leaves both at 0.
+                        fila.Cells("Dif-Entrada").Value = 0
+                        fila.Cells("Dif-Daño").Value = 0
                         If Diferencia > 0 Then
                             fila.Cells("Dif-Entrada").Value = Diferencia
                         ElseIf Diferencia < 0 Then
@@ -456,13 +458,16 @@ Partial Public Class FrmVerificacion_Inventario
                 Row_width = 245
             End If
 
+            Fuente.Dispose()
             Fuente = New Drawing.Font("Arial", 12, FontStyle.Bold)
             e.Graphics.DrawString("Reporte Inventario", Fuente, Brushes.Black, New RectangleF(0, Y, Row_width, Fuente.Height), formatoCentrado)
 
+            Fuente.Dispose()
             Fuente = New Drawing.Font("Arial", 10, FontStyle.Bold)
             Y += 30
 
             ' Inicio del detalle.
+            Fuente.Dispose()
             Fuente = New Drawing.Font("Arial", 10, FontStyle.Regular)
 
             ' HasMorePages is never set, so every row is drawn on a single page, 15 units apart,
@@ -484,12 +489,17 @@ Partial Public Class FrmVerificacion_Inventario
 
             ' Espacio para la firma.
             Y += 15
+            Fuente.Dispose()
             Fuente = New Drawing.Font("Arial", 10, FontStyle.Bold)
             e.Graphics.DrawString("Firma:", Fuente, Brushes.Black, 8, Y)
 
             Y += 15
+            Fuente.Dispose()
             Fuente = New Drawing.Font("Arial", 8, FontStyle.Regular)
             e.Graphics.DrawString("_", Fuente, Brushes.Black, 8, Y)
+            Fuente.Dispose()
+            formatoCentrado.Dispose()
+            formatoJustificado.Dispose()
 
         Catch ex As Exception
             ' Mostrar un mensaje en caso de error.
