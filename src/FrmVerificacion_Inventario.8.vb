@@ -261,7 +261,7 @@ Partial Public Class FrmVerificacion_Inventario
     ''' </summary>
     Private Function MostrarDialogoSeleccionSesion(sesiones As List(Of Dictionary(Of String, Object))) As String
         Try
-            Dim formSelect As New Form()
+            Using formSelect As New Form()
             formSelect.Text = "Seleccionar Sesión de Inventario"
             formSelect.Size = New Size(800, 500)
             formSelect.StartPosition = FormStartPosition.CenterParent
@@ -366,9 +366,9 @@ Partial Public Class FrmVerificacion_Inventario
             btnCancelar.Location = New Point(710, 420)
             btnCancelar.Size = New Size(80, 30)
 
-            formSelect.Controls.Add(dgvSesiones)
             formSelect.Controls.Add(btnSeleccionar)
             formSelect.Controls.Add(btnCancelar)
+            formSelect.Controls.Add(dgvSesiones)
             formSelect.AcceptButton = btnSeleccionar
             formSelect.CancelButton = btnCancelar
 
@@ -378,6 +378,7 @@ Partial Public Class FrmVerificacion_Inventario
             If formSelect.ShowDialog() = DialogResult.OK AndAlso dgvSesiones.SelectedRows.Count > 0 Then
                 Return dgvSesiones.SelectedRows(0).Cells("sesionId").Value.ToString()
             End If
+            End Using
 
         Catch ex As Exception
             ' Error silencioso
@@ -607,7 +608,7 @@ Partial Public Class FrmVerificacion_Inventario
                                                "• Todos los conteos realizados" & vbCrLf &
                                                "• Los resultados guardados" & vbCrLf & vbCrLf &
                                                "¿Deseas continuar?",
-                                               MsgBoxStyle.YesNo + MsgBoxStyle.Critical + MsgBoxStyle.Question,
+                                               MsgBoxStyle.YesNo + MsgBoxStyle.Critical,
                                                Variables_Generales.Nombre_Empresa)
 
         If resultado = MsgBoxResult.Yes Then
