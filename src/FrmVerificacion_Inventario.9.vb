@@ -39,11 +39,13 @@ Partial Public Class FrmVerificacion_Inventario
                         If Integer.TryParse(valorCelda.ToString(), valorVerificacion) Then
                             ' Counts are keyed by the trimmed Insumo name, so a later save for the
                             ' same name replaces the earlier one, and two names that differ only
-                            ' in outer spaces share one count. A cell left blank or holding
-                            ' non-integer text leaves any earlier saved value for that name in
-                            ' place.
+                            ' in outer spaces share one count. A cell holding non-integer text
+                            ' leaves any earlier saved value for that name in place; a cell the
+                            ' user emptied clears it, one never filled (Nothing) keeps it.
                             _valoresVerificacion(nombreInsumo) = valorVerificacion
                         End If
+                    ElseIf valorCelda IsNot Nothing Then
+                        _valoresVerificacion.Remove(row.Cells("Insumo").Value.ToString().Trim())
                     End If
                 End If
             Next

@@ -225,6 +225,25 @@ Public Class CatalogoTests
         Assert.Equal(2, frm.Inventario.Rows.Cast(Of DataGridViewRow).Count(Function(f) Not f.IsNewRow))
     End Sub
 
+    ' J30: un conteo borrado antes de cambiar de pagina (50 por pagina) no vuelve ni se confirma desde otra pagina.
+    <Fact>
+    Public Sub Conteo_borrado_no_se_confirma_desde_otra_pagina()
+        Preparar()
+        For i = 1 To 51
+            Consulta("Datos", $"INSERT INTO Insumos (Insumo, Inventario, Costo) VALUES ('I{i:00}', 10, 100)")
+        Next
+        Dim frm = Forma(New FrmVerificacion_Inventario())
+        Editar(frm.Inventario, 0, "Verificacion", "5")
+        Clic(frm, "BtnSiguienteInventario_Click")
+        Clic(frm, "BtnAnteriorInventario_Click")
+        Assert.Equal("5", Convert.ToString(frm.Inventario.Rows(0).Cells("Verificacion").Value))
+        ' Vaciada como la deja la grilla de .NET al borrar el texto (Mono no acepta "" en una celda con numero).
+        frm.Inventario.Rows(0).Cells("Verificacion").Value = DBNull.Value
+        Clic(frm, "BtnSiguienteInventario_Click")
+        frm.Confirmar.PerformClick()
+        Assert.Equal(10D, CDec(Valor("Datos", "SELECT Inventario FROM Insumos WHERE Insumo = 'I01'")))
+    End Sub
+
     ' J30: el conteo hecho en la pagina web (panel) se descarga del API a la columna Verificacion y se confirma.
     <Fact>
     Public Sub Conteo_del_panel_web_se_descarga_y_confirma()
