@@ -29,7 +29,7 @@ Partial Module Funciones
         Instruccion = "Select COUNT(Rol) as Rol FROM Usuarios WHERE Rol = 'Propietario'"
         Dim Resultado As DataTable = Fun_Cargar_Datos_Multiples("Datos")
 
-        If CDbl(Resultado.Rows(0)("Rol").ToString) >= 1 AndAlso Nombre_Pc <> "NX-DESARROLLO-01" AndAlso Not DirectBootV15 Then
+        If CDbl(Resultado.Rows(0)("Rol").ToString) >= 1 AndAlso Not DirectBootV15 Then
 
             'Inicia el programa con Login
             FrmLoginNew.ShowDialog()
@@ -39,8 +39,8 @@ Partial Module Funciones
             Instruccion = "SELECT * FROM Usuarios WHERE Activo = True"
             Usuario_Permisos = Fun_Cargar_Datos_Multiples("Datos")
 
+            If Usuario_Permisos.Rows.Count = 0 Then Usuario_Permisos.Rows.Add()
             For Desde_ = 6 To Usuario_Permisos.Columns.Count - 2
-                Usuario_Permisos.Rows.Add()
                 Usuario_Permisos.Rows(0).Item(Desde_) = "Si"
             Next
 
@@ -151,8 +151,9 @@ Partial Module Funciones
                 If Cantidad_Mesas <= 0 Then
                     Dim mesasMin As Integer = If(Modo_Instalador = "AM", 3, 21)
                     Cantidad_Mesas = mesasMin
-                    Dim cmd As New OleDbCommand("UPDATE Configuracion SET Cantidad_Mesas = " & CStr(mesasMin), Conexion_Datos)
-                    cmd.ExecuteNonQuery()
+                    Using cmd As New OleDbCommand("UPDATE Configuracion SET Cantidad_Mesas = " & CStr(mesasMin), Conexion_Datos)
+                        cmd.ExecuteNonQuery()
+                    End Using
                 End If
                 ' AM → 3 precios
                 If Modo_Instalador = "AM" Then
