@@ -954,6 +954,7 @@ Partial Module Funciones
 
                 ' Leaving here keeps the CREATE below for the case where the loop found no
                 ' Verificacion_Inventario.
+                Conexion_Configuracion.Close()
                 Exit Sub
             End If
 
@@ -973,6 +974,7 @@ Partial Module Funciones
         Instruccion += "Numero SMALLINT,"
         Instruccion += "Usuario TEXT(255) WITH COMP)"
         Fun_Ejecutar_Consulta("Registros")
+        Conexion_Configuracion.Close()
 
     End Sub
 
