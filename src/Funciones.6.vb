@@ -148,6 +148,9 @@ Partial Module Funciones
                 Dim Numero_Orden As String = lista.Value.No_ID_Arqueos
                 Cargar_Arqueo_Online(Numero_Orden)
             Next
+            ' The sales and credits import from the auxiliary database runs once for the whole
+            ' batch of imported counts.
+            Agregar_Ventas()
         End If
 
     End Sub
@@ -174,7 +177,7 @@ Partial Module Funciones
                     ' The new local ID is one above the current maximum, so a table whose highest
                     ' ID is 41 gets 42. It is read again for every record, so records in one batch
                     ' get consecutive IDs.
-                    ID = CDbl(Fun_Cargar_Variable_Unica("Registros").Rows(0).Item(0).ToString) + 1
+                    ID = Val(Fun_Cargar_Variable_Unica("Registros").Rows(0).Item(0).ToString) + 1
 
                     Instruccion = "INSERT INTO Arqueo (ID, FECHA, SALDO_INICIAL, INGRESOS, EGRESOS, SALDO, DIFERENCIA, USUARIO, HORA, CAJA"
                     Instruccion = Instruccion & ")"
@@ -186,9 +189,6 @@ Partial Module Funciones
                     ' The online entry and its index are removed after the local insert, so the
                     ' next load does not bring the same count in again.
                     Eliminar_Arqueo_Online(ID_Dato)
-                    ' Each imported count triggers a sales and credits import from the auxiliary
-                    ' database.
-                    Agregar_Ventas()
                 End With
             Next
         End If
@@ -232,7 +232,7 @@ Partial Module Funciones
         Dim DGV As New DataGridView
         Dim miComando As New OleDbCommand
         Dim Tabla_Auxiliar As New DataTable
-        Dim Fecha_Inicio As String = "12/09/2024"
+        Dim Fecha_Inicio As String = Now.ToShortDateString
 
         Instruccion = "SELECT * From Ingresos "
         Instruccion = Instruccion & " WHERE  Fecha = @FechaInicio "
@@ -349,6 +349,7 @@ Partial Module Funciones
         Comando.Dispose()
         adaptador.Dispose()
         Tabla_Auxiliar.Dispose()
+        Conexion_Registros_Auxiliar.Close()
 
     End Sub
 
