@@ -232,12 +232,11 @@ Partial Module Funciones
     Private Function EsErrorDuplicado(ex As OleDbException) As Boolean
         If ex Is Nothing Then Return False
         ' The message is lowercased and matched in Spanish or English. Either text match or one of
-        ' the three error codes counts as an already-existing object.
+        ' the two error codes counts as an already-existing object.
         Dim msg As String = If(ex.Message, "").ToLower()
         Return msg.Contains("ya existe") OrElse
                msg.Contains("already exists") OrElse
                ex.ErrorCode = &H80040E23 OrElse
-               ex.ErrorCode = &H80040E14 OrElse
                ex.ErrorCode = &H80040E17
     End Function
 
@@ -452,14 +451,15 @@ Partial Module Funciones
 
 
     ''' <summary>
-    ''' Unlike Fun_Boton_Enter, Enter is not marked handled here. TAB is sent even when Foco is
-    ''' given.
+    ''' Unlike Fun_Boton_Enter, Enter is not marked handled here. TAB is sent only when Foco is
+    ''' not given.
     ''' </summary>
     Public Sub Fun_Cmb_Enter(sender As Object, e As KeyEventArgs, Optional Foco As Object = Nothing)
 
         If e.KeyCode = Keys.Enter Then
-            SendKeys.Send("{TAB}")
-            If IsNothing(Foco) = False Then
+            If IsNothing(Foco) Then
+                SendKeys.Send("{TAB}")
+            Else
                 Foco.focus()
             End If
         End If
@@ -538,6 +538,8 @@ Partial Module Funciones
             Catch ex As Exception
                 MsgBox("Estas ingresando un valor no valido", vbCritical, Nombre_Empresa)
             End Try
+        Else
+            RemoveHandler e.Control.KeyPress, AddressOf Fun_Solo_Numeros
         End If
     End Sub
 
