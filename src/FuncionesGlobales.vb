@@ -69,7 +69,7 @@ Partial Module Funciones
                     ' An empty or missing URL never clears the current logo. A URL that differs
                     ' only in letter case counts as unchanged.
                     If Not String.IsNullOrEmpty(nuevoLogoUrl) AndAlso Not nuevoLogoUrl = logoUrl_Local Then
-                        Dim imagenLogo As System.Drawing.Image = Await ImageDownloadService.DescargarImagenAsync(nuevoLogoUrl)
+                        Using imagenLogo As System.Drawing.Image = Await ImageDownloadService.DescargarImagenAsync(nuevoLogoUrl)
                         If imagenLogo IsNot Nothing Then
                             ' The file name is fixed, so each new logo overwrites the previous
                             ' one.
@@ -81,6 +81,7 @@ Partial Module Funciones
                             ConfigurationService.Instance.SetConfigValue("Logo_URL", nuevoLogoUrl, "String", "URL del logo del negocio")
                             ConfigurationService.Instance.SetConfigValue("Logo_RutaLocal", ruta, "String", "Ruta local del logo del negocio")
                         End If
+                        End Using
                     End If
 
                     ' --- Fondo ---
@@ -90,7 +91,7 @@ Partial Module Funciones
                     End If
                     Dim fondoUrl_Local As String = ConfigurationService.Instance.GetConfigValue("Fondo_URL", "")
                     If Not String.IsNullOrEmpty(nuevoFondoUrl) AndAlso Not nuevoFondoUrl = fondoUrl_Local Then
-                        Dim imagenFondo As System.Drawing.Image = Await ImageDownloadService.DescargarImagenAsync(nuevoFondoUrl)
+                        Using imagenFondo As System.Drawing.Image = Await ImageDownloadService.DescargarImagenAsync(nuevoFondoUrl)
                         If imagenFondo IsNot Nothing Then
                             Dim ruta As String = System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "CallaviaDigital", "fondo_negocio.jpg")
                             System.IO.Directory.CreateDirectory(System.IO.Path.GetDirectoryName(ruta))
@@ -99,6 +100,7 @@ Partial Module Funciones
                             ConfigurationService.Instance.SetConfigValue("Fondo_URL", nuevoFondoUrl, "String", "URL del fondo del negocio")
                             ConfigurationService.Instance.SetConfigValue("Fondo_RutaLocal", ruta, "String", "Ruta local del fondo del negocio")
                         End If
+                        End Using
                     End If
 
                     ' --- Webhook token: web_token ahora autoritativo del Panel.
