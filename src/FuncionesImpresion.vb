@@ -27,6 +27,11 @@ Public Module FuncionesImpresion
     Private _printTitle As String = "Callavia Desktop"
 
     ''' <summary>
+    ''' Índice de la siguiente línea a imprimir
+    ''' </summary>
+    Private _printLineIndex As Integer = 0
+
+    ''' <summary>
     ''' Verifica si la impresora está disponible de manera robusta
     ''' </summary>
     ''' <param name="nombreImpresora">Nombre de la impresora a verificar (opcional, usa la predeterminada si no se proporciona)</param>
@@ -212,6 +217,7 @@ Public Module FuncionesImpresion
             ' only one text can be pending at a time.
             _printContent = content
             _printTitle = title
+            _printLineIndex = 0
             _printDocument.DocumentName = title
 
             Dim dialog As New PrintDialog()
@@ -377,8 +383,7 @@ Public Module FuncionesImpresion
     Private Sub PrintDocument_PrintPage(sender As Object, e As Printing.PrintPageEventArgs)
         AjustarEscalaHoja(sender, e)
         Try
-            Dim font As New Font("Courier New", 10)
-            Dim brush As New SolidBrush(Color.Black)
+            Using font As New Font("Courier New", 10), brush As New SolidBrush(Color.Black)
 
             Dim lineHeight As Single = font.Height
             Dim yPos As Single = e.MarginBounds.Top
@@ -386,17 +391,20 @@ Public Module FuncionesImpresion
 
             Dim lines As String() = _printContent.Split(Environment.NewLine)
 
-            For Each line As String In lines
+            While _printLineIndex < lines.Length
                 If yPos + lineHeight > e.MarginBounds.Bottom Then
                     e.HasMorePages = True
                     Exit Sub
                 End If
 
-                e.Graphics.DrawString(line, font, brush, xPos, yPos)
+                e.Graphics.DrawString(lines(_printLineIndex), font, brush, xPos, yPos)
                 yPos += lineHeight
-            Next
+                _printLineIndex += 1
+            End While
 
+            _printLineIndex = 0
             e.HasMorePages = False
+            End Using
         Catch ex As Exception
             ' Silencioso
         End Try
