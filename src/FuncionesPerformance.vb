@@ -128,7 +128,10 @@ Module FuncionesPerformance
             End If
 
             ' Prueba 3: Verificar que la función de prueba de performance esté disponible
-            ProbarPerformanceOptimizacion("", DateTime.Now, DateTime.Now, "Credito", "", 1000, False)
+            Dim resultadoPerformance = ProbarPerformanceOptimizacion("", DateTime.Now, DateTime.Now, "Credito", "", 1000, False)
+            If Not CBool(resultadoPerformance("Exitoso")) Then
+                Throw New Exception($"{resultadoPerformance("Mensaje")}: {resultadoPerformance("Error")}")
+            End If
             Console.WriteLine("✅ ProbarPerformanceOptimizacion - DISPONIBLE")
 
             Console.WriteLine($"🎉 TODAS LAS FUNCIONES ESTÁN DISPONIBLES CORRECTAMENTE - {modulo}")
