@@ -104,7 +104,7 @@ Module FuncionesRefactorizadas
 
         Try
             Dim vector As Object = New Object()
-            Dim totalAbonos As String = 0
+            Dim totalAbonos As Decimal = 0
             Dim consultasOriginal = 0
 
             If estado <> "Todas" Then
@@ -135,13 +135,13 @@ Module FuncionesRefactorizadas
                     ' CARGAR VECTOR
                     vector = Funciones.Fun_Cargar_Vector("Registros", 1)
                     consultasOriginal += 1  ' CONTEO POR CADA CONSULTA DE CRÉDITOS
-                    totalAbonos += vector(0)
+                    If Not IsDBNull(vector(0)) Then totalAbonos += Convert.ToDecimal(vector(0))
                 Next
 
             Else
                 ' INSTRUCCIONES PRIMER SELECT
                 Instruccion = "Select SUM(Total) FROM Creditos  "
-                Instruccion &= " WHERE  Estado='Abono' OR Estado='Abono-Transferencia' "
+                Instruccion &= " WHERE  (Estado='Abono' OR Estado='Abono-Transferencia') "
                 If cliente <> "" Then
                     Instruccion &= " AND Cliente='" & Replace(cliente, "'", "''") & "'"
                 End If
@@ -228,7 +228,9 @@ Module FuncionesRefactorizadas
         comparacion.Add("ReduccionConsultas", reduccionConsultas)
 
         ' VERIFICAR INTEGRIDAD DE RESULTADOS
-        Dim resultadosCoinciden As Boolean = (resultadoRefactorizado("TotalAbonos") = resultadoOriginal("TotalAbonos"))
+        Dim resultadosCoinciden As Boolean = Convert.ToBoolean(resultadoRefactorizado("Exitoso")) AndAlso
+                                             Convert.ToBoolean(resultadoOriginal("Exitoso")) AndAlso
+                                             (resultadoRefactorizado("TotalAbonos") = resultadoOriginal("TotalAbonos"))
         comparacion.Add("ResultadosCoinciden", resultadosCoinciden)
 
         ' RECOMENDACIÓN DE USO
@@ -332,10 +334,13 @@ Module FuncionesRefactorizadas
         reporte.Add("Optimizada_TiempoMs", tiempoFinOptimizado.TotalMilliseconds)
         reporte.Add("Original_TiempoMs", tiempoFinOriginal.TotalMilliseconds)
         reporte.Add("MejoraTiempoPorcentaje", mejoraTiempoPorcentaje)
-        reporte.Add("ResultadosCoinciden", resultadoOptimizado("TotalAbonos") = resultadoOriginal("TotalAbonos"))
+        Dim resultadosCoinciden As Boolean = Convert.ToBoolean(resultadoOptimizado("Exitoso")) AndAlso
+                                             Convert.ToBoolean(resultadoOriginal("Exitoso")) AndAlso
+                                             (resultadoOptimizado("TotalAbonos") = resultadoOriginal("TotalAbonos"))
+        reporte.Add("ResultadosCoinciden", resultadosCoinciden)
 
         ' DETERMINAR SI LA OPTIMIZACIÓN FUNCIONÓ
-        Dim optimizacionExitosa As Boolean = (resultadoOptimizado("TotalAbonos") = resultadoOriginal("TotalAbonos")) AndAlso
+        Dim optimizacionExitosa As Boolean = resultadosCoinciden AndAlso
                                             mejoraTiempoPorcentaje > 0
         reporte.Add("OptimizacionExitosa", optimizacionExitosa)
         reporte.Add("FechaComparacion", DateTime.Now)
@@ -372,7 +377,9 @@ Module FuncionesRefactorizadas
         Console.WriteLine($"Función Original - Tiempo: {tiempoFinOriginal.TotalMilliseconds}ms")
 
         ' VERIFICAR SI RESULTADOS SON IGUALES
-        Dim resultadosIguales As Boolean = (resultadoOptimizado("TotalAbonos") = resultadoOriginal("TotalAbonos"))
+        Dim resultadosIguales As Boolean = Convert.ToBoolean(resultadoOptimizado("Exitoso")) AndAlso
+                                           Convert.ToBoolean(resultadoOriginal("Exitoso")) AndAlso
+                                           (resultadoOptimizado("TotalAbonos") = resultadoOriginal("TotalAbonos"))
         Console.WriteLine($"Resultados Coinciden: {resultadosIguales}")
         Console.WriteLine($"Estado de Optimización: {If(resultadosIguales, "✅ CORRECTO", "❌ REVISAR")}")
 
