@@ -483,6 +483,8 @@ Public Class FrmGestion_CategoriasV15
             _itemsTodos = LeerCategoriasLocal(_rolActivo)
         Catch ex As Exception
             _itemsTodos = New List(Of CategoriaItem)()
+            MessageBox.Show(String.Format("Error cargando: {0}", ex.Message),
+                            "Categorias V1.5", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
         RecargarGridYTotal()
     End Sub
