@@ -118,9 +118,9 @@ Public NotInheritable Class GruposConteoSyncService
             selCmd.Parameters.AddWithValue("@id", g.Id)
             rolLocal = selCmd.ExecuteScalar()
         End Using
-        ' No row comes back as Nothing, so only an existing row with a non-null rol reaches the
-        ' update or collision branch. Everything else goes to the INSERT.
-        If rolLocal IsNot Nothing AndAlso Not IsDBNull(rolLocal) Then
+        ' No row comes back as Nothing, so any existing row, even one with a null rol, reaches the
+        ' update or collision branch. Only a missing row goes to the INSERT.
+        If rolLocal IsNot Nothing Then
             ' The comparison ignores case, so a local rol of "Grupo" is also treated as a group
             ' and updated.
             If String.Equals(Convert.ToString(rolLocal), "grupo",
