@@ -15,10 +15,11 @@ Namespace Infrastructure.Services
         Private ReadOnly _dbService As DatabaseConnectionService
         Private ReadOnly _isInitialized As Boolean
         ''' <summary>
-        ''' Shared by all instances. It skips table creation while another call is already creating
-        ''' it.
+        ''' Shared by all instances. It marks that a call is creating the table; callers wait on
+        ''' _tableLock until that call ends.
         ''' </summary>
         Private Shared _isCreatingTable As Boolean = False
+        Private Shared ReadOnly _tableLock As New Object()
 
         ''' <summary>
         ''' The constructor never throws. If resolving the service fails, IsAvailable is False and
@@ -49,6 +50,7 @@ Namespace Infrastructure.Services
         ''' </summary>
         Private Sub InitializeErrorTable()
             ' Proteger contra inicialización concurrente
+            SyncLock _tableLock
             If _isCreatingTable Then Return
 
             Try
@@ -108,6 +110,7 @@ Namespace Infrastructure.Services
                 ' later ones.
                 _isCreatingTable = False
             End Try
+            End SyncLock
         End Sub
 
         Private Sub HandleTableCreationError(errorMessage As String)
@@ -161,8 +164,7 @@ Namespace Infrastructure.Services
             Optional innerException As Exception = Nothing,
             Optional taskId As String = "") As Long Implements IErrorLogger.LogError
 
-            ' A Nothing message or stackTrace makes .Length throw inside this Try. The call then
-            ' returns -1 with no row inserted.
+            ' A Nothing message or stackTrace is stored as an empty string.
             Try
                 If Not _isInitialized OrElse _dbService Is Nothing Then
                     ' Sin acceso a la base de datos no se puede registrar
@@ -170,10 +172,10 @@ Namespace Infrastructure.Services
                 End If
 
                 ' Truncar mensajes muy largos
-                Dim safeMessage As String = If(message.Length > 10000, message.Substring(0, 10000) & "...", message)
+                Dim safeMessage As String = If(message Is Nothing, "", If(message.Length > 10000, message.Substring(0, 10000) & "...", message))
                 ' At most 10,000 characters plus "...". For example, a 12,000-character trace is
                 ' stored as 10,003 characters.
-                Dim safeStackTrace As String = If(stackTrace.Length > 10000, stackTrace.Substring(0, 10000) & "...", stackTrace)
+                Dim safeStackTrace As String = If(stackTrace Is Nothing, "", If(stackTrace.Length > 10000, stackTrace.Substring(0, 10000) & "...", stackTrace))
                 Dim safeInnerException As String = ""
 
                 If innerException IsNot Nothing Then
