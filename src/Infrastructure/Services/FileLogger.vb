@@ -14,10 +14,9 @@ Namespace Infrastructure.Services
         Private ReadOnly _formName As String
         Private ReadOnly _logDirectory As String
         ''' <summary>
-        ''' Per-instance lock: it serializes writes from this logger only, not from other instances
-        ''' writing the same file.
+        ''' Shared lock: it serializes writes from every instance writing the same file.
         ''' </summary>
-        Private ReadOnly _lockObject As New Object
+        Private Shared ReadOnly _lockObject As New Object
 
         Public Sub New(formName As String)
             _formName = formName
