@@ -1206,6 +1206,7 @@ Public Class FrmVerificacionInventarioV15
                                 "Inventario - descarga panel", MessageBoxButtons.OK, MessageBoxIcon.Information)
             End If
         Catch
+            Throw
         End Try
     End Sub
 

@@ -169,7 +169,7 @@ Public Class InventarioDescargaListener
             Try
                 RaiseEvent DescargaRecibida(insumos)
             Catch ex As Exception
-                ' silent
+                Throw
             End Try
 
             res.StatusCode = 200
