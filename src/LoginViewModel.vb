@@ -31,7 +31,7 @@ Public Class LoginViewModel
             Return _username
         End Get
         Set(value As String)
-            If _username <> value Then
+            If Not String.Equals(_username, value) Then
                 _username = value
                 OnPropertyChanged(NameOf(Username))
                 ClearError()
@@ -47,7 +47,7 @@ Public Class LoginViewModel
             Return _password
         End Get
         Set(value As String)
-            If _password <> value Then
+            If Not String.Equals(_password, value) Then
                 _password = value
                 OnPropertyChanged(NameOf(Password))
                 ClearError()
@@ -217,7 +217,7 @@ Public Class LoginViewModel
     ''' </summary>
     Private Function AuthenticateUser(username As String, password As String) As Boolean
         Try
-            If username.ToLower() = "admin" AndAlso password = "admin" Then
+            If username.ToLower() = "admin" AndAlso String.Equals(password, "admin", StringComparison.Ordinal) Then
                 Return True
             End If
             Return False
