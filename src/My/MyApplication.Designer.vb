@@ -8,7 +8,7 @@ Namespace My
 
         Private Const PROCESS_PER_MONITOR_DPI_AWARE As Integer = 2
         Private Declare Function SetProcessDpiAwarenessContext Lib "user32.dll" (ByVal value As IntPtr) As Boolean
-        Private Declare Function SetProcessDpiAwareness Lib "user32.dll" (ByVal value As Integer) As Integer
+        Private Declare Function SetProcessDpiAwareness Lib "shcore.dll" (ByVal value As Integer) As Integer
         Private Shared ReadOnly DPI_AWARENESS_CONTEXT_PER_MONITOR_AWARE_V2 As IntPtr = New IntPtr(-4)
 
         Private Sub MyApplication_Startup(sender As Object, e As Microsoft.VisualBasic.ApplicationServices.StartupEventArgs) Handles Me.Startup
