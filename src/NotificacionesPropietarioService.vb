@@ -51,6 +51,7 @@ Public Module NotificacionesPropietarioService
 
             DetectarArqueosRepetidos(svc, dt, diasAtras)
         Catch ex As Exception
+            dt.Rows.Add(String.Empty, "Error", "No se pudieron obtener las alertas", ex.Message)
         End Try
 
         Try
