@@ -158,12 +158,13 @@ Public Class NxComboBoxLegible
                                           e.Bounds.Width - 8,
                                           e.Bounds.Height - 2)
 
-                Dim sf As New StringFormat With {
+                Using sf As New StringFormat With {
                     .LineAlignment = StringAlignment.Center,
                     .Alignment = StringAlignment.Near
                 }
 
-                e.Graphics.DrawString(texto, Font, br, rect, sf)
+                    e.Graphics.DrawString(texto, Font, br, rect, sf)
+                End Using
             End Using
         End If
 
