@@ -49,8 +49,9 @@ Public Class OptimizedApiClient
 
     Public Sub SetTimeout(ByVal timeout As Integer) Implements IApiService.SetTimeout
         _timeout = timeout
-        ' HttpClient rejects a Timeout change after its first request has been sent.
-        _httpClient.Timeout = TimeSpan.FromMilliseconds(timeout)
+        ' HttpClient rejects a Timeout change after its first request has been sent, so a new
+        ' client carries the new value.
+        _httpClient = New HttpClient() With {.Timeout = TimeSpan.FromMilliseconds(timeout)}
     End Sub
 
     Public Sub SetDefaultHeaders(ByVal headers As Dictionary(Of String, String)) Implements IApiService.SetDefaultHeaders
@@ -128,8 +129,9 @@ Public Class OptimizedApiClient
     Public Async Function CheckConnectivityAsync() As Task(Of Boolean) Implements IApiService.CheckConnectivityAsync
         Try
             If String.IsNullOrEmpty(_baseUrl) Then Return False
-            ' This goes through GetAsync, so a cached /health body counts as reachable without
-            ' contacting the server. Any non-empty body returns True, whatever the status code.
+            ' Any cached /health body is dropped first, so GetAsync contacts the server.
+            ' Any non-empty body returns True, whatever the status code.
+            _cache.Remove($"GET_{BuildFullUrl("/health")}")
             Dim result = Await GetAsync("/health")
             Return Not String.IsNullOrEmpty(result)
         Catch
@@ -139,10 +141,10 @@ Public Class OptimizedApiClient
 
     Public Async Function GetAsync(ByVal endpoint As String, Optional ByVal headers As Dictionary(Of String, String) = Nothing) As Task(Of String) Implements IApiService.GetAsync
         Try
-            Dim cacheKey As String = $"GET_{endpoint}"
+            Dim cacheKey As String = $"GET_{BuildFullUrl(endpoint)}"
 
             ' A cache hit returns before the status is touched, so GetLastRequestStatus still
-            ' describes the previous request. The key holds only the endpoint, so calls with
+            ' describes the previous request. The key holds only the full URL, so calls with
             ' different headers share one entry.
             If _cache.ContainsKey(cacheKey) AndAlso Not _cache(cacheKey).IsExpired() Then
                 Return _cache(cacheKey).Data
@@ -160,10 +162,12 @@ Public Class OptimizedApiClient
             _lastRequestStatus = $"GET completado: {response.StatusCode}"
             Dim content As String = Await response.Content.ReadAsStringAsync()
 
-            ' Every response is stored, whatever its status code. An entry written at 10:00 local
+            ' Only successful responses are stored. An entry written at 10:00 local
             ' time is served until 10:05, and it stays in the dictionary until it is overwritten
             ' or ClearCache runs.
-            _cache(cacheKey) = New CacheItem(content, DateTime.Now.AddMinutes(5))
+            If response.IsSuccessStatusCode Then
+                _cache(cacheKey) = New CacheItem(content, DateTime.Now.AddMinutes(5))
+            End If
 
             Return content
         Catch ex As Exception
