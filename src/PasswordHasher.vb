@@ -1,4 +1,4 @@
-Option Compare Text
+Option Compare Binary
 
 Imports System.Security.Cryptography
 Imports System.Text
