@@ -52,8 +52,8 @@ Public Class PerformanceService
             End If
             
             _metrics(operationName).StartTime = DateTime.Now
-            ' One stopwatch serves every operation. Restart resets it, so a later Duration counts
-            ' from the most recent StartMonitoring of any name, not just this one.
+            ' One stopwatch serves every operation. Duration is measured from this name's own
+            ' StartTime, so starting another name does not change it.
             _stopwatch.Restart()
             
         Catch ex As Exception
@@ -72,7 +72,7 @@ Public Class PerformanceService
             If _metrics.ContainsKey(operationName) Then
                 Dim metric = _metrics(operationName)
                 metric.EndTime = DateTime.Now
-                metric.Duration = _stopwatch.ElapsedMilliseconds
+                metric.Duration = CLng((metric.EndTime - metric.StartTime).TotalMilliseconds)
                 metric.ExecutionCount += 1
                 metric.TotalDuration += metric.Duration
                 ' Long divided by Integer with "/" gives a Double, so nothing is truncated. For
