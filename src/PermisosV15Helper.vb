@@ -34,6 +34,7 @@ Public Module PermisosV15Helper
         If String.IsNullOrWhiteSpace(codigo) Then Return True ' no hay codigo = sin restriccion
 
         Dim rolMinimo = ResolverRolMinimo(codigo)
+        If String.IsNullOrWhiteSpace(rolMinimo) OrElse Not _jerarquiaRol.ContainsKey(rolMinimo.Trim()) Then rolMinimo = "Admin"
         Dim rolActual = ResolverRolUsuarioActual()
         Dim nivelMinimo = NivelDeRol(rolMinimo)
         Dim nivelActual = NivelDeRol(rolActual)
@@ -119,8 +120,8 @@ Public Module PermisosV15Helper
     Private Function NivelDeRol(rol As String) As Integer
         If String.IsNullOrWhiteSpace(rol) Then Return 0
         Dim nivel As Integer
-        ' Both sides go through this lookup. An unknown user role ranks 0, and so does an
-        ' unrecognized rol_minimo text, which every user then meets.
+        ' Both sides go through this lookup. An unknown user role ranks 0; an empty or
+        ' unrecognized rol_minimo text is replaced by "Admin" before it gets here.
         If _jerarquiaRol.TryGetValue(rol.Trim(), nivel) Then Return nivel
         Return 0 ' rol desconocido = minimo poder
     End Function
