@@ -2,7 +2,7 @@ Partial Public Class PermissionCategoryCard
     Inherits System.Windows.Forms.UserControl
 
     ' Controles UI
-    Private pnlCategoryCard As System.Windows.Forms.Panel
+    Private WithEvents pnlCategoryCard As System.Windows.Forms.Panel
     Private lblIcon As System.Windows.Forms.Label
     Private lblCategoryName As System.Windows.Forms.Label
     Private lblPermissionCount As System.Windows.Forms.Label

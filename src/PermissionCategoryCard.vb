@@ -143,6 +143,16 @@ Partial Public Class PermissionCategoryCard
         End Try
     End Sub
 
+    Private Sub PnlCategoryCard_MouseEnter(sender As Object, e As EventArgs) Handles pnlCategoryCard.MouseEnter
+        If Not _isEnabled Then
+            pnlCategoryCard.BackColor = Color.FromArgb(245, 245, 245)  ' Ligera variación al pasar el mouse
+        End If
+    End Sub
+
+    Private Sub PnlCategoryCard_MouseLeave(sender As Object, e As EventArgs) Handles pnlCategoryCard.MouseLeave
+        UpdateVisuals()  ' Restaurar al estado correcto
+    End Sub
+
     Protected Overrides Sub OnMouseEnter(e As EventArgs)
         MyBase.OnMouseEnter(e)
         ' Enabled cards keep their background while hovered, and mouse leave repaints from the
