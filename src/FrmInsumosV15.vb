@@ -868,7 +868,12 @@ Public Class FrmInsumosV15
                 ' On SQLite the assignments are recetas, costed by RecipeService.
                 Dim recetas As New RecipeService(DirectCast(DataService, SQLiteV15DataService).ConnectionString)
                 For Each fila As DataRow In DataService.ExecuteQuery("SELECT id FROM productos WHERE inventario_directo = 0").Rows
-                    recetas.UpdateProductCost(CLng(fila("id")))
+                    ' A product whose cost fails is logged and the others are still recalculated.
+                    Try
+                        recetas.UpdateProductCost(CLng(fila("id")))
+                    Catch exProducto As Exception
+                        _logger?.LogError("DespuesDeGuardarExitoso recalculo costos", exProducto)
+                    End Try
                 Next
             Else
                 DataService.ExecuteNonQuery(sqlRecalcularCosto)

@@ -122,7 +122,7 @@ Public Class RecipeService
     End Function
 
     Public Sub UpdateProductCost(productoId As Long)
-        ' Any failure is swallowed, and productos.costo keeps its previous value.
+        ' On any failure productos.costo keeps its previous value and the error goes to the caller.
         Try
             Dim costo = CalculateCost(productoId)
             Using conn As New SQLiteConnection(_connectionString)
@@ -134,7 +134,7 @@ Public Class RecipeService
                 End Using
             End Using
         Catch ex As Exception
-            ' Silent fail
+            Throw
         End Try
     End Sub
 
