@@ -163,6 +163,9 @@ Public Class LocalConfigurationService
             If IO.File.Exists(_configPath) Then
                 Dim json = IO.File.ReadAllText(_configPath, System.Text.Encoding.UTF8)
                 _config = JsonSerializer.Deserialize(Of Dictionary(Of String, Object))(json)
+                For Each key In New List(Of String)(_config.Keys)
+                    _config(key) = FromJsonElement(_config(key))
+                Next
             Else
                 _config = New Dictionary(Of String, Object)()
                 CreateDefaultConfig()
@@ -172,6 +175,28 @@ Public Class LocalConfigurationService
             CreateDefaultConfig()
         End Try
     End Sub
+
+    Private Shared Function FromJsonElement(value As Object) As Object
+        If Not TypeOf value Is JsonElement Then Return value
+        Dim element = DirectCast(value, JsonElement)
+        Select Case element.ValueKind
+            Case JsonValueKind.String
+                Return element.GetString()
+            Case JsonValueKind.True
+                Return True
+            Case JsonValueKind.False
+                Return False
+            Case JsonValueKind.Null
+                Return Nothing
+            Case JsonValueKind.Number
+                Dim intValue As Integer
+                If element.TryGetInt32(intValue) Then Return intValue
+                Dim longValue As Long
+                If element.TryGetInt64(longValue) Then Return longValue
+                Return element.GetDouble()
+        End Select
+        Return value
+    End Function
 
     ''' <summary>
     ''' A failed write is ignored; the values in memory stay as they are.
