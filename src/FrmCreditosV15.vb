@@ -830,16 +830,7 @@ Public Class FrmCreditosV15
             LimpiarFormAbono()
             RecargarHistorial()
             LoadPage(_pageIndex)
-            ' The client is reselected by ClienteId, not by row position, because the reload can
-            ' reorder or filter the list. If the client no longer matches the filter (e.g. "Con
-            ' deuda" after paying in full), no row is reselected.
-            For Each row As DataGridViewRow In ListaItems.Rows
-                If row.Index >= 0 AndAlso row.Index < _clientes.Count AndAlso _clientes(row.Index).ClienteId = clienteId Then
-                    row.Selected = True
-                    CargarDatosDesdeFila(row)
-                    Exit For
-                End If
-            Next
+            ReseleccionarCliente(clienteId)
         Catch ex As ArgumentException
             MessageBox.Show(ex.Message, "Creditos V1.5", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         Catch ex As InvalidOperationException
@@ -931,19 +922,26 @@ Public Class FrmCreditosV15
             Dim idCli = _clienteSeleccionado.ClienteId
             RecargarHistorial()
             LoadPage(_pageIndex)
-            For Each row As DataGridViewRow In ListaItems.Rows
-                If row.Index >= 0 AndAlso row.Index < _clientes.Count AndAlso _clientes(row.Index).ClienteId = idCli Then
-                    row.Selected = True
-                    CargarDatosDesdeFila(row)
-                    Exit For
-                End If
-            Next
+            ReseleccionarCliente(idCli)
         Catch ex As ArgumentException
             MessageBox.Show(ex.Message, "Creditos V1.5", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         Catch ex As Exception
             If _logger IsNot Nothing Then _logger.LogError("BtnAnularAbono_Click", ex, Nothing)
             MessageBox.Show("Error al anular abono: " & ex.Message, "Creditos V1.5", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
+    End Sub
+
+    ' The client is reselected by ClienteId, not by row position, because the reload can
+    ' reorder or filter the list. If the client no longer matches the filter (e.g. "Con
+    ' deuda" after paying in full), no row is reselected.
+    Private Sub ReseleccionarCliente(clienteId As Integer)
+        For Each row As DataGridViewRow In ListaItems.Rows
+            If row.Index >= 0 AndAlso row.Index < _clientes.Count AndAlso _clientes(row.Index).ClienteId = clienteId Then
+                row.Selected = True
+                CargarDatosDesdeFila(row)
+                Exit For
+            End If
+        Next
     End Sub
 
     ''' <summary>
@@ -979,13 +977,7 @@ Public Class FrmCreditosV15
             Dim idCli = _clienteSeleccionado.ClienteId
             RecargarHistorial()
             LoadPage(_pageIndex)
-            For Each row As DataGridViewRow In ListaItems.Rows
-                If row.Index >= 0 AndAlso row.Index < _clientes.Count AndAlso _clientes(row.Index).ClienteId = idCli Then
-                    row.Selected = True
-                    CargarDatosDesdeFila(row)
-                    Exit For
-                End If
-            Next
+            ReseleccionarCliente(idCli)
         Catch ex As Exception
             If _logger IsNot Nothing Then _logger.LogError("BtnActivarAbono_Click", ex, Nothing)
             MessageBox.Show("Error al reactivar abono: " & ex.Message, "Creditos V1.5", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -1308,13 +1300,7 @@ Public Class FrmCreditosV15
             ' se actualice (la factura ya no cuenta como credito activo).
             Dim idCli = _clienteSeleccionado.ClienteId
             LoadPage(_pageIndex)
-            For Each row As DataGridViewRow In ListaItems.Rows
-                If row.Index >= 0 AndAlso row.Index < _clientes.Count AndAlso _clientes(row.Index).ClienteId = idCli Then
-                    row.Selected = True
-                    CargarDatosDesdeFila(row)
-                    Exit For
-                End If
-            Next
+            ReseleccionarCliente(idCli)
         Catch ex As Exception
             If _logger IsNot Nothing Then _logger.LogError("BtnAnularCredito_Click", ex, Nothing)
             MessageBox.Show("Error al anular credito: " & ex.Message, "Creditos V1.5", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -1348,13 +1334,7 @@ Public Class FrmCreditosV15
             ' se actualice (la factura vuelve a contar como credito activo).
             Dim idCli = _clienteSeleccionado.ClienteId
             LoadPage(_pageIndex)
-            For Each row As DataGridViewRow In ListaItems.Rows
-                If row.Index >= 0 AndAlso row.Index < _clientes.Count AndAlso _clientes(row.Index).ClienteId = idCli Then
-                    row.Selected = True
-                    CargarDatosDesdeFila(row)
-                    Exit For
-                End If
-            Next
+            ReseleccionarCliente(idCli)
         Catch ex As Exception
             If _logger IsNot Nothing Then _logger.LogError("BtnActivarCredito_Click", ex, Nothing)
             MessageBox.Show("Error al reactivar credito: " & ex.Message, "Creditos V1.5", MessageBoxButtons.OK, MessageBoxIcon.Error)
