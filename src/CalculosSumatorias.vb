@@ -234,9 +234,7 @@ Module CalculosSumatorias
                 End If
 
                 busquedaAbono = busquedaAbono & filtroFecha
-            End If
 
-            If estado = "Todas" Then
                 Instruccion = busquedaAbono
                 Dim resultadoAbono = Fun_Cargar_Vector("Registros", 1)
                 contadorConsultas = contadorConsultas + 1
