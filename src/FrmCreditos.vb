@@ -999,12 +999,6 @@ Public Class FrmCreditos
                              New RectangleF(Margen_Izq, Pos_Y, Ancho_util, Fuente_Label.Height + 2), Formato_Centro)
 
             End Using
-
-            ' Liberar recursos
-            Fuente_Nombre.Dispose()
-            Fuente_Titulo.Dispose()
-            Fuente_Label.Dispose()
-            Fuente_Detalle.Dispose()
             End Using
 
             ' The receipt is always one page; rows past the bottom of the paper are not continued.
