@@ -68,6 +68,8 @@ Public Class RemoteInboxSyncService
     Private _apiKey As String = ""
     Private _sqliteConnectionString As String = ""
     Private _isRunning As Boolean = False
+    Private _polling As Integer = 0
+    Private _egresoItemAplicado As Boolean = False
 
     ' Persiste el ultimo ts aplicado para que el proximo poll pida solo lo
     ' nuevo. Cliente puede persistir en SQLite metadata si necesita
@@ -402,14 +404,18 @@ Public Class RemoteInboxSyncService
                     ' The ack goes out only after the Process call returns, and True counts
                     ' the item. The POST is waited for, since the poll's client is disposed
                     ' when the poll ends.
+                    Dim egresosAntes As Integer = TotalEgresosRecibidos
                     ProcessEgresoFromSync(egreso)
+                    If TotalEgresosRecibidos = egresosAntes Then Return False
                     AcknowledgeItem(client, egreso.SyncId, "egreso").Wait()
                     Return True
 
                 Case "movimiento_inventario", "movimiento", "mov_inventario"
                     Dim mov = DeserializeMovInventario(payload, syncId)
                     If mov Is Nothing OrElse String.IsNullOrEmpty(mov.SyncId) Then Return False
+                    Dim movsAntes As Integer = TotalMovimientosRecibidos
                     ProcessMovInventarioFromSync(mov)
+                    If TotalMovimientosRecibidos = movsAntes Then Return False
                     AcknowledgeItem(client, mov.SyncId, "movimiento_inventario").Wait()
                     Return True
 
@@ -417,6 +423,7 @@ Public Class RemoteInboxSyncService
                     Dim item_e = DeserializeEgresoItem(payload, syncId)
                     If item_e Is Nothing OrElse String.IsNullOrEmpty(item_e.SyncId) Then Return False
                     ProcessEgresoItemFromSync(item_e)
+                    If Not _egresoItemAplicado Then Return False
                     AcknowledgeItem(client, item_e.SyncId, "egreso_item").Wait()
                     Return True
 
@@ -616,6 +623,7 @@ Public Class RemoteInboxSyncService
     ''' egreso padre llegue.
     ''' </summary>
     Public Sub ProcessEgresoItemFromSync(payload As EgresoItemSyncDto)
+        _egresoItemAplicado = False
         If payload Is Nothing OrElse String.IsNullOrEmpty(payload.SyncId) Then
             LogToFile("WARN", "ProcessEgresoItemFromSync: payload nulo o sin SyncId, skip")
             Return
@@ -730,6 +738,7 @@ Public Class RemoteInboxSyncService
                                 localEgresoIdInt, payload.SyncId))
                         End If
                         trans.Commit()
+                        _egresoItemAplicado = True
                     Catch
                         trans.Rollback()
                         ' Rethrows after rollback so the outer handler records LastError and
@@ -975,6 +984,7 @@ Public Class RemoteInboxSyncService
         ' aparece despues del tick y el siguiente heartbeat NO. Asi
         ' distinguimos "Timers.Timer stopped" de "PollInbox throws".
         LogToFile("HEARTBEAT", $"tick interval={_timer.Interval}ms running={_isRunning} fails={_consecutiveFailures} lastTs='{_lastSyncTimestamp}'")
+        If System.Threading.Interlocked.CompareExchange(_polling, 1, 0) <> 0 Then Return
         Try
             ' PollInbox handles HTTP errors, network errors and timeouts itself. Only
             ' exceptions escaping it reach the catch below, which backs off and raises
@@ -986,6 +996,8 @@ Public Class RemoteInboxSyncService
             LogToFile("ERROR", String.Format("OnTimerElapsed StackTrace: {0}", ex.StackTrace))
             ApplyBackoff()
             RaiseEvent SyncFailed(ex.Message)
+        Finally
+            System.Threading.Interlocked.Exchange(_polling, 0)
         End Try
     End Sub
 

@@ -114,6 +114,35 @@ Public Class SyncTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub Inbox_no_confirma_el_item_que_llega_antes_que_su_egreso_y_lo_aplica_al_volver_a_arrancar()
+        Dim d = Preparar()
+        d("inbox") = JArray.Parse("[" &
+            "{""businessId"":""biz_1"",""entidad"":""egreso_item"",""sync_id"":""it-7"",""created_at"":""2025-01-01T10:00:00Z"",""payload"":{""egreso_sync_id"":""eg-7"",""concepto"":""Hielo"",""cantidad"":1,""valor_unitario"":3000}}," &
+            "{""businessId"":""biz_1"",""entidad"":""egreso"",""sync_id"":""eg-7"",""created_at"":""2025-01-01T10:00:01Z"",""payload"":{""concepto"":""Hielo"",""total"":3000}}]")
+        Dim sync = RemoteInboxSyncService.Instance
+        sync.PollIntervalMs = 300
+        Using api = Entorno.IniciarApi(d.ToString())
+            Try
+                Dim acusado = Function(id As String) JObject.Parse(File.ReadAllText(api.Archivo))("inbox").Any(Function(x) CStr(x("sync_id")) = id AndAlso x("acked_at") IsNot Nothing)
+                sync.Configure(Url, "biz_1", "tok_1")
+                sync.Start()
+                Assert.True(Esperar(Function() acusado("eg-7"), 10))
+                Assert.False(acusado("it-7"))
+                ' Un arranque nuevo (sin cursor) lo vuelve a pedir, ya con su egreso.
+                sync.Stop()
+                Esperar(Function() False, 1)
+                GetType(RemoteInboxSyncService).GetField("_lastSyncTimestamp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(sync, "")
+                sync.Start()
+                Assert.True(Esperar(Function() acusado("it-7"), 10))
+                Assert.Equal(1L, Escalar("SELECT COUNT(*) FROM egreso_items i JOIN egresos e ON e.id = i.egreso_id WHERE e.sync_id = 'eg-7'"))
+            Finally
+                sync.Stop()
+                Entorno.Cerrar()
+            End Try
+        End Using
+    End Sub
+
     ' Filas que el servidor guardo por tabla.
     Private Shared Function Subidas(api As Entorno.ApiLocal) As Dictionary(Of String, Integer)
         Return JObject.Parse(File.ReadAllText(api.Archivo))("sync").GroupBy(Function(x) CStr(x("table"))).ToDictionary(Function(g) g.Key, Function(g) g.Count())
