@@ -81,14 +81,14 @@ Public Class ReportService
 
             ' Encabezados
             For Each column As DataColumn In data.Columns
-                sb.Append(column.ColumnName & ",")
+                sb.Append(EscapeCsv(column.ColumnName) & ",")
             Next
             sb.AppendLine()
 
             ' Datos
             For Each row As DataRow In data.Rows
                 For Each column As DataColumn In data.Columns
-                    sb.Append(row(column).ToString() & ",")
+                    sb.Append(EscapeCsv(row(column).ToString()) & ",")
                 Next
                 sb.AppendLine()
             Next
@@ -98,5 +98,13 @@ Public Class ReportService
         Catch ex As Exception
             Return False
         End Try
+    End Function
+
+    Private Shared Function EscapeCsv(value As String) As String
+        If value Is Nothing Then Return ""
+        If value.IndexOfAny(New Char() {","c, """"c, ControlChars.Cr, ControlChars.Lf}) >= 0 Then
+            Return """" & value.Replace("""", """""") & """"
+        End If
+        Return value
     End Function
 End Class
