@@ -465,8 +465,11 @@ Public Class SQLiteV15DataService
                                 insertCmd.Parameters(ci).Value = val
                             End If
                         Next
-                        insertCmd.ExecuteNonQuery()
-                        inserted += 1
+                        Try
+                            insertCmd.ExecuteNonQuery()
+                            inserted += 1
+                        Catch ex_insert As Exception
+                        End Try
                     Next
                 End Using
                 tx.Commit()
