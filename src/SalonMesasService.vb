@@ -29,7 +29,8 @@ Public NotInheritable Class SalonMesasService
     ''' (1..n visibles, el resto queda como inactivo). Idempotente.
     ''' </summary>
     Public Shared Sub EnsureMesas()
-        Dim cantidad = LeerCantidadConfigurada()
+        Dim leida As Boolean
+        Dim cantidad = LeerCantidadConfigurada(leida)
         Using con As New SQLiteConnection(ConnString())
             con.Open()
             Using tran = con.BeginTransaction()
@@ -53,7 +54,9 @@ Public NotInheritable Class SalonMesasService
                     ' or por_cobrar. Every transition requires activo=1, so such a table keeps its
                     ' pedido and cannot be freed until the count is raised again.
                     cmd.Parameters.AddWithValue("@n", cantidad)
-                    cmd.ExecuteNonQuery()
+                    ' A count not read (no key, or a read error that GetConfigValue also returns
+                    ' as "") hides no table.
+                    If leida Then cmd.ExecuteNonQuery()
                 End Using
                 ' The inserts and the activo update commit together. An exception before this
                 ' point leaves the table unchanged and propagates to the caller, since this method
@@ -67,10 +70,11 @@ Public NotInheritable Class SalonMesasService
     ''' Devuelve la cantidad de mesas que el admin configuró en "Mod_CantidadMesas"
     ''' (entre 1 y 60). Si no hay valor guardado, usa el default (20).
     ''' </summary>
-    Public Shared Function LeerCantidadConfigurada() As Integer
+    Public Shared Function LeerCantidadConfigurada(Optional ByRef leida As Boolean = False) As Integer
         Try
             ' El mismo valor que guarda Configuracion (Mod_CantidadMesas en ConfigurationService).
             Dim v = ConfigurationService.Instance.GetConfigValue(CFG_CANTIDAD_MESAS, "")
+            leida = v <> ""
             Dim n As Integer
             ' The value must parse as a positive integer and is capped at 60. For example,
             ' "75" gives 60, while "0", "-3" or "abc" fall through to the default.
