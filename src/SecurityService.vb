@@ -66,8 +66,8 @@ Public Class SecurityService
                 End Using
             End Using
         Catch ex As Exception
-            ' En caso de error, devolver datos sin encriptar (NO PRODUCTIVO)
-            Return data
+            ' En caso de error, propagar la excepción
+            Throw
         End Try
     End Function
 
@@ -94,8 +94,8 @@ Public Class SecurityService
                 End Using
             End Using
         Catch ex As Exception
-            ' En caso de error, devolver datos sin desencriptar
-            Return encryptedData
+            ' En caso de error, propagar la excepción
+            Throw
         End Try
     End Function
 
