@@ -26,9 +26,11 @@ Public Class ServerTimeService
             If HayConexionInternet Then
                 Dim baseUrl As String = If(API_MODE = "Production", "https://api.timehub.example", "http://localhost:5258")
                 Dim rawJson = _http.GetStringAsync($"{baseUrl}/api/v1/servertime").Result
-                Dim root = JsonDocument.Parse(rawJson).RootElement
-                Dim utcStr = root.GetProperty("utc").GetString()
-                Return DateTime.Parse(utcStr, Nothing, System.Globalization.DateTimeStyles.RoundtripKind).ToLocalTime()
+                Using doc As JsonDocument = JsonDocument.Parse(rawJson)
+                    Dim root = doc.RootElement
+                    Dim utcStr = root.GetProperty("utc").GetString()
+                    Return DateTime.Parse(utcStr, Nothing, System.Globalization.DateTimeStyles.RoundtripKind).ToLocalTime()
+                End Using
             End If
         Catch ex As Exception
             ' silent
