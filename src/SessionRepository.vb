@@ -4,7 +4,7 @@ Public Class SessionRepository
     Public Function CreateSession(token As String, sessionInfo As SessionInfo) As Task Implements ISessionRepository.CreateSession
         ' Implementación básica para el sistema de sesiones simple
         Try
-            Console.WriteLine($"SessionRepository.CreateSession: Creando sesión con token '{token}' para usuario '{sessionInfo.Username}'")
+            Console.WriteLine($"SessionRepository.CreateSession: Creando sesión para usuario '{sessionInfo.Username}'")
             Console.WriteLine($"SessionRepository.CreateSession: Sesión creada - Expira: {sessionInfo.ExpiresAt}")
             Return Task.CompletedTask
         Catch ex As Exception
