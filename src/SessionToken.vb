@@ -102,8 +102,8 @@ Public Class SessionToken
     End Function
     
     ''' <summary>
-    ''' Compares only the token value. Dates are ignored, and under Option Compare Text the
-    ''' comparison ignores case.
+    ''' Compares only the token value. Dates are ignored, and the comparison is ordinal and
+    ''' case-sensitive.
     ''' </summary>
     Public Overrides Function Equals(obj As Object) As Boolean
         If obj Is Nothing OrElse Not TypeOf obj Is SessionToken Then
@@ -111,7 +111,7 @@ Public Class SessionToken
         End If
         
         Dim other As SessionToken = CType(obj, SessionToken)
-        Return _value = other._value
+        Return String.Equals(_value, other._value, StringComparison.Ordinal)
     End Function
     
     Public Overrides Function GetHashCode() As Integer
@@ -128,7 +128,7 @@ Public Class SessionToken
         If left Is Nothing OrElse right Is Nothing Then
             Return False
         End If
-        Return left._value = right._value
+        Return String.Equals(left._value, right._value, StringComparison.Ordinal)
     End Operator
     
     Public Shared Operator <>(left As SessionToken, right As SessionToken) As Boolean
