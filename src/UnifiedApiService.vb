@@ -445,25 +445,27 @@ Public Class UnifiedApiService
             _lastRequestStatus = "Iniciando GET unificado"
             Dim fullUrl = BuildFullUrl(endpoint)
 
-            Dim request = New HttpRequestMessage(HttpMethod.Get, fullUrl)
-            AddHeaders(request, headers)
+            Using request = New HttpRequestMessage(HttpMethod.Get, fullUrl)
+                AddHeaders(request, headers)
 
-            _lastRequestStatus = "Enviando petición GET"
-            Dim response = Await HttpClient.SendAsync(request)
-            ' The response body is read and included in the message, so error details returned by
-            ' the server are not lost.
-            If Not response.IsSuccessStatusCode Then
-                Dim errorContent = Await response.Content.ReadAsStringAsync()
-                Dim errorMessage = $"Error HTTP {response.StatusCode} ({response.ReasonPhrase}) - URL: {fullUrl}"
-                If Not String.IsNullOrEmpty(errorContent) Then
-                    errorMessage &= $" - Contenido: {errorContent}"
-                End If
-                _lastRequestStatus = $"GET falló: {response.StatusCode}"
-                Throw New HttpRequestException(errorMessage)
-            End If
+                _lastRequestStatus = "Enviando petición GET"
+                Using response = Await HttpClient.SendAsync(request)
+                    ' The response body is read and included in the message, so error details returned by
+                    ' the server are not lost.
+                    If Not response.IsSuccessStatusCode Then
+                        Dim errorContent = Await response.Content.ReadAsStringAsync()
+                        Dim errorMessage = $"Error HTTP {response.StatusCode} ({response.ReasonPhrase}) - URL: {fullUrl}"
+                        If Not String.IsNullOrEmpty(errorContent) Then
+                            errorMessage &= $" - Contenido: {errorContent}"
+                        End If
+                        _lastRequestStatus = $"GET falló: {response.StatusCode}"
+                        Throw New HttpRequestException(errorMessage)
+                    End If
 
-            _lastRequestStatus = $"GET completado: {response.StatusCode}"
-            Return Await response.Content.ReadAsStringAsync()
+                    _lastRequestStatus = $"GET completado: {response.StatusCode}"
+                    Return Await response.Content.ReadAsStringAsync()
+                End Using
+            End Using
         Catch ex As HttpRequestException
             _lastRequestStatus = $"Error GET: {ex.Message}"
             Throw
@@ -486,25 +488,27 @@ Public Class UnifiedApiService
             Dim fullUrl = BuildFullUrl(endpoint)
 
             Dim content = New StringContent(data, Encoding.UTF8, "application/json")
-            Dim request = New HttpRequestMessage(HttpMethod.Post, fullUrl) With {
+            Using request = New HttpRequestMessage(HttpMethod.Post, fullUrl) With {
                 .Content = content
             }
-            AddHeaders(request, headers)
+                AddHeaders(request, headers)
 
-            _lastRequestStatus = "Enviando petición POST"
-            Dim response = Await HttpClient.SendAsync(request)
-            If Not response.IsSuccessStatusCode Then
-                Dim errorContent = Await response.Content.ReadAsStringAsync()
-                Dim errorMessage = $"Error HTTP {response.StatusCode} ({response.ReasonPhrase}) - URL: {fullUrl}"
-                If Not String.IsNullOrEmpty(errorContent) Then
-                    errorMessage &= $" - Contenido: {errorContent}"
-                End If
-                _lastRequestStatus = $"POST falló: {response.StatusCode}"
-                Throw New HttpRequestException(errorMessage)
-            End If
+                _lastRequestStatus = "Enviando petición POST"
+                Using response = Await HttpClient.SendAsync(request)
+                    If Not response.IsSuccessStatusCode Then
+                        Dim errorContent = Await response.Content.ReadAsStringAsync()
+                        Dim errorMessage = $"Error HTTP {response.StatusCode} ({response.ReasonPhrase}) - URL: {fullUrl}"
+                        If Not String.IsNullOrEmpty(errorContent) Then
+                            errorMessage &= $" - Contenido: {errorContent}"
+                        End If
+                        _lastRequestStatus = $"POST falló: {response.StatusCode}"
+                        Throw New HttpRequestException(errorMessage)
+                    End If
 
-            _lastRequestStatus = $"POST completado: {response.StatusCode}"
-            Return Await response.Content.ReadAsStringAsync()
+                    _lastRequestStatus = $"POST completado: {response.StatusCode}"
+                    Return Await response.Content.ReadAsStringAsync()
+                End Using
+            End Using
         Catch ex As HttpRequestException
             _lastRequestStatus = $"Error POST: {ex.Message}"
             Throw
@@ -525,21 +529,23 @@ Public Class UnifiedApiService
             Dim fullUrl = BuildFullUrl(endpoint)
 
             Dim content = New StringContent(data, Encoding.UTF8, "application/json")
-            Dim request = New HttpRequestMessage(HttpMethod.Put, fullUrl) With {
+            Using request = New HttpRequestMessage(HttpMethod.Put, fullUrl) With {
                 .Content = content
             }
-            AddHeaders(request, headers)
+                AddHeaders(request, headers)
 
-            _lastRequestStatus = "Enviando petición PUT"
-            Dim response = Await HttpClient.SendAsync(request)
-            If Not response.IsSuccessStatusCode Then
-                Dim errorContent = Await response.Content.ReadAsStringAsync()
-                _lastRequestStatus = $"PUT falló: {response.StatusCode} - {errorContent}"
-                Throw New HttpRequestException($"Error HTTP {response.StatusCode}: {errorContent}")
-            End If
+                _lastRequestStatus = "Enviando petición PUT"
+                Using response = Await HttpClient.SendAsync(request)
+                    If Not response.IsSuccessStatusCode Then
+                        Dim errorContent = Await response.Content.ReadAsStringAsync()
+                        _lastRequestStatus = $"PUT falló: {response.StatusCode} - {errorContent}"
+                        Throw New HttpRequestException($"Error HTTP {response.StatusCode}: {errorContent}")
+                    End If
 
-            _lastRequestStatus = $"PUT completado: {response.StatusCode}"
-            Return Await response.Content.ReadAsStringAsync()
+                    _lastRequestStatus = $"PUT completado: {response.StatusCode}"
+                    Return Await response.Content.ReadAsStringAsync()
+                End Using
+            End Using
         Catch ex As HttpRequestException
             _lastRequestStatus = $"Error PUT: {ex.Message}"
             Throw
@@ -554,19 +560,21 @@ Public Class UnifiedApiService
             _lastRequestStatus = "Iniciando DELETE unificado"
             Dim fullUrl = BuildFullUrl(endpoint)
 
-            Dim request = New HttpRequestMessage(HttpMethod.Delete, fullUrl)
-            AddHeaders(request, headers)
+            Using request = New HttpRequestMessage(HttpMethod.Delete, fullUrl)
+                AddHeaders(request, headers)
 
-            _lastRequestStatus = "Enviando petición DELETE"
-            Dim response = Await HttpClient.SendAsync(request)
-            If Not response.IsSuccessStatusCode Then
-                Dim errorContent = Await response.Content.ReadAsStringAsync()
-                _lastRequestStatus = $"DELETE falló: {response.StatusCode} - {errorContent}"
-                Throw New HttpRequestException($"Error HTTP {response.StatusCode}: {errorContent}")
-            End If
+                _lastRequestStatus = "Enviando petición DELETE"
+                Using response = Await HttpClient.SendAsync(request)
+                    If Not response.IsSuccessStatusCode Then
+                        Dim errorContent = Await response.Content.ReadAsStringAsync()
+                        _lastRequestStatus = $"DELETE falló: {response.StatusCode} - {errorContent}"
+                        Throw New HttpRequestException($"Error HTTP {response.StatusCode}: {errorContent}")
+                    End If
 
-            _lastRequestStatus = $"DELETE completado: {response.StatusCode}"
-            Return Await response.Content.ReadAsStringAsync()
+                    _lastRequestStatus = $"DELETE completado: {response.StatusCode}"
+                    Return Await response.Content.ReadAsStringAsync()
+                End Using
+            End Using
         Catch ex As HttpRequestException
             _lastRequestStatus = $"Error DELETE: {ex.Message}"
             Throw
