@@ -145,9 +145,13 @@ Partial Public Class UserCard
         Dim bmp As New Bitmap(picStatus.Width, picStatus.Height)
         Using g As Graphics = Graphics.FromImage(bmp)
             g.SmoothingMode = System.Drawing.Drawing2D.SmoothingMode.AntiAlias
-            g.FillEllipse(New SolidBrush(picStatus.BackColor), 0, 0, picStatus.Width, picStatus.Height)
+            Using brush As New SolidBrush(picStatus.BackColor)
+                g.FillEllipse(brush, 0, 0, picStatus.Width, picStatus.Height)
+            End Using
         End Using
+        Dim oldImage As Image = picStatus.Image
         picStatus.Image = bmp
+        If oldImage IsNot Nothing Then oldImage.Dispose()
     End Sub
 
     Private Sub UpdateSelection()
