@@ -58,8 +58,8 @@ Public Class UserRepository
             Dim result As DataTable = Await dbService.ExecuteQueryWithFallbackAsync(query, parameters)
             Console.WriteLine($"UserRepository.GetByIdAsync: Consulta ejecutada - {result.Rows.Count} filas encontradas")
 
-            ' No match returns Nothing, which is also what any query or mapping error returns.
-            ' Callers therefore cannot tell an absent user from a failure.
+            ' No match returns Nothing, which is also what a mapping error returns. A query
+            ' error is rethrown to the caller.
             If result.Rows.Count = 0 Then
                 Console.WriteLine($"UserRepository.GetByIdAsync: Usuario no encontrado con ID: {userId}")
                 Return Nothing
@@ -129,15 +129,15 @@ Public Class UserRepository
 
         Catch ex As Exception
             ' Every failure is logged with its type, inner message and stack trace, and then
-            ' Nothing is returned.
+            ' rethrown.
             Console.WriteLine($"UserRepository.GetByIdAsync: Error - {ex.Message}")
             Console.WriteLine($"UserRepository.GetByIdAsync: Tipo de excepción - {ex.GetType().Name}")
             If ex.InnerException IsNot Nothing Then
                 Console.WriteLine($"UserRepository.GetByIdAsync: Excepción interna - {ex.InnerException.Message}")
             End If
             Console.WriteLine($"UserRepository.GetByIdAsync: StackTrace - {ex.StackTrace}")
-            Console.WriteLine("UserRepository.GetByIdAsync: Retornando Nothing debido a error")
-            Return Nothing
+            Console.WriteLine("UserRepository.GetByIdAsync: Relanzando excepción")
+            Throw
         End Try
     End Function
 
