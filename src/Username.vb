@@ -127,7 +127,8 @@ Public Class Username
     End Function
     
     Public Overrides Function GetHashCode() As Integer
-        Return _value.GetHashCode()
+        ' Option Compare Text also ignores width and kana type, so the hash does too.
+        Return Globalization.CultureInfo.CurrentCulture.CompareInfo.GetHashCode(_value, Globalization.CompareOptions.IgnoreCase Or Globalization.CompareOptions.IgnoreWidth Or Globalization.CompareOptions.IgnoreKanaType)
     End Function
     
     Public Shared Operator =(left As Username, right As Username) As Boolean
