@@ -185,7 +185,7 @@ Module Variables_Generales
                    "Descargue la version de 32 bits (AccessDatabaseEngine.exe)." & vbCrLf &
                    "Despues de instalar, reinicie Callavia Desktop." & vbCrLf & vbCrLf &
                    "Nota: este requisito desaparecera en una proxima version cuando la migracion a SQLite este completa.",
-                   MsgBoxStyle.Critical + MsgBoxStyle.Question + MsgBoxStyle.MsgBoxSetForeground,
+                   MsgBoxStyle.Critical + MsgBoxStyle.MsgBoxSetForeground,
                    "Callavia Desktop — Componente requerido")
         Catch ex As Exception
             ' Cualquier otro error (archivo .mdb bloqueado, ruta incorrecta, etc.)
