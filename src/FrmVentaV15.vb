@@ -79,35 +79,43 @@ Public Class FrmVentaV15
         CargarChipsCategorias()
         CargarProductos()
         ' Venta de mesa: trae el pedido guardado y la modalidad.
-        If _mesaNumero IsNot Nothing Then
-            Dim modo As String = ""
-            For Each l In VentaV15Service.CargarPedidoDeMesa(_mesaNumero.Value, modo)
-                _lineas.Add(l)
-            Next
-            ' The stored mode is restored only when a button with exactly that name exists.
-            ' Dictionary lookup is case-sensitive.
-            If Not String.IsNullOrWhiteSpace(modo) AndAlso _btnsModo.ContainsKey(modo) Then
-                SeleccionarModoServicio(modo)
-            Else
-                ' The mode is set to "Mesa N" even when no button carries that name; nothing is
-                ' highlighted then.
-                SeleccionarModoServicio($"Mesa {_mesaNumero.Value}")
-            End If
-        Else
-            ' Venta en caja: si hay pedido abierto (no cobrado ni cancelado), lo restaura.
-            Dim modoCaja As String = ""
-            Dim lineasCaja = VentaV15Service.CargarPedidoCajaAbierto(modoCaja)
-            ' Only an open cash-register order, neither paid nor cancelled, comes back. The mode
-            ' is restored only if its button exists.
-            If lineasCaja.Count > 0 Then
-                For Each l In lineasCaja
+        Try
+            If _mesaNumero IsNot Nothing Then
+                Dim modo As String = ""
+                For Each l In VentaV15Service.CargarPedidoDeMesa(_mesaNumero.Value, modo)
                     _lineas.Add(l)
                 Next
-                If Not String.IsNullOrWhiteSpace(modoCaja) AndAlso _btnsModo.ContainsKey(modoCaja) Then
-                    SeleccionarModoServicio(modoCaja)
+                ' The stored mode is restored only when a button with exactly that name exists.
+                ' Dictionary lookup is case-sensitive.
+                If Not String.IsNullOrWhiteSpace(modo) AndAlso _btnsModo.ContainsKey(modo) Then
+                    SeleccionarModoServicio(modo)
+                Else
+                    ' The mode is set to "Mesa N" even when no button carries that name; nothing is
+                    ' highlighted then.
+                    SeleccionarModoServicio($"Mesa {_mesaNumero.Value}")
+                End If
+            Else
+                ' Venta en caja: si hay pedido abierto (no cobrado ni cancelado), lo restaura.
+                Dim modoCaja As String = ""
+                Dim lineasCaja = VentaV15Service.CargarPedidoCajaAbierto(modoCaja)
+                ' Only an open cash-register order, neither paid nor cancelled, comes back. The mode
+                ' is restored only if its button exists.
+                If lineasCaja.Count > 0 Then
+                    For Each l In lineasCaja
+                        _lineas.Add(l)
+                    Next
+                    If Not String.IsNullOrWhiteSpace(modoCaja) AndAlso _btnsModo.ContainsKey(modoCaja) Then
+                        SeleccionarModoServicio(modoCaja)
+                    End If
                 End If
             End If
-        End If
+        Catch ex As Exception
+            ' A cart left empty by a failed load would overwrite the stored order when saved.
+            MessageBox.Show("No se pudo cargar el pedido guardado: " & ex.Message, "Venta",
+                            MessageBoxButtons.OK, MessageBoxIcon.Error)
+            BeginInvoke(Sub() Close())
+            Exit Sub
+        End Try
         RefrescarGrid()
         If PanelBarcode.Visible Then
             TxtBarcode.Select()
@@ -2042,7 +2050,10 @@ Public Class FrmVentaV15
         VentaV15Service.VincularComandaLogsAVenta(ventaId, _mesaNumero, _comandaLogIds)
         _comandaLogIds.Clear()
         ' El pedido de caja se cierra al cobrar.
-        If _mesaNumero Is Nothing Then VentaV15Service.CerrarPedidoCaja("cobrado")
+        If _mesaNumero Is Nothing AndAlso Not VentaV15Service.CerrarPedidoCaja("cobrado") Then
+            MessageBox.Show("La venta quedó registrada, pero no se pudo cerrar el pedido de caja: puede volver a cargarse al abrir la caja.",
+                            "Venta", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        End If
         Dim txt As String = $"Factura #{_factNumeroFactura} registrada por {MonedaCO(total)}."
         If mp.Tipo = "efectivo" AndAlso efectivoRecibidoV > 0 Then
             txt &= vbCrLf & $"CAMBIO: {MonedaCO(efectivoRecibidoV)}"

@@ -459,6 +459,7 @@ Public NotInheritable Class VentaV15Service
                 End Using
             End Using
         Catch ex As Exception
+            Throw
         End Try
         Return res
     End Function
@@ -560,11 +561,12 @@ Public NotInheritable Class VentaV15Service
                 End Using
             End Using
         Catch ex As Exception
+            Throw
         End Try
         Return res
     End Function
 
-    Public Shared Sub CerrarPedidoCaja(estadoFinal As String)
+    Public Shared Function CerrarPedidoCaja(estadoFinal As String) As Boolean
         Try
             Using cn As New SQLiteConnection(ConnString())
                 cn.Open()
@@ -575,9 +577,11 @@ Public NotInheritable Class VentaV15Service
                     cmd.ExecuteNonQuery()
                 End Using
             End Using
+            Return True
         Catch ex As Exception
+            Return False
         End Try
-    End Sub
+    End Function
 
     Public Shared Function GuardarPedidoMesa(mesaNumero As Integer, lineas As List(Of LineaVenta), nota As String, Optional tipoServicio As String = "") As Boolean
         If lineas Is Nothing OrElse lineas.Count = 0 Then Return False
@@ -957,8 +961,8 @@ Public NotInheritable Class VentaV15Service
     End Function
 
     Private Shared Function ConnString() As String
-        ' When the factory service is not the SQLite one, this throws. Each caller's Try turns
-        ' that into an empty list, Nothing, 0 or False.
+        ' When the factory service is not the SQLite one, this throws. Most callers' Try turns
+        ' that into an empty list, Nothing, 0 or False; the open-order loaders pass it on.
         Dim svc = TryCast(V15DataServiceFactory.GetService(), SQLiteV15DataService)
         If svc IsNot Nothing Then Return svc.ConnectionString
         Throw New InvalidOperationException("La base local SQLite no esta disponible (V15DataServiceFactory).")
