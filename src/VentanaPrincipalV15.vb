@@ -65,6 +65,7 @@ Partial Public Class VentanaPrincipalV15
     Private WithEvents BtnGesCategorias As Button
     Private WithEvents BtnGesCapacitacion As Button
     Private WithEvents BtnGesNotificaciones As Button
+    Private _notificacionesVisible As Boolean = True
     Private _gestionExpandido As Boolean = False
     Private WithEvents BtnInventario As Button
     Private PanelSubInventario As Panel
@@ -1673,7 +1674,7 @@ Partial Public Class VentanaPrincipalV15
     Private Function AlturaPanelSubGestion() As Integer
         ' 4 × 42 + 10 = 178 without Notificaciones, and 5 × 42 + 10 = 220 with it.
         Try
-            If BtnGesNotificaciones IsNot Nothing AndAlso BtnGesNotificaciones.Visible Then
+            If BtnGesNotificaciones IsNot Nothing AndAlso _notificacionesVisible Then
                 Return ALTURA_PANEL_SUB_GEST_CON_NOTIF
             End If
         Catch
@@ -1687,16 +1688,18 @@ Partial Public Class VentanaPrincipalV15
     Private Sub AplicarVisibilidadNotificaciones()
         Try
             If BtnGesNotificaciones Is Nothing Then Return
-            Dim estabaVisible As Boolean = BtnGesNotificaciones.Visible
-            BtnGesNotificaciones.Visible = NotificacionesPropietarioService.PuedeVerBandeja()
+            Dim estabaVisible As Boolean = _notificacionesVisible
+            _notificacionesVisible = NotificacionesPropietarioService.PuedeVerBandeja()
+            BtnGesNotificaciones.Visible = _notificacionesVisible
             ' The nav is laid out again only if visibility actually changed while Gestión is open.
             ' A closed panel picks up the new height on its next layout.
-            If estabaVisible <> BtnGesNotificaciones.Visible AndAlso _gestionExpandido Then
+            If estabaVisible <> _notificacionesVisible AndAlso _gestionExpandido Then
                 LayoutNavLateral()
             End If
         Catch
             Try
                 ' If the permission check fails, the button is hidden.
+                _notificacionesVisible = False
                 BtnGesNotificaciones.Visible = False
             Catch
             End Try
@@ -1972,6 +1975,7 @@ Partial Public Class VentanaPrincipalV15
                     AbrirFormularioEmbebido(CrearPlanoSalon(), BtnHome)
             End Select
         Catch ex As Exception
+            MessageBox.Show("Error abriendo Inicio: " & ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
 
@@ -2068,6 +2072,7 @@ Partial Public Class VentanaPrincipalV15
         CerrarFormularioEmbebido()
         ' Apagar listener de pedidos antes de cerrar
         Try
+            RemoveHandler RemoteOrderService.Instance.NewOrderReceived, AddressOf OnPedidoRemotoRecibido
             RemoteOrderService.Instance.Stop()
         Catch
         End Try

@@ -219,6 +219,25 @@ Public Class V15GestionTests
         End Try
     End Sub
 
+    ' El propietario abre Gestión (cerrado al arrancar) y Notificaciones cabe entera en el panel.
+    <Fact>
+    Public Sub Gestion_abierta_por_el_propietario_muestra_Notificaciones_entera()
+        Preparar()
+        Usuario_Permisos = Permisos("Propietario")
+        Dim shell As New VentanaPrincipalV15()
+        Try
+            shell.Show()
+            Application.DoEvents()
+            Clic(shell, "BtnGestion_Click")
+            Dim boton = Campo(Of Button)(shell, "BtnGesNotificaciones")
+            Assert.True(boton.Visible)
+            Assert.InRange(boton.Bottom, 1, Campo(Of Panel)(shell, "PanelSubGestion").Height)
+        Finally
+            shell.Close() : shell.Dispose()
+            Usuario_Permisos = Nothing
+        End Try
+    End Sub
+
     ' J55: un egreso de caja abre el cajon, lleva dos items que cuadran, queda tras reiniciar, se edita y se borra.
     <Fact>
     Public Sub Egresos_de_caja_abren_el_cajon_llevan_items_y_se_editan_y_borran()
