@@ -323,7 +323,8 @@ Partial Public Class Ventana_Principal
     Private Sub Mesa01_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Mesa01.Click, Mesa02.Click, Mesa03.Click, Mesa04.Click, Mesa05.Click, Mesa06.Click, Mesa07.Click, Mesa08.Click, Mesa09.Click, Mesa11.Click, Mesa12.Click, Mesa13.Click, Mesa14.Click, Mesa15.Click, Mesa16.Click, Mesa17.Click, Mesa18.Click, Mesa19.Click, Mesa10.Click, Mesa20.Click, Mesa00.Click, Mesa30.Click, Mesa29.Click, Mesa28.Click, Mesa27.Click, Mesa26.Click, Mesa25.Click, Mesa24.Click, Mesa23.Click, Mesa22.Click, Mesa21.Click, Mesa50.Click, Mesa49.Click, Mesa48.Click, Mesa47.Click, Mesa46.Click, Mesa45.Click, Mesa44.Click, Mesa43.Click, Mesa42.Click, Mesa41.Click, Mesa40.Click, Mesa39.Click, Mesa38.Click, Mesa37.Click, Mesa36.Click, Mesa35.Click, Mesa34.Click, Mesa33.Click, Mesa32.Click, Mesa31.Click
 
         ' Each click creates a new FrmVentas and replaces the one held in
-        ' Variables_Generales.Mesa.
+        ' Variables_Generales.Mesa, disposing the previous one.
+        If Variables_Generales.Mesa IsNot Nothing Then Variables_Generales.Mesa.Dispose()
         Variables_Generales.Mesa = New FrmVentas
         ' The table name comes from the focused control, not from sender, so this relies on the
         ' clicked button having taken focus.
