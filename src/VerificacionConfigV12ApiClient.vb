@@ -201,6 +201,7 @@ Public NotInheritable Class VerificacionConfigV12ApiClient
                 End Using
             End Using
         Catch ex As Exception
+            Log.Warn($"VerificacionConfigV12ApiClient.GetVerificacionConfigAsync: {ex.Message}")
         End Try
         Return resultado
     End Function
