@@ -199,10 +199,11 @@ Public Class SQLiteToPostgresSyncService
                 ' The default set keeps the Access names; callavia.db holds those tables under the schema's names.
                 Dim mapa = Callavia.CallaviaSQLiteSchema.GetAccessToSQLiteTableMap()
                 dt = svc.ExecuteQuery($"SELECT * FROM [{If(mapa.ContainsKey(tableName), mapa(tableName), tableName)}]")
-            Catch
-                ' A table that can't be queried counts as synced, so it never appears in
-                ' FailedTables and gets an 'ok' row in sync_control.
-                Return True
+            Catch ex As Exception
+                ' A table that can't be queried counts as failed, so it appears in FailedTables
+                ' and keeps its previous sync_control row.
+                LastError = $"Error en tabla {tableName}: {ex.Message}"
+                Return False
             End Try
 
             ' An empty table sends nothing, so the server is never told that its rows were
