@@ -208,30 +208,14 @@ Public Class V15GestionTests
             Llamar(shell, "ActualizarUsuarioHeader")
             Application.DoEvents()
             Assert.True(boton.Visible)
+            ' Cerrado y abierto de nuevo, Notificaciones cabe entera en el panel.
+            Clic(shell, "BtnGestion_Click") : Clic(shell, "BtnGestion_Click")
+            Assert.InRange(boton.Bottom, 1, Campo(Of Panel)(shell, "PanelSubGestion").Height)
             Clic(shell, "BtnGesNotificaciones_Click")
             Dim frm = Controles(shell).OfType(Of FrmNotificacionesV15).First()
             Assert.True(Esperar(Function() Grilla(frm).Rows.Count > 0 AndAlso Grilla(frm).Visible, 15))
             Assert.Equal({"2 arqueos en Caja 1"}, Columna(Grilla(frm), "Alerta"))
             Assert.Contains("Ana", Columna(Grilla(frm), "Detalle")(0))
-        Finally
-            shell.Close() : shell.Dispose()
-            Usuario_Permisos = Nothing
-        End Try
-    End Sub
-
-    ' El propietario abre Gestión (cerrado al arrancar) y Notificaciones cabe entera en el panel.
-    <Fact>
-    Public Sub Gestion_abierta_por_el_propietario_muestra_Notificaciones_entera()
-        Preparar()
-        Usuario_Permisos = Permisos("Propietario")
-        Dim shell As New VentanaPrincipalV15()
-        Try
-            shell.Show()
-            Application.DoEvents()
-            Clic(shell, "BtnGestion_Click")
-            Dim boton = Campo(Of Button)(shell, "BtnGesNotificaciones")
-            Assert.True(boton.Visible)
-            Assert.InRange(boton.Bottom, 1, Campo(Of Panel)(shell, "PanelSubGestion").Height)
         Finally
             shell.Close() : shell.Dispose()
             Usuario_Permisos = Nothing
