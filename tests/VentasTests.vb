@@ -384,7 +384,7 @@ Public Class VentasTests
         End Try
     End Sub
 
-    ' FrmVentas.7: la factura PDF (iTextSharp) se escribe en el escritorio del usuario.
+    ' FrmVentas.Factura_PDF: la factura PDF (iTextSharp) se escribe en el escritorio del usuario.
     <Fact>
     Public Sub J11_Factura_PDF_se_escribe_en_el_escritorio()
         Preparar()
