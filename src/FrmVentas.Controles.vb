@@ -395,15 +395,15 @@ Partial Public Class FrmVentas
         Dim TextoPrefijo As String = prefijo & " "
         ' GenericTypographic measures without padding, so the two segments join exactly.
         Dim ObjetoStringFormat As StringFormat = StringFormat.GenericTypographic
-        Dim Rsin As SizeF = g.MeasureString(TextoPrefijo, fontBold, Integer.MaxValue, ObjetoStringFormat)
-        Dim Rsin2 As SizeF = g.MeasureString(valor, fontRegular, Integer.MaxValue, ObjetoStringFormat)
-        Dim anchoTotal As Single = Rsin.Width + Rsin2.Width
+        Dim sizePrefijo As SizeF = g.MeasureString(TextoPrefijo, fontBold, Integer.MaxValue, ObjetoStringFormat)
+        Dim sizeValor As SizeF = g.MeasureString(valor, fontRegular, Integer.MaxValue, ObjetoStringFormat)
+        Dim anchoTotal As Single = sizePrefijo.Width + sizeValor.Width
         ' With longitud 300 and widths 60 + 140, posX is (300 - 200) / 2 = 50; text wider than the
         ' page starts at 0 and runs off the right.
         Dim posX As Single = (longitud - anchoTotal) / 2
         If posX < 0 Then posX = 0
         g.DrawString(TextoPrefijo, fontBold, Brushes.Black, posX, posicionY, ObjetoStringFormat)
-        g.DrawString(valor, fontRegular, Brushes.Black, posX + Rsin.Width, posicionY, ObjetoStringFormat)
+        g.DrawString(valor, fontRegular, Brushes.Black, posX + sizePrefijo.Width, posicionY, ObjetoStringFormat)
     End Sub
 
 End Class
