@@ -1202,8 +1202,8 @@ Partial Public Class FrmIngresosV15
         Try
             ' The update needs the SQLite ConnectionString, so only SQLiteV15DataService supports
             ' anular. Any other DataService gets a warning and nothing is written.
-            Dim svc13 = TryCast(DataService, SQLiteV15DataService)
-            If svc13 Is Nothing Then
+            Dim svc = TryCast(DataService, SQLiteV15DataService)
+            If svc Is Nothing Then
                 MessageBox.Show("Anular solo esta disponible en modo SQLite (V1.5).", "Ingresos V1.5", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Return
             End If
@@ -1221,7 +1221,7 @@ Partial Public Class FrmIngresosV15
                                    "WHERE id = @id"
             ' Opens its own connection rather than going through DataService, so the update and
             ' RecipeService can share one transaction.
-            Using cnx As New SQLiteConnection(svc13.ConnectionString)
+            Using cnx As New SQLiteConnection(svc.ConnectionString)
                 cnx.Open()
                 Using tx = cnx.BeginTransaction()
                     ' update cabecera ventas
@@ -1231,7 +1231,7 @@ Partial Public Class FrmIngresosV15
                         cmdUpd.ExecuteNonQuery()
                     End Using
                     ' recetas: revertir descuento de items de la venta anulada
-                    Dim srvRec As New RecipeService(svc13.ConnectionString)
+                    Dim srvRec As New RecipeService(svc.ConnectionString)
                     ' Runs on the same connection and transaction as the estado update, so the
                     ' stock adjustment and the 'anulada' flag are committed together or not at
                     ' all. The argument 1 reverts the recipe discount taken by the sale, and
@@ -1274,12 +1274,12 @@ Partial Public Class FrmIngresosV15
         If MessageBox.Show($"¿Activar la venta #{_ventaIdActual}?", "Ingresos V1.5",
                            MessageBoxButtons.YesNo, MessageBoxIcon.Question) <> DialogResult.Yes Then Return
         Try
-            Dim svc14 = TryCast(DataService, SQLiteV15DataService)
-            If svc14 Is Nothing Then
+            Dim svc = TryCast(DataService, SQLiteV15DataService)
+            If svc Is Nothing Then
                 MessageBox.Show("Activar solo esta disponible en modo SQLite (V1.5).", "Ingresos V1.5", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Return
             End If
-            Using cnx As New SQLiteConnection(svc14.ConnectionString)
+            Using cnx As New SQLiteConnection(svc.ConnectionString)
                 cnx.Open()
                 Using tx = cnx.BeginTransaction()
                     ' Update cabecera ventas. A sale without payment rows carries its kind in estado, so
@@ -1290,7 +1290,7 @@ Partial Public Class FrmIngresosV15
                         cmd.ExecuteNonQuery()
                     End Using
                     ' recetas: reaplica el descuento de items de la venta reactivada
-                    Dim srvRec As New RecipeService(svc14.ConnectionString)
+                    Dim srvRec As New RecipeService(svc.ConnectionString)
                     ' Mirrors the anular call with -1, on the same transaction as the estado
                     ' change. A reactivated sale takes its ingredients out of stock again only
                     ' when this commit succeeds.
