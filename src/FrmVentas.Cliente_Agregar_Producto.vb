@@ -22,24 +22,24 @@ Partial Public Class FrmVentas
 
         If Cmb_Dato.Text <> "" Then
 
-            Dim Dato1 = Cmb_TCliente.Text
-            Dim Dato2 = Cmb_Dato.Text
-            Instruccion = "SELECT Nombre, Direccion, Anexo FROM Clientes WHERE [" & Dato1.Replace("]", "]]") & "] = '" & Dato2.Replace("'", "''") & "'"
+            Dim Tipo_ID = Cmb_TCliente.Text
+            Dim ID_Cliente = Cmb_Dato.Text
+            Instruccion = "SELECT Nombre, Direccion, Anexo FROM Clientes WHERE [" & Tipo_ID.Replace("]", "]]") & "] = '" & ID_Cliente.Replace("'", "''") & "'"
             Dim Tabla = Fun_Cargar_Datos_Multiples("Datos")
-            Dim Dato4 = Tabla.Rows(0)("Nombre").ToString
-            Txt_Cliente.Text = Dato4
+            Dim Nombre_Cliente = Tabla.Rows(0)("Nombre").ToString
+            Txt_Cliente.Text = Nombre_Cliente
             Temporal = Convert.ToString(Tabla.Rows(0)("Direccion").ToString) & "-" & Convert.ToString(Tabla.Rows(0)("Anexo").ToString)
 
             Instruccion = "SELECT COUNT(Mesa) FROM Mesas WHERE Mesa= '" & Nombre_Mesa & "'"
             If Fun_Verificar_Consulta("Datos") = 0 Then
                 Instruccion = "INSERT INTO Mesas (Mesa,Tipo_ID_Cliente, ID_Cliente, Cliente)"
-                Instruccion = Instruccion & "VALUES ('" & Nombre_Mesa & "','" & Dato1.Replace("'", "''") & "','" & Dato2.Replace("'", "''") & "','" & Dato4.Replace("'", "''") & "')"
+                Instruccion = Instruccion & "VALUES ('" & Nombre_Mesa & "','" & Tipo_ID.Replace("'", "''") & "','" & ID_Cliente.Replace("'", "''") & "','" & Nombre_Cliente.Replace("'", "''") & "')"
                 Fun_Ejecutar_Consulta("Datos")
             Else
                 Instruccion = "UPDATE Mesas SET "
-                Instruccion = Instruccion & "Tipo_ID_Cliente ='" & Dato1.Replace("'", "''") & "', "
-                Instruccion = Instruccion & "ID_Cliente ='" & Dato2.Replace("'", "''") & "', "
-                Instruccion = Instruccion & "Cliente ='" & Dato4.Replace("'", "''") & "' "
+                Instruccion = Instruccion & "Tipo_ID_Cliente ='" & Tipo_ID.Replace("'", "''") & "', "
+                Instruccion = Instruccion & "ID_Cliente ='" & ID_Cliente.Replace("'", "''") & "', "
+                Instruccion = Instruccion & "Cliente ='" & Nombre_Cliente.Replace("'", "''") & "' "
                 Instruccion = Instruccion & "WHERE Mesa = '" & Nombre_Mesa & "'"
                 Fun_Ejecutar_Consulta("Datos")
             End If
