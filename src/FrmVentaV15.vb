@@ -1331,10 +1331,10 @@ Public Class FrmVentaV15
                     Dim f As Font = If(_comandaEsAdicion AndAlso Not String.IsNullOrEmpty(l.ImpresoAt), fTachada, fLista)
                     Dim texto As String = $"{l.Cantidad:0.##} x {l.Nombre}"
                     ' El texto se limita a dos líneas como máximo.
-                    Dim anchoTextoPx As Integer = CInt(Math.Ceiling(Math.Min(e.Graphics.MeasureString(texto, f, 266).Height, f.Height * 2)))
-                    e.Graphics.DrawString(texto, f, Brushes.Black, New RectangleF(10, y, 266, anchoTextoPx), fmtLinea)
+                    Dim altoTextoPx As Integer = CInt(Math.Ceiling(Math.Min(e.Graphics.MeasureString(texto, f, 266).Height, f.Height * 2)))
+                    e.Graphics.DrawString(texto, f, Brushes.Black, New RectangleF(10, y, 266, altoTextoPx), fmtLinea)
                     ' Each item row advances at least 26 px, even for short one-line text.
-                    y += Math.Max(26, anchoTextoPx + 2)
+                    y += Math.Max(26, altoTextoPx + 2)
                     If Not String.IsNullOrWhiteSpace(l.Nota) Then
                         e.Graphics.DrawString("* " & l.Nota.Trim(), fSubLinea, Brushes.Black, New RectangleF(28, y, 240, fSubLinea.Height * 3), fmtLinea)
                         Dim hNotaPx As Single = e.Graphics.MeasureString("* " & l.Nota.Trim(), fSubLinea, 240).Height
