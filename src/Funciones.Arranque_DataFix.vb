@@ -196,9 +196,9 @@ Partial Module Funciones
         ' The flag is True when the connection was already open. The method opens it only when it
         ' was not, and the Finally closes it only in that case, so a caller's open connection
         ' stays open.
-        Dim estabaCerrada As Boolean = (Variables_Generales.Conexion_Datos.State = ConnectionState.Open)
+        Dim estabaAbierta As Boolean = (Variables_Generales.Conexion_Datos.State = ConnectionState.Open)
         Try
-            If Not estabaCerrada Then Variables_Generales.Conexion_Datos.Open()
+            If Not estabaAbierta Then Variables_Generales.Conexion_Datos.Open()
             Using cmdP2 As New OleDb.OleDbCommand("UPDATE Productos SET Precio_2 = Precio WHERE Precio_2 IS NULL", Variables_Generales.Conexion_Datos)
                 Dim a As Integer = cmdP2.ExecuteNonQuery()
                 ' A log entry is written only when rows changed. A second run updates zero rows
@@ -210,7 +210,7 @@ Partial Module Funciones
                 If b > 0 Then log.Warn("Access", b & " productos Precio_3 NULL -> Precio")
             End Using
         Finally
-            If Not estabaCerrada AndAlso Variables_Generales.Conexion_Datos.State = ConnectionState.Open Then
+            If Not estabaAbierta AndAlso Variables_Generales.Conexion_Datos.State = ConnectionState.Open Then
                 Variables_Generales.Conexion_Datos.Close()
             End If
         End Try
@@ -234,9 +234,9 @@ Partial Module Funciones
         Dim logEp As New Callavia.Infrastructure.Services.FileLogger("DataFixEgresosMetodo")
         ' The flag has the same meaning as in DataFixPreciosNull: the Finally closes
         ' Conexion_Registros only if this method opened it.
-        Dim estabaCerradaEp As Boolean = (Variables_Generales.Conexion_Registros.State = ConnectionState.Open)
+        Dim estabaAbiertaEp As Boolean = (Variables_Generales.Conexion_Registros.State = ConnectionState.Open)
         Try
-            If Not estabaCerradaEp Then Variables_Generales.Conexion_Registros.Open()
+            If Not estabaAbiertaEp Then Variables_Generales.Conexion_Registros.Open()
 
             Dim mapaMetodo As New Dictionary(Of String, String)()
             Try
@@ -289,7 +289,7 @@ Partial Module Funciones
                 logEp.Warn("SQLite", rellenadas & " egresos legacy repoblados metodo_pago desde Registros.accdb por legacy_access_id")
             End If
         Finally
-            If Not estabaCerradaEp AndAlso Variables_Generales.Conexion_Registros.State = ConnectionState.Open Then
+            If Not estabaAbiertaEp AndAlso Variables_Generales.Conexion_Registros.State = ConnectionState.Open Then
                 Variables_Generales.Conexion_Registros.Close()
             End If
         End Try
@@ -317,9 +317,9 @@ Partial Module Funciones
         End Try
 
         Dim log As New Callavia.Infrastructure.Services.FileLogger("DataFixRubros")
-        Dim estabaCerrada As Boolean = (Variables_Generales.Conexion_Registros.State = ConnectionState.Open)
+        Dim estabaAbierta As Boolean = (Variables_Generales.Conexion_Registros.State = ConnectionState.Open)
         Try
-            If Not estabaCerrada Then Variables_Generales.Conexion_Registros.Open()
+            If Not estabaAbierta Then Variables_Generales.Conexion_Registros.Open()
 
             Dim rubrosAcc As New List(Of Tuple(Of String, String, String))() ' (Concepto, Codigo, ID-Access)
             Try
@@ -366,7 +366,7 @@ Partial Module Funciones
                 log.Warn("SQLite", insertados & " rubros poblados en rubros_egreso desde Access Rubros")
             End If
         Finally
-            If Not estabaCerrada AndAlso Variables_Generales.Conexion_Registros.State = ConnectionState.Open Then
+            If Not estabaAbierta AndAlso Variables_Generales.Conexion_Registros.State = ConnectionState.Open Then
                 Variables_Generales.Conexion_Registros.Close()
             End If
         End Try
