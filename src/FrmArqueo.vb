@@ -880,8 +880,8 @@ Public Class FrmArqueo
                 Instruccion += " WHERE  Fecha = @FechaInicio AND Caja = '2' "
                 ' Rows(0) requires a Caja = '2' row for the date. Its Detalle identifies the count
                 ' on the server, which is deleted before the local row.
-                Dim instruccionArqueoId As String = Fun_Consulta_Fecha("Registros", Dtp_Fecha.Value.ToShortDateString).Rows(0).Item(0).ToString
-                Call Eliminar_Arqueo_Online(instruccionArqueoId)
+                Dim arqueoId As String = Fun_Consulta_Fecha("Registros", Dtp_Fecha.Value.ToShortDateString).Rows(0).Item(0).ToString
+                Call Eliminar_Arqueo_Online(arqueoId)
             End If
 
             '###########################################################
