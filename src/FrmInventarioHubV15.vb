@@ -1566,9 +1566,9 @@ Partial Public Class FrmInventarioHubV15
             ' ConEmp and three times in Unidades.
             If dtDescuentos IsNot Nothing Then
                 For Each r As DataRow In dtDescuentos.Rows
-                    Dim ff2 As String = Convert.ToString(r("f"))
-                    conEmpPorFecha(ff2) = If(IsDBNull(r("con_emp")), 0, Convert.ToInt32(r("con_emp")))
-                    unidadesEmpPorFecha(ff2) = If(IsDBNull(r("unidades")), 0D, Convert.ToDecimal(r("unidades")))
+                    Dim fecha As String = Convert.ToString(r("f"))
+                    conEmpPorFecha(fecha) = If(IsDBNull(r("con_emp")), 0, Convert.ToInt32(r("con_emp")))
+                    unidadesEmpPorFecha(fecha) = If(IsDBNull(r("unidades")), 0D, Convert.ToDecimal(r("unidades")))
                 Next
             End If
 
