@@ -695,12 +695,12 @@ inta:            Next
                             ' writes nothing.
                             ajusteInsumos = strFisico - strValorInsumo
                             If strValorInsumo IsNot Nothing AndAlso ajusteInsumos <> 0 Then
-                                Dim strU2 As String
+                                Dim strTipo As String
                                 If ajusteInsumos > 0 Then
-                                    strU2 = "Ajuste-Entrada"
+                                    strTipo = "Ajuste-Entrada"
                                     Entradas = Entradas + ajusteInsumos
                                 Else
-                                    strU2 = "Ajuste-Daño"
+                                    strTipo = "Ajuste-Daño"
                                     ' Danos adds up negative values, so the final message shows
                                     ' losses as a negative number.
                                     Danos = Danos + ajusteInsumos
@@ -719,7 +719,7 @@ inta:            Next
                                 ' formats.
                                 Comando.Parameters.AddWithValue("@Fecha", CStr(Fecha))
                                 Comando.Parameters.AddWithValue("@Cantidad", ajusteInsumos)
-                                Comando.Parameters.AddWithValue("@Tipo", strU2)
+                                Comando.Parameters.AddWithValue("@Tipo", strTipo)
                                 Comando.Parameters.AddWithValue("@Hora", CStr(Hora))
                                 Comando.Parameters.AddWithValue("@Usuario", Usuario)
                                 Comando.ExecuteNonQuery()
