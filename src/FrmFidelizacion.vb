@@ -197,15 +197,15 @@ Public Class FrmFidelizacion
 
     Private Sub Redimir_Click(sender As Object, e As EventArgs) Handles Redimir.Click
         If Puntos_Totales > 0 And Not Txt_Cantidad.Text = "" Then
-            Dim Puntos_Acumulables2 As Integer = Txt_Cantidad.Text
+            Dim Puntos_Redimir As Integer = Txt_Cantidad.Text
             'Descontar puntos
-            If Puntos_Acumulables2 <= Puntos_Totales And Puntos_Acumulables2 > 0 Then
+            If Puntos_Redimir <= Puntos_Totales And Puntos_Redimir > 0 Then
                 Instruccion = "INSERT INTO Fidelizacion (Fecha, Concepto, Cantidad, Estado, Id_Cliente, ID_Factura ) "
-                Instruccion = Instruccion & "VALUES ('" & Fecha & "','Redencion'," & Puntos_Acumulables2 & ",'Activa','" & ID_Cliente & "', " & Ultimo_ID_Factura_Fidelizado & ")"
+                Instruccion = Instruccion & "VALUES ('" & Fecha & "','Redencion'," & Puntos_Redimir & ",'Activa','" & ID_Cliente & "', " & Ultimo_ID_Factura_Fidelizado & ")"
                 Fun_Ejecutar_Consulta("Registros")
 
                 'Actualizar puntos
-                Puntos_Totales -= Puntos_Acumulables2
+                Puntos_Totales -= Puntos_Redimir
                 Instruccion = "UPDATE Fidelizacion Set "
                 Instruccion = Instruccion & "Cantidad =" & Puntos_Totales & " "
                 Instruccion = Instruccion & " WHERE ID_Cliente = '" & ID_Cliente & "' AND Concepto = 'Puntos' "
