@@ -802,7 +802,7 @@ Public Class FrmIngresos
             Dim posicion_texto = 0
             Dim linea_vector As Object()
             Dim estado As String
-            Dim fila1 As Integer
+            Dim ancho_util As Integer
 
             Dim t_Fecha As String
             Dim t_hora As String
@@ -819,7 +819,7 @@ Public Class FrmIngresos
 
             ReDim linea_vector(6)
 
-            fila1 = 0
+            ancho_util = 0
 
             Dim formatoCentro = New System.Drawing.StringFormat()
             formatoCentro.Alignment = StringAlignment.Center
@@ -841,7 +841,7 @@ Public Class FrmIngresos
                 linea_vector(5) = 32
                 linea_vector(6) = 15
 
-                fila1 = 180
+                ancho_util = 180
 
             Else
 
@@ -855,7 +855,7 @@ Public Class FrmIngresos
                 linea_vector(5) = 71
                 linea_vector(6) = 60
 
-                fila1 = 245
+                ancho_util = 245
 
             End If
 
@@ -870,31 +870,31 @@ Public Class FrmIngresos
             Dim fuenteDato As New Font("Arial", 10, FontStyle.Regular)
 
             fuente = fuente1
-            e.Graphics.DrawString(Nombre_Empresa.Trim(), fuente1, Brushes.Black, New RectangleF(0, posicion_texto, fila1, fuente1.Height), formatoCentro)
+            e.Graphics.DrawString(Nombre_Empresa.Trim(), fuente1, Brushes.Black, New RectangleF(0, posicion_texto, ancho_util, fuente1.Height), formatoCentro)
 
 
             ' NIT / documentacion
             If Not String.IsNullOrWhiteSpace(Nit_Empresa) Then
                 posicion_texto += 18
-                DibujarPrefijoValorCentrado(e.Graphics, "NIT:", Nit_Empresa.Trim(), fuente1, fuenteDato, fila1, posicion_texto)
+                DibujarPrefijoValorCentrado(e.Graphics, "NIT:", Nit_Empresa.Trim(), fuente1, fuenteDato, ancho_util, posicion_texto)
             End If
 
             ' Teléfono
             If Not String.IsNullOrWhiteSpace(Telefono) Then
                 posicion_texto += 18
-                DibujarPrefijoValorCentrado(e.Graphics, "Tel:", Telefono.Trim(), fuente1, fuenteDato, fila1, posicion_texto)
+                DibujarPrefijoValorCentrado(e.Graphics, "Tel:", Telefono.Trim(), fuente1, fuenteDato, ancho_util, posicion_texto)
             End If
 
             ' ciudad
             If Not String.IsNullOrWhiteSpace(Ciudad_Empresa) Then
                 posicion_texto += 18
-                e.Graphics.DrawString(Ciudad_Empresa.Trim(), fuenteDato, Brushes.Black, New RectangleF(0, posicion_texto, fila1, fuenteDato.Height), formatoCentro)
+                e.Graphics.DrawString(Ciudad_Empresa.Trim(), fuenteDato, Brushes.Black, New RectangleF(0, posicion_texto, ancho_util, fuenteDato.Height), formatoCentro)
             End If
 
             ' direccion  
             If Not String.IsNullOrWhiteSpace(Direccion_Empresa) Then
                 posicion_texto += 18
-                e.Graphics.DrawString(Direccion_Empresa.Trim(), fuenteDato, Brushes.Black, New RectangleF(0, posicion_texto, fila1, fuenteDato.Height), formatoCentro)
+                e.Graphics.DrawString(Direccion_Empresa.Trim(), fuenteDato, Brushes.Black, New RectangleF(0, posicion_texto, ancho_util, fuenteDato.Height), formatoCentro)
             End If
 
             '// Con dos saltos de linea y la posicion anterior, se construye una nueva posicion (yes)
@@ -906,7 +906,7 @@ Public Class FrmIngresos
 
             '// Se escriben los datos de la filia en el printdocument.e.graphics
             '// parametros: Valor, tipografia, color, posicionx, posiciony
-            e.Graphics.DrawString("No Responsable de IVA", fuente, Brushes.Black, New RectangleF(0, posicion_texto, fila1, fuente.Height), formatoCentro)
+            e.Graphics.DrawString("No Responsable de IVA", fuente, Brushes.Black, New RectangleF(0, posicion_texto, ancho_util, fuente.Height), formatoCentro)
 
             posicion_texto = posicion_texto + 15
 
