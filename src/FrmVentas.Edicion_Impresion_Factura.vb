@@ -238,7 +238,7 @@ Partial Public Class FrmVentas
             Dim Posición_X() As Object
             Dim N_Mesa As String = Mid(Nombre_Mesa, 5, 2)
             Dim Numero As String
-            Dim inicio_x As Integer = Nothing
+            Dim ancho_util As Integer = Nothing
             Dim caracteres As Integer
             Dim formato As New StringFormat
             formato.Alignment = StringAlignment.Center
@@ -253,17 +253,17 @@ Partial Public Class FrmVentas
             End If
             Tamaño_Linea += 80
 
-            ' A print limit of 21 selects the narrower layout. inicio_x is the width used to
+            ' A print limit of 21 selects the narrower layout. ancho_util is the width used to
             ' center the header text.
             If Limite_Impresion = 21 Then
                 Tamaño_Linea = 170
 
                 Posición_X = {5, 18, 39, 36, 25, 32, 15}
-                inicio_x = 180
+                ancho_util = 180
             Else
                 Tamaño_Linea = 170
                 Posición_X = {45, 70, 80, 81, 70, 71, 60}
-                inicio_x = 245
+                ancho_util = 245
             End If
 
             ' Posición_X(0) positions the logo and Posición_X(6) the thank-you text. DrawImage
@@ -275,34 +275,34 @@ Partial Public Class FrmVentas
 
             Fuente = letraTitulo
 
-            e.Graphics.DrawString(Nombre_Empresa.Trim, letraTitulo, Brushes.Black, New RectangleF(0, Tamaño_Linea, inicio_x, letraTitulo.Height), formato)
+            e.Graphics.DrawString(Nombre_Empresa.Trim, letraTitulo, Brushes.Black, New RectangleF(0, Tamaño_Linea, ancho_util, letraTitulo.Height), formato)
 
             ' Each optional header line advances the position only when it has text, so empty
             ' fields leave no gaps.
             If Not String.IsNullOrWhiteSpace(Nit_Empresa) Then
                 Tamaño_Linea += 18
-                DibujarPrefijoValorCentrado(e.Graphics, "NIT:", Nit_Empresa.Trim, letraTitulo, letraNormal, inicio_x, Tamaño_Linea)
+                DibujarPrefijoValorCentrado(e.Graphics, "NIT:", Nit_Empresa.Trim, letraTitulo, letraNormal, ancho_util, Tamaño_Linea)
             End If
 
             If Not String.IsNullOrWhiteSpace(Telefono) Then
                 Tamaño_Linea += 18
-                DibujarPrefijoValorCentrado(e.Graphics, "Tel:", Telefono.Trim, letraTitulo, letraNormal, inicio_x, Tamaño_Linea)
+                DibujarPrefijoValorCentrado(e.Graphics, "Tel:", Telefono.Trim, letraTitulo, letraNormal, ancho_util, Tamaño_Linea)
             End If
 
             If Not String.IsNullOrWhiteSpace(Ciudad_Empresa) Then
                 Tamaño_Linea += 18
-                e.Graphics.DrawString(Ciudad_Empresa.Trim, letraNormal, Brushes.Black, New RectangleF(0, Tamaño_Linea, inicio_x, letraNormal.Height), formato)
+                e.Graphics.DrawString(Ciudad_Empresa.Trim, letraNormal, Brushes.Black, New RectangleF(0, Tamaño_Linea, ancho_util, letraNormal.Height), formato)
             End If
 
             If Not String.IsNullOrWhiteSpace(Direccion_Empresa) Then
                 Tamaño_Linea += 18
-                e.Graphics.DrawString(Direccion_Empresa.Trim, letraNormal, Brushes.Black, New RectangleF(0, Tamaño_Linea, inicio_x, letraNormal.Height), formato)
+                e.Graphics.DrawString(Direccion_Empresa.Trim, letraNormal, Brushes.Black, New RectangleF(0, Tamaño_Linea, ancho_util, letraNormal.Height), formato)
             End If
 
             Tamaño_Linea += 30
 
             Fuente = New Font("Arial", 6, FontStyle.Bold)
-            e.Graphics.DrawString("No responsable de IVA", Fuente, Brushes.Black, New RectangleF(0, Tamaño_Linea, inicio_x, Fuente.Height), formato)
+            e.Graphics.DrawString("No responsable de IVA", Fuente, Brushes.Black, New RectangleF(0, Tamaño_Linea, ancho_util, Fuente.Height), formato)
             Fuente = New Font("Arial", 8, FontStyle.Regular)
 
             Tamaño_Linea += 15
