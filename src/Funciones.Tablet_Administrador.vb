@@ -441,30 +441,30 @@ Partial Module Funciones
             'Actualizar Datos
             If Tabla_Clientes.Rows.Count > 0 Then
 
-                For Each fila As DataColumn In Tabla_Clientes.Columns
-                    If Not IsDBNull(Tabla_Clientes.Rows(0).Item(fila.ColumnName).ToString) Then
-                        Select Case fila.ColumnName
+                For Each columna As DataColumn In Tabla_Clientes.Columns
+                    If Not IsDBNull(Tabla_Clientes.Rows(0).Item(columna.ColumnName).ToString) Then
+                        Select Case columna.ColumnName
                             Case "Tipo_ID_Cliente"
-                                Mesa.Cmb_TCliente.Text = Tabla_Clientes.Rows(0).Item(fila.ColumnName).ToString
+                                Mesa.Cmb_TCliente.Text = Tabla_Clientes.Rows(0).Item(columna.ColumnName).ToString
                             Case "ID_Cliente"
-                                Mesa.Cmb_Dato.Text = Tabla_Clientes.Rows(0).Item(fila.ColumnName).ToString
+                                Mesa.Cmb_Dato.Text = Tabla_Clientes.Rows(0).Item(columna.ColumnName).ToString
                             Case "Cliente"
-                                Mesa.Txt_Cliente.Text = Tabla_Clientes.Rows(0).Item(fila.ColumnName).ToString
+                                Mesa.Txt_Cliente.Text = Tabla_Clientes.Rows(0).Item(columna.ColumnName).ToString
                             Case "Direccion"
-                                Mesa.Direccion.Text = Tabla_Clientes.Rows(0).Item(fila.ColumnName).ToString
+                                Mesa.Direccion.Text = Tabla_Clientes.Rows(0).Item(columna.ColumnName).ToString
                             Case "Nota"
-                                Mesa.Anotaciones.Text = Tabla_Clientes.Rows(0).Item(fila.ColumnName).ToString
+                                Mesa.Anotaciones.Text = Tabla_Clientes.Rows(0).Item(columna.ColumnName).ToString
                             Case "Telefono"
-                                Mesa.Txt_Telefono.Text = Tabla_Clientes.Rows(0).Item(fila.ColumnName).ToString
+                                Mesa.Txt_Telefono.Text = Tabla_Clientes.Rows(0).Item(columna.ColumnName).ToString
                             Case "Domicilio"
                                 ' Domicilio goes to a module-level variable, not to a control.
-                                Domicilio = Tabla_Clientes.Rows(0).Item(fila.ColumnName).ToString
+                                Domicilio = Tabla_Clientes.Rows(0).Item(columna.ColumnName).ToString
                             Case "Modo"
-                                modo = Tabla_Clientes.Rows(0).Item(fila.ColumnName).ToString
+                                modo = Tabla_Clientes.Rows(0).Item(columna.ColumnName).ToString
 
                         End Select
                     End If
-                Next fila
+                Next columna
 
 
             End If
