@@ -669,17 +669,17 @@ Partial Module Funciones
 
             ' Actualizar campo Grupo en tabla Insumos si existe
             Esquema = Conexion_Datos.GetOleDbSchemaTable(OleDbSchemaGuid.Tables, New Object() {Nothing, Nothing, Nothing, "TABLE"})
-            ' Despite the name, this is True when the table Insumos exists. The column itself is
+            ' This is True when the table Insumos exists. The column itself is
             ' probed below.
-            Dim ExisteColumna As Boolean = False
+            Dim ExisteTablaInsumos As Boolean = False
             For Each Renglon In Esquema.Rows
                 If Renglon.ItemArray(2).ToString = "Insumos" Then
-                    ExisteColumna = True
+                    ExisteTablaInsumos = True
                     Exit For
                 End If
             Next
 
-            If ExisteColumna Then
+            If ExisteTablaInsumos Then
                 ' Verificar si la tabla Insumos tiene el campo Grupo
                 Try
                     ' WHERE 1=0 returns no rows but still fails when Grupo is missing. Any
