@@ -68,7 +68,7 @@ Partial Public Class FrmVentas
 
                         ' Id que será el nuevo de acuerdo a la cantidad de registros existentes
                         Dim Id_Comanda As Integer
-                        Dim Cantidad As Integer
+                        Dim Total_linea As Integer
                         Dim Producto As String
                         Dim Cant As String
                         Dim Precio As String
@@ -149,17 +149,17 @@ Partial Public Class FrmVentas
                                 Producto = Fila_Encontradas.Cells("Producto").Value
                                 Cant = Fila_Encontradas.Cells("Cantidad").Value
                                 Precio = Fila_Encontradas.Cells("Precio").Value
-                                ' Cantidad holds the line total, not the quantity. Because it is
+                                ' Total_linea holds the line total. Because it is
                                 ' an Integer, the product is rounded to a whole number with halves
                                 ' going to even, for example 2 × 1.25 = 2.5 stored as 2.
-                                Cantidad = CDbl(Cant) * CDbl(Precio)
+                                Total_linea = CDbl(Cant) * CDbl(Precio)
 
                                 ' Instruccion para almacenar informacion
                                 Instruccion = "INSERT INTO Control_Pedidos (ID_Comanda, Fecha, Producto, Cantidad, Precio, Total,  Estado, Hora_Realizacion, Mesa, Usuario, Tipo, Id_Factura)"
                                 ' The quantity is written with the invariant culture so its
                                 ' decimal separator is always "."; text values have single quotes
                                 ' doubled. Each line is stored as "Impresa" with Id_Factura 0.
-                                Instruccion = Instruccion & " VALUES (" & Id_Comanda & ",'" & Ultima_Fecha & "','" & Replace(Producto, "'", "''") & "'," & CDbl(Cant).ToString(Globalization.CultureInfo.InvariantCulture) & ",'" & Replace(Precio, "'", "''") & "','" & Cantidad & "','" & "Impresa" & "','" & Hora_Entrante & "','" & Replace(Nombre_Mesa, "'", "''") & "','" & Replace(Usuario, "'", "''") & "','" & Tipo_Impresion & "',0)"
+                                Instruccion = Instruccion & " VALUES (" & Id_Comanda & ",'" & Ultima_Fecha & "','" & Replace(Producto, "'", "''") & "'," & CDbl(Cant).ToString(Globalization.CultureInfo.InvariantCulture) & ",'" & Replace(Precio, "'", "''") & "','" & Total_linea & "','" & "Impresa" & "','" & Hora_Entrante & "','" & Replace(Nombre_Mesa, "'", "''") & "','" & Replace(Usuario, "'", "''") & "','" & Tipo_Impresion & "',0)"
 
                                 Fun_Ejecutar_Consulta("Registros")
 
