@@ -182,7 +182,7 @@ Public Class FrmProductos
         Dim Costo As Integer
         Dim Producto As String = Lista_Productos.Rows(Lista_Productos.CurrentRow.Index).Cells("Producto").Value
         Dim Codigo As String
-        Dim Estado As String = Lista_Productos.Rows(Lista_Productos.CurrentRow.Index).Cells("Inventario_Directo").Value
+        Dim Inventario_Directo As String = Lista_Productos.Rows(Lista_Productos.CurrentRow.Index).Cells("Inventario_Directo").Value
         Dim Fecha As Date = Now.ToShortDateString
         Dim Index As Integer = Lista_Productos.CurrentRow.Index
         Dim Columna As String = Lista_Productos.Columns(Lista_Productos.CurrentCell.ColumnIndex).Name.ToString
@@ -228,10 +228,9 @@ Public Class FrmProductos
 
 
                 Case "Costo"
-                    ' Estado holds the Inventario_Directo value here. Cost is saved only for
-                    ' direct-stock products, since only they have an Insumos row with the same
-                    ' name.
-                    If Costo >= 0 And Estado Then
+                    ' Cost is saved only for direct-stock products, since only they have an
+                    ' Insumos row with the same name.
+                    If Costo >= 0 And Inventario_Directo Then
 
                         Precio = Lista_Productos.Rows(Lista_Productos.CurrentRow.Index).Cells("Precio").Value
                         'actualizamos producto
