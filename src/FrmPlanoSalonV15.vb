@@ -517,11 +517,11 @@ Public Class FrmPlanoSalonV15
 
         ' A Nothing state is drawn as free. Option Compare Text makes these Case matches
         ' case-insensitive.
-        Select Case If(estado, "libre")
-            Case "ocupada", "por_cobrar"
+        Select Case If(estado, SalonMesasService.ESTADO_LIBRE)
+            Case SalonMesasService.ESTADO_OCUPADA, SalonMesasService.ESTADO_POR_COBRAR
                 ' Info de dinero y tiempo. Si está POR COBRAR el total se marca en
                 ' naranja.
-                Dim clrTot As Color = If(mesa.Estado = "por_cobrar", ClrPorCobrar, ClrNavy)
+                Dim clrTot As Color = If(mesa.Estado = SalonMesasService.ESTADO_POR_COBRAR, ClrPorCobrar, ClrNavy)
                 tile.Controls.Add(New Label() With {
                     .Text = Format(mesa.Total, "$ #,##0"),
                     .Font = New Font("Segoe UI", 11.5!, FontStyle.Bold),
@@ -531,7 +531,7 @@ Public Class FrmPlanoSalonV15
                     .Text = $"{mesa.Items} ít · {TiempoTranscurrido(mesa.AbiertaAt)}",
                     .Font = New Font("Segoe UI", 8.5!), .ForeColor = ClrSubTexto, .AutoSize = True,
                     .Location = New Point(14, 78), .BackColor = ClrCard})
-            Case "reservada"
+            Case SalonMesasService.ESTADO_RESERVADA
                 tile.Controls.Add(New Label() With {
                     .Text = If(mesa.ReservaHora, ""),
                     .Font = New Font("Segoe UI", 11, FontStyle.Bold),
@@ -565,9 +565,9 @@ Public Class FrmPlanoSalonV15
         ' Unknown or Nothing states fall back to the free color, consistent with the tile's Case
         ' Else.
         Select Case If(estado, "")
-            Case "ocupada" : Return ClrOcupada
-            Case "por_cobrar" : Return ClrPorCobrar
-            Case "reservada" : Return ClrReservada
+            Case SalonMesasService.ESTADO_OCUPADA : Return ClrOcupada
+            Case SalonMesasService.ESTADO_POR_COBRAR : Return ClrPorCobrar
+            Case SalonMesasService.ESTADO_RESERVADA : Return ClrReservada
             Case Else : Return ClrLibre
         End Select
     End Function
@@ -656,12 +656,12 @@ Public Class FrmPlanoSalonV15
             _menuMesa = New ContextMenuStrip()
             Dim menu As ContextMenuStrip = _menuMesa
             ' A Nothing state gets the free-table menu. An unrecognized state adds no items.
-            Select Case If(mesa.Estado, "libre")
-                Case "libre"
+            Select Case If(mesa.Estado, SalonMesasService.ESTADO_LIBRE)
+                Case SalonMesasService.ESTADO_LIBRE
                     menu.Items.Add($"Reservar mesa {mesa.Numero}...", Nothing, Sub()
                                                                                    ReservarMesaDialogo(mesa.Numero)
                                                                                End Sub)
-                Case "reservada"
+                Case SalonMesasService.ESTADO_RESERVADA
                     menu.Items.Add($"Cancelar reserva de mesa {mesa.Numero}", Nothing,
                                    Sub()
                                        ' The view is only refreshed when the service reports
@@ -669,14 +669,14 @@ Public Class FrmPlanoSalonV15
                                        ' shown.
                                        If SalonMesasService.CancelarReserva(mesa.Numero) Then RefrescarTodo()
                                    End Sub)
-                Case "ocupada"
+                Case SalonMesasService.ESTADO_OCUPADA
                     menu.Items.Add($"Marcar mesa {mesa.Numero} POR COBRAR", Nothing,
                                    Sub()
                                        If SalonMesasService.MarcarPorCobrar(mesa.Numero) Then RefrescarTodo()
                                    End Sub)
                     menu.Items.Add($"Liberar mesa {mesa.Numero} (cancelar)", Nothing,
                                    Sub() LiberarConConfirmacion(mesa.Numero))
-                Case "por_cobrar"
+                Case SalonMesasService.ESTADO_POR_COBRAR
                     menu.Items.Add($"Liberar mesa {mesa.Numero} (cobrada)", Nothing,
                                    Sub() LiberarConConfirmacion(mesa.Numero))
             End Select
