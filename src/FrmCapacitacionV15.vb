@@ -329,7 +329,7 @@ Partial Public Class FrmCapacitacionV15
             .Font = New Font("Segoe UI", 13, FontStyle.Bold), .ForeColor = ClrNavy,
             .AutoSize = True, .Margin = New Padding(0, 2, 0, 2)}, 0, 0)
         col.Controls.Add(New Label With {
-            .Text = $"Avance: {_tema.AvancePct}%  ·  {_tema.QuestionCount} pregunta(s) en el quiz  ·  Aprueba con {75}%",
+            .Text = $"Avance: {_tema.AvancePct}%  ·  {_tema.QuestionCount} pregunta(s) en el quiz  ·  Aprueba con {CapacitacionV15Service.APROBACION_PCT}%",
             .Font = New Font("Segoe UI", 9), .ForeColor = ClrSubTexto,
             .AutoSize = True, .Margin = New Padding(0, 0, 0, 8)}, 0, 1)
         ' El detalle puede ser muy grande y se desborda de la ventana, así
@@ -580,9 +580,8 @@ Partial Public Class FrmCapacitacionV15
         ' Integer percentage rounded down, so 2 of 3 gives 66, not 67. With 4 questions, 3 right
         ' gives exactly 75 and passes.
         Dim pct As Integer = CInt(Math.Floor(_aciertos * 100.0 / Math.Max(vistas, 1)))
-        ' An abandoned quiz never passes, even at 100% of the questions reached. The 75 here must
-        ' match the figures shown in the module menu and on the result screen.
-        Dim aprobado As Boolean = Not abandonado AndAlso pct >= 75
+        ' An abandoned quiz never passes, even at 100% of the questions reached.
+        Dim aprobado As Boolean = Not abandonado AndAlso pct >= CapacitacionV15Service.APROBACION_PCT
         ' Sube al panel lo anotado pendiente.
         DrenarEnBackground()
 
@@ -597,7 +596,7 @@ Partial Public Class FrmCapacitacionV15
             .AutoSize = True, .Margin = New Padding(0, 6, 0, 6)}, 0, 0)
         col.Controls.Add(New Label With {
             .Text = $"{_colaborador.Nombre}: {_aciertos} de {vistas} correctas ({pct}%). " &
-                    If(aprobado, "¡Excelente trabajo!", $"Necesitas {75}% para aprobar. Repasa las tarjetas y reintenta."),
+                    If(aprobado, "¡Excelente trabajo!", $"Necesitas {CapacitacionV15Service.APROBACION_PCT}% para aprobar. Repasa las tarjetas y reintenta."),
             .Font = New Font("Segoe UI", 11), .ForeColor = ClrSubTexto,
             .AutoSize = True, .MaximumSize = New Size(600, 0), .Margin = New Padding(0, 0, 0, 10)}, 0, 1)
 
