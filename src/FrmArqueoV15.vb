@@ -257,7 +257,7 @@ Public Class FrmArqueoV15
             .Format = DateTimePickerFormat.[Short],
             .Dock = DockStyle.Fill, .Margin = New Padding(2, 18, 6, 18),
             .Font = New Font("Segoe UI", 9.0F),
-            .Value = ArqueoCuadreService.FechaDiaLaboral(Date.Now, 5) ' antes de las 5 AM = día anterior
+            .Value = ArqueoCuadreService.FechaDiaLaboral(Date.Now, ArqueoCuadreService.HORA_ARQUEO_DEFAULT) ' antes de las 5 AM = día anterior
         }
         ' Changing the date re-runs detection, which can switch the form between capture and view
         ' mode and reloads every figure.
