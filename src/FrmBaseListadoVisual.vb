@@ -660,7 +660,7 @@ Public MustInherit Class FrmBaseListadoVisual
     ''' </summary>
     Private Function CrearBotonCRUD(ByVal texto As String, ByVal ancho As Integer) As Button
         ' BTN_HEIGHT for every button; the 8 px left margin spaces them apart in pnlActions.
-        Return New Button() With {.Text = texto, .Size = New Size(ancho, BTN_HEIGHT), .Margin = New Padding(8, 0, 0, 0)}
+        Return New Button() With {.Text = texto, .Size = New Size(ancho, BTN_HEIGHT), .Margin = New Padding(BTN_MARGIN, 0, 0, 0)}
     End Function
 
     ''' <summary>
@@ -824,7 +824,7 @@ Public MustInherit Class FrmBaseListadoVisual
             End If
         Next
         ' Clamped to 48..150: three 50 px rows give 150, one row gives 50, and no rows give 48.
-        Dim tam As Integer = Math.Min(150, Math.Max(48, altoTotal))
+        Dim tam As Integer = Math.Min(DETAIL_IMAGE_SIZE_PX, Math.Max(48, altoTotal))
         Dim tamCuadrado As Size = New Size(tam, tam)
         pb.Size = tamCuadrado
         pb.MinimumSize = tamCuadrado
