@@ -665,7 +665,7 @@ Public Class FrmVerificacionInventarioV15
 
         BtnConfirmar = New Button With {
             .Text = "Confirmar",
-            .Size = New Size(150, 62),
+            .Size = New Size(BTN_PRIMARY_W, BTN_HEIGHT),
             .Location = New Point(16, 12),
             .Anchor = AnchorStyles.Bottom Or AnchorStyles.Left,
             .FlatStyle = FlatStyle.Flat,
