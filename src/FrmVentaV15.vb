@@ -1134,7 +1134,7 @@ Public Class FrmVentaV15
                     "Enviada a cocina: " & HoraImpresionAmPm(l.ImpresoAt)
             End If
             Dim celdaNota As DataGridViewCell = GridPedido.Rows(idx).Cells("Nota")
-            celdaNota.Style.ForeColor = If(conNota, Color.FromArgb(41, 128, 185), Color.FromArgb(200, 200, 200))
+            celdaNota.Style.ForeColor = If(conNota, ClrAzul, Color.FromArgb(200, 200, 200))
             If conNota Then celdaNota.ToolTipText = l.Nota
         Next
         GridPedido.ResumeLayout()
