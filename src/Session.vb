@@ -32,7 +32,7 @@ Public Class Session
     ''' <summary>
     ''' Constructor con parámetros básicos
     ''' </summary>
-    Public Sub New(userId As String, token As String, Optional expiresInMinutes As Integer = 60)
+    Public Sub New(userId As String, token As String, Optional expiresInMinutes As Integer = SESSION_TIMEOUT_MINUTES)
         Me.New()
         Me.UserId = userId
         Me.Token = token

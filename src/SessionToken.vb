@@ -38,7 +38,7 @@ Public Class SessionToken
     ''' <summary>
     ''' Expiry uses local time. For example, 60 minutes from creation at 10:00 gives 11:00.
     ''' </summary>
-    Public Shared Function Create(userId As String, Optional expiresInMinutes As Integer = 60) As SessionToken
+    Public Shared Function Create(userId As String, Optional expiresInMinutes As Integer = SESSION_TIMEOUT_MINUTES) As SessionToken
         Dim tokenValue As String = GenerateSecureToken(userId)
         Dim createdAt As DateTime = DateTime.Now
         Dim expiresAt As DateTime = createdAt.AddMinutes(expiresInMinutes)
