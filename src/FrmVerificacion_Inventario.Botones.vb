@@ -561,7 +561,7 @@ Partial Public Class FrmVerificacion_Inventario
             Dim filtroMetodo As String = If(Cmb_MetodoFiltro IsNot Nothing AndAlso Cmb_MetodoFiltro.SelectedItem IsNot Nothing, Cmb_MetodoFiltro.SelectedItem.ToString(), "Total")
             Dim filtroGrupo As String = If(Cmb_GrupoFiltro IsNot Nothing AndAlso Cmb_GrupoFiltro.SelectedItem IsNot Nothing, Cmb_GrupoFiltro.SelectedItem.ToString(), "Todos")
             ' Page size defaults to 50 when no quantity is chosen.
-            Dim filtroCantidad As Integer = If(Cmb_CantidadFiltro IsNot Nothing AndAlso Cmb_CantidadFiltro.SelectedItem IsNot Nothing, CInt(Cmb_CantidadFiltro.SelectedItem), 50)
+            Dim filtroCantidad As Integer = If(Cmb_CantidadFiltro IsNot Nothing AndAlso Cmb_CantidadFiltro.SelectedItem IsNot Nothing, CInt(Cmb_CantidadFiltro.SelectedItem), DEFAULT_PAGE_SIZE)
 
             ' Actualizar tamaño de página
             _pageSize = filtroCantidad

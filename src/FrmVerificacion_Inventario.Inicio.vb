@@ -357,7 +357,7 @@ Partial Public Class FrmVerificacion_Inventario
             If Cmb_CantidadFiltro IsNot Nothing Then
                 ' Seleccionar el índice de 50 (que es la posición 1 en la lista)
                 For i As Integer = 0 To Cmb_CantidadFiltro.Items.Count - 1
-                    If CInt(Cmb_CantidadFiltro.Items(i)) = 50 Then
+                    If CInt(Cmb_CantidadFiltro.Items(i)) = DEFAULT_PAGE_SIZE Then
                         Cmb_CantidadFiltro.SelectedIndex = i
                         Exit For
                     End If
@@ -368,7 +368,7 @@ Partial Public Class FrmVerificacion_Inventario
             End If
 
             ' Resetear variables de paginación
-            _pageSize = 50
+            _pageSize = DEFAULT_PAGE_SIZE
             _pageIndex = 0
             ' The count is taken again because the filters were just reset.
             _totalItems = GetTotalItemsConFiltro()
