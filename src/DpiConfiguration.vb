@@ -77,7 +77,7 @@ Public Class DpiConfiguration
             ' gives 29.17 → 29.
             Case Else
                 ' Escalado proporcional basado en 144
-                Return CInt(35 * (CSng(dpi) / 144))
+                Return CInt(35 * (CSng(dpi) / DPI_144))
         End Select
     End Function
 #End Region

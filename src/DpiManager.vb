@@ -59,7 +59,7 @@ Public Class DpiManager
                 Return CUInt(g.DpiX)
             End Using
         Catch
-            Return 96UI ' DPI estándar como fallback
+            Return DpiConfiguration.DPI_96 ' DPI estándar como fallback
         End Try
     End Function
 
@@ -74,14 +74,14 @@ Public Class DpiManager
         End If
 
         ' Caso especial para monitores de alta densidad (28") - ajustes finos
-        If designDpi = 144UI AndAlso currentDpi = 96UI AndAlso designedSize.Width = 1100 AndAlso designedSize.Height = 1019 Then
+        If designDpi = DpiConfiguration.DPI_144 AndAlso currentDpi = DpiConfiguration.DPI_96 AndAlso designedSize.Width = 1100 AndAlso designedSize.Height = 1019 Then
             ' These pin the results for the three 144-DPI sizes in DpiConfiguration going to 96
             ' DPI. Each matches the rounded 2/3 scale, e.g. 1019 × 2/3 = 679.33 → 679 and 1000 ×
             ' 2/3 = 666.67 → 667.
             Return New Size(733, 679) ' Ajuste fino para ventanas medianas
-        ElseIf designDpi = 144UI AndAlso currentDpi = 96UI AndAlso designedSize.Width = 1800 AndAlso designedSize.Height = 924 Then
+        ElseIf designDpi = DpiConfiguration.DPI_144 AndAlso currentDpi = DpiConfiguration.DPI_96 AndAlso designedSize.Width = 1800 AndAlso designedSize.Height = 924 Then
             Return New Size(1200, 616) ' Ajuste fino para ventanas grandes
-        ElseIf designDpi = 144UI AndAlso currentDpi = 96UI AndAlso designedSize.Width = 1000 AndAlso designedSize.Height = 600 Then
+        ElseIf designDpi = DpiConfiguration.DPI_144 AndAlso currentDpi = DpiConfiguration.DPI_96 AndAlso designedSize.Width = 1000 AndAlso designedSize.Height = 600 Then
             Return New Size(667, 400) ' Ajuste fino para ventanas pequeñas
         End If
 
