@@ -22,7 +22,7 @@ Public Class FrmArqueo
         InitializeComponent()
 
         ' Configuración DPI automática del formulario
-        DpiManager.ConfigureFormDpiComplete(Me, 144UI, New Size(1800, 924), False)
+        DpiManager.ConfigureFormDpiComplete(Me, DpiConfiguration.DPI_144, DpiConfiguration.TAMAÑO_GRANDE, False)
 
     End Sub
 

@@ -7,7 +7,7 @@ Public Class FrmAsignados
         ' Llamada requerida por el Diseñador
         InitializeComponent()
         ' Configuración DPI OPTIMIZADA - Compatible con DpiFormBaseOptimized
-        DpiManager.ConfigureFormDpiComplete(Me, 144, New Size(1800, 924), False)
+        DpiManager.ConfigureFormDpiComplete(Me, DpiConfiguration.DPI_144, DpiConfiguration.TAMAÑO_GRANDE, False)
     End Sub
 
     Private Sub FrmAsignados_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load

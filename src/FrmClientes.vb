@@ -14,7 +14,7 @@ Public Class FrmClientes
         InitializeComponent()
 
         ' DPI setup
-        DpiManager.ConfigureFormDpiComplete(Me, 144, New Size(1800, 924), False)
+        DpiManager.ConfigureFormDpiComplete(Me, DpiConfiguration.DPI_144, DpiConfiguration.TAMAÑO_GRANDE, False)
     End Sub
 #End Region
     ''' <summary>

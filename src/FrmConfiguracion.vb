@@ -11,7 +11,7 @@ Public Class FrmConfiguracion
     Public Sub New()
         InitializeComponent()
         ' Scales the form for DPI against a 144 DPI design base at 1800x924.
-        DpiManager.ConfigureFormDpiComplete(Me, 144UI, New Size(1800, 924), False)
+        DpiManager.ConfigureFormDpiComplete(Me, DpiConfiguration.DPI_144, DpiConfiguration.TAMAÑO_GRANDE, False)
     End Sub
 
     Private Sub Frm_Load(sender As Object, e As EventArgs) Handles MyBase.Load

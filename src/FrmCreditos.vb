@@ -32,7 +32,7 @@ Public Class FrmCreditos
 
         ' ========== INICIALIZACIÓN OPTIMIZADA DPI ==========
         ' Configuración DPI - Formulario moderado
-        DpiManager.ConfigureFormDpiComplete(Me, 144, New Size(1800, 924), False)
+        DpiManager.ConfigureFormDpiComplete(Me, DpiConfiguration.DPI_144, DpiConfiguration.TAMAÑO_GRANDE, False)
     End Sub
     Private Sub Frm_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         FormularioColores.ConfigurarColoresFormulario(Me)

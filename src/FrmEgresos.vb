@@ -38,7 +38,7 @@ Public Class FrmEgresos
     Public Sub New()
         ' Llamada necesaria para el diseñador.
         InitializeComponent()
-        DpiManager.ConfigureFormDpiComplete(Me, 144UI, New Size(1800, 924), False)
+        DpiManager.ConfigureFormDpiComplete(Me, DpiConfiguration.DPI_144, DpiConfiguration.TAMAÑO_GRANDE, False)
     End Sub
 
     Private Sub FrmEgresos_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load

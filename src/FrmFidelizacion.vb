@@ -15,7 +15,7 @@ Public Class FrmFidelizacion
 
     Public Sub New()
         InitializeComponent()
-        DpiManager.ConfigureFormDpiComplete(Me, 144, New Size(1800, 924), False)
+        DpiManager.ConfigureFormDpiComplete(Me, DpiConfiguration.DPI_144, DpiConfiguration.TAMAÑO_GRANDE, False)
     End Sub
 
     Private Sub Frm_Load(sender As Object, e As EventArgs) Handles Me.Load

@@ -33,7 +33,7 @@ Public Class FrmIngresos
 
         ' Configuración DPI automática
         ' 144 DPI, tamaño diseño 1800x924, redimensionable=true
-        DpiManager.ConfigureFormDpiComplete(Me, 144, New Size(1800, 924), True)
+        DpiManager.ConfigureFormDpiComplete(Me, DpiConfiguration.DPI_144, DpiConfiguration.TAMAÑO_GRANDE, True)
     End Sub
 
     Private Sub FrmIngresos_Load(sender As Object, e As EventArgs) Handles Me.Load

@@ -14,7 +14,7 @@ Public Class FrmInventario
 
         ' Agregue cualquier inicialización después de la llamada a InitializeComponent(). 
         ' Aplicar configuración de DPI optimizada
-        DpiManager.ConfigureFormDpiComplete(Me, 144, New Size(1800, 924), False)
+        DpiManager.ConfigureFormDpiComplete(Me, DpiConfiguration.DPI_144, DpiConfiguration.TAMAÑO_GRANDE, False)
     End Sub
 
     Private Sub FrmInventario_Load(sender As Object, e As EventArgs) Handles MyBase.Load

@@ -26,7 +26,7 @@ Public Class FrmUsuarios
         InitializeComponent()
 
         ' Configurar DPI para el formulario
-        DpiManager.ConfigureFormDpiComplete(Me, 144, New Size(1800, 924), True)
+        DpiManager.ConfigureFormDpiComplete(Me, DpiConfiguration.DPI_144, DpiConfiguration.TAMAÑO_GRANDE, True)
 
         ' Configurar estilos según el tema actual
         Me.EnableThemeStyles(Nothing)

@@ -34,7 +34,7 @@ Public Class FrmUsuariosNew
         InitializeComponent()
 
         ' Configurar DPI automático
-        DpiManager.ConfigureFormDpiComplete(Me, 144, New Size(1800, 924), False)
+        DpiManager.ConfigureFormDpiComplete(Me, DpiConfiguration.DPI_144, DpiConfiguration.TAMAÑO_GRANDE, False)
 
         ' Aplicar estilos modernos
         EnableThemeStyles(Nothing)

@@ -34,7 +34,7 @@ Partial Public Class FrmVerificacion_Inventario
     Public Sub New()
         InitializeComponent()
         ' Configurar DPI para 144% manteniendo funcionalidad
-        DpiManager.ConfigureFormDpiComplete(Me, 144, New System.Drawing.Size(1800, 924), True)
+        DpiManager.ConfigureFormDpiComplete(Me, DpiConfiguration.DPI_144, DpiConfiguration.TAMAÑO_GRANDE, True)
     End Sub
 
     Private Sub Frm_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
