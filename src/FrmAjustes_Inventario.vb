@@ -5,7 +5,7 @@ Public Class FrmAjustes_Inventario
 
     Public Sub New()
         InitializeComponent()
-        DpiManager.ConfigureFormDpiComplete(Me, 144UI, New Size(1100, 1019), True)
+        DpiManager.ConfigureFormDpiComplete(Me, DpiConfiguration.DPI_144, DpiConfiguration.TAMAÑO_MEDIANO, True)
     End Sub
 
     Private Sub Frm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load

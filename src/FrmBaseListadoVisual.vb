@@ -192,7 +192,7 @@ Public MustInherit Class FrmBaseListadoVisual
         ' Ocultar tblRoot hasta que el formulario haya terminado de configurarse.
         tblRoot.Visible = False
         ' 144 is the same reference DPI that EscalaPagina144 divides by.
-        DpiManager.ConfigureFormDpiComplete(Me, 144, New Size(1100, 1019), True)
+        DpiManager.ConfigureFormDpiComplete(Me, DpiConfiguration.DPI_144, DpiConfiguration.TAMAÑO_MEDIANO, True)
     End Sub
 
 #End Region

@@ -7,7 +7,7 @@ Public Class FrmConfiguracion_Inventario
         MyBase.New()
         InitializeComponent()
         ' Configuración DPI optimizada
-        DpiManager.ConfigureFormDpiComplete(Me, 144UI, New Size(1100, 1019), True)
+        DpiManager.ConfigureFormDpiComplete(Me, DpiConfiguration.DPI_144, DpiConfiguration.TAMAÑO_MEDIANO, True)
     End Sub
 
     Private Sub Frm_Load(sender As Object, e As EventArgs) Handles MyBase.Load

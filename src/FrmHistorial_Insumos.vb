@@ -11,7 +11,7 @@ Public Class FrmHistorial_Insumos
 
     Public Sub New()
         InitializeComponent()
-        DpiManager.ConfigureFormDpiComplete(Me, 144UI, New Size(1100, 1019), True)
+        DpiManager.ConfigureFormDpiComplete(Me, DpiConfiguration.DPI_144, DpiConfiguration.TAMAÑO_MEDIANO, True)
     End Sub
 
     Private Sub Frm_Load(sender As Object, e As EventArgs) Handles MyBase.Load

@@ -12,7 +12,7 @@ Public Class FrmInsumos_Legacy
         ' Llamada requerida por el diseñador
         InitializeComponent()
         ' Configuración automática de DPI
-        DpiManager.ConfigureFormDpiComplete(Me, 144, New Size(1100, 1019), True)
+        DpiManager.ConfigureFormDpiComplete(Me, DpiConfiguration.DPI_144, DpiConfiguration.TAMAÑO_MEDIANO, True)
     End Sub
 
     Private Sub FrmInsumos_Load(sender As Object, e As EventArgs) Handles MyBase.Load

@@ -192,7 +192,7 @@ Partial Public Class FrmInsumos_Test_Layout
         ' Aplicar el mismo layout/espaciado que el backup (512x681) antes de
         ' inicializar o cargar el tema para que dependan de las mismas
         ' mediciones utilizadas en el formulario original.
-        DpiManager.ConfigureFormDpiComplete(Me, 144, New Size(1100, 1019), True)
+        DpiManager.ConfigureFormDpiComplete(Me, DpiConfiguration.DPI_144, DpiConfiguration.TAMAÑO_MEDIANO, True)
 
 
         ' Sin ApplyFormStyle() para evitar conflictos con diseño manual

@@ -11,7 +11,7 @@ Public Class FrmMovimientos_Internos
 
         ' This call is required by the designer.
         InitializeComponent()
-        DpiManager.ConfigureFormDpiComplete(Me, 144, New Size(1100, 1019), True)
+        DpiManager.ConfigureFormDpiComplete(Me, DpiConfiguration.DPI_144, DpiConfiguration.TAMAÑO_MEDIANO, True)
         ' Add any initialization after the InitializeComponent() call.
 
     End Sub

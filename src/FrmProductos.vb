@@ -8,7 +8,7 @@ Public Class FrmProductos
         InitializeComponent()
         
         ' Configurar DPI automático y escalado
-        DpiManager.ConfigureFormDpiComplete(Me, 144, New Size(1100, 1019), True)
+        DpiManager.ConfigureFormDpiComplete(Me, DpiConfiguration.DPI_144, DpiConfiguration.TAMAÑO_MEDIANO, True)
     End Sub
 
     Private Sub FrmProductos_Load(sender As Object, e As EventArgs) Handles MyBase.Load

@@ -16,7 +16,7 @@ Public Class FrmRubros
         InitializeComponent()
 
         ' CONFIGURAR DPI OPTIMIZADO
-        DpiManager.ConfigureFormDpiComplete(Me, 144, New Size(1100, 1019), True)
+        DpiManager.ConfigureFormDpiComplete(Me, DpiConfiguration.DPI_144, DpiConfiguration.TAMAÑO_MEDIANO, True)
     End Sub
 
     Private Sub Frm_Load(sender As Object, e As EventArgs) Handles MyBase.Load

@@ -81,7 +81,7 @@ Partial Public Class FrmUsuarios_New
         For Each c As Control In pnlPager.Controls
             c.MinimumSize = Size.Empty
         Next
-        DpiManager.ConfigureFormDpiComplete(Me, 144UI, New Size(1100, 1019), True)
+        DpiManager.ConfigureFormDpiComplete(Me, DpiConfiguration.DPI_144, DpiConfiguration.TAMAÑO_MEDIANO, True)
 
         ' Inicializar HelpProvider (opcional)
         Try
