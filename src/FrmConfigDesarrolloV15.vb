@@ -44,7 +44,7 @@ Public Class FrmConfigDesarrolloV15
         ' BuildUI replaces the layout that InitializeComponent set up and must run before the DPI
         ' configuration, which works on the finished controls.
         BuildUI()
-        DpiManager.ConfigureFormDpiComplete(Me, 144, New Size(720, 700), True)
+        DpiManager.ConfigureFormDpiComplete(Me, DpiConfiguration.DPI_144, New Size(720, 700), True)
     End Sub
 
     Private Sub BuildUI()

@@ -4,7 +4,7 @@ Public Class FrmConfiguracion_Desarrollo
 
     Public Sub New()
         InitializeComponent()
-        DpiManager.ConfigureFormDpiComplete(Me, 144, New Size(580, 360), True)
+        DpiManager.ConfigureFormDpiComplete(Me, DpiConfiguration.DPI_144, New Size(580, 360), True)
     End Sub
 
     Private Sub FrmConfiguracion_Desarrollo_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load

@@ -6,7 +6,7 @@ Public Class FrmIntro
     Dim Tiempo As Integer
     Public Sub New()
         InitializeComponent()
-        DpiManager.ConfigureFormDpiComplete(Me, 144, New Size(1000, 600), True)
+        DpiManager.ConfigureFormDpiComplete(Me, DpiConfiguration.DPI_144, DpiConfiguration.TAMAÑO_PEQUEÑO, True)
     End Sub
     Private Sub Intro_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Try

@@ -12,7 +12,7 @@ Partial Public Class FrmVentas
     Public Sub New()
         InitializeComponent()
         ' Runs after InitializeComponent so the form passed in is already fully built.
-        DpiManager.ConfigureFormDpiComplete(Me, 144UI, New Size(1400, 924), True)
+        DpiManager.ConfigureFormDpiComplete(Me, DpiConfiguration.DPI_144, New Size(1400, 924), True)
     End Sub
 
     ''' <summary>
