@@ -7,13 +7,13 @@ Public Class DpiFormBaseOptimized
     Inherits System.Windows.Forms.Form
 
     ' Variables para el manejo de DPI
-    Private _designDpi As UInteger = 96  ' DPI de diseño por defecto
+    Private _designDpi As UInteger = DpiConfiguration.DPI_96  ' DPI de diseño por defecto
     ''' <summary>
     ''' ScaleForm always multiplies this value. It is not updated by scaling.
     ''' </summary>
     Private _targetSize As Size = New Size(800, 600)  ' Tamaño del formulario en el sistema original (DPI 96)
     Private _centerScreen As Boolean = False
-    Private _currentDpi As UInteger = 96  ' DPI actual del sistema
+    Private _currentDpi As UInteger = DpiConfiguration.DPI_96  ' DPI actual del sistema
     Private _dpiScale As Single = 1.0F    ' Factor de escala para el DPI actual
     Private _dpiScalingApplied As Boolean = False  ' Indica si el escalado DPI ya se aplicó
 
@@ -55,7 +55,7 @@ Public Class DpiFormBaseOptimized
     ''' </summary>
     Protected Overridable Sub InitializeDpiSettings()
         ' Valores predeterminados para evitar efectos de tamaño
-        _designDpi = 96
+        _designDpi = DpiConfiguration.DPI_96
         _targetSize = New Size(800, 600)
         ' At runtime this overrides the field default of False, so forms center unless
         ' ConfigureDpi passes False.
@@ -263,7 +263,7 @@ Public Class DpiFormBaseOptimized
         ' Each call creates and disposes a Graphics and rounds DpiX with CUInt. If no Graphics can
         ' be created, it falls back to 96.
         If Me.DesignMode Then
-            Return 96  ' Valor predeterminado en modo de diseño
+            Return DpiConfiguration.DPI_96  ' Valor predeterminado en modo de diseño
         End If
 
         Try
@@ -271,7 +271,7 @@ Public Class DpiFormBaseOptimized
                 Return CUInt(g.DpiX)
             End Using
         Catch
-            Return 96  ' Valor predeterminado en caso de error
+            Return DpiConfiguration.DPI_96  ' Valor predeterminado en caso de error
         End Try
     End Function
 
@@ -296,9 +296,9 @@ Public Class DpiFormBaseOptimized
         ' the form font, so 140 DPI returns scaleFactor unchanged. At 96 or 144 the result ignores
         ' scaleFactor. With a 9 pt form font it is 8.25 / 9 = 0.9167, so a 12 pt heading becomes
         ' 11 pt.
-        If systemDpi = 96 Then
+        If systemDpi = DpiConfiguration.DPI_96 Then
             targetSize = 8.25F 'for DPI 96 all FONTS need to be 8.25
-        ElseIf systemDpi = 144 Then
+        ElseIf systemDpi = DpiConfiguration.DPI_144 Then
             targetSize = 8.25F 'for DPI 144 all FONTS must be 8.25
         Else
             ' For other dpi values maintain original scale
@@ -984,7 +984,7 @@ Public Class DpiFormBaseOptimized
         ' Para formularios con DPI de diseño 144 ejecutándose en 96 DPI,
         ' usar el tamaño ya ajustado si coincide exactamente con los tamaños conocidos
         ' (resultados esperados del escalado 144→96 DPI), evitando doble escalado
-        If designDpi = 144 AndAlso systemDpi = 96 Then
+        If designDpi = DpiConfiguration.DPI_144 AndAlso systemDpi = DpiConfiguration.DPI_96 Then
             ' For a 144-DPI design running at 96, these three exact sizes are returned unchanged.
             ' Any other size is scaled by 96/144, e.g. 900x600 gives 600x400.
             If designedSize.Width = 733 AndAlso designedSize.Height = 679 Then
