@@ -193,11 +193,11 @@ Public Class CallaviaFormStyleApplicator
             If button Is Nothing Then Exit Sub
 
             ' Obtener información del formulario para detectar la resolución
-            Dim currentDpi As UInteger = 144 ' Valor por defecto para formularios que no estén inicializados
+            Dim currentDpi As UInteger = DpiConfiguration.DPI_144 ' Valor por defecto para formularios que no estén inicializados
             ' The scale is current DPI over 144, so 144 DPI gives 1.0, 192 DPI about 1.33 and
             ' 96 DPI about 0.67. A button not yet on a form, or a failed DPI read, keeps 144
             ' and therefore a factor of 1.0.
-            Dim defaultDpi As UInteger = 144 ' Valor de DPI de referencia
+            Dim defaultDpi As UInteger = DpiConfiguration.DPI_144 ' Valor de DPI de referencia
             Dim scaleFactor As Single = 1.0F
 
             ' Intentar obtener el formulario
@@ -213,7 +213,7 @@ Public Class CallaviaFormStyleApplicator
                 End If
             Catch
                 ' Si falla, usar los valores por defecto
-                currentDpi = 144
+                currentDpi = DpiConfiguration.DPI_144
             End Try
 
             ' Calcular factor de escala basado en el DPI
