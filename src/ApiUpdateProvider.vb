@@ -44,7 +44,7 @@ Public Class ApiUpdateProvider
             If Variables_Generales.API_MODE = "Production" Then
                 url = "https://api.updates.example"
             Else
-                url = "http://localhost:5258"
+                url = Variables_Generales.API_URL_DEVELOPMENT
             End If
 
             Dim json = Await _http.GetStringAsync(

@@ -41,7 +41,7 @@ Public Class ArqueoService
             _apiService.SetBaseUrl(apiUrl)
         Catch ex As Exception
             ' Si falla, usar la URL por defecto según el modo
-            Dim defaultUrl As String = If(API_MODE = "Development", "http://localhost:5258", "https://api.backend-arqueos.example")
+            Dim defaultUrl As String = If(API_MODE = "Development", API_URL_DEVELOPMENT, "https://api.backend-arqueos.example")
             _apiService.SetBaseUrl(defaultUrl)
         End Try
     End Sub

@@ -1046,7 +1046,7 @@ Partial Public Class FrmConfiguracionGeneral
             ' The API URLs use the same fallback pattern. Only the "API_Url_..." keys are written
             ' on save.
             TxtApiUrlProduccion.Text = ConfigurationService.Instance.GetConfigValue("API_Url_Produccion", ConfigurationService.Instance.GetConfigValue("API_URL_Production", "https://api.servicio.example"))
-            TxtApiUrlDesarrollo.Text = ConfigurationService.Instance.GetConfigValue("API_Url_Desarrollo", ConfigurationService.Instance.GetConfigValue("API_URL_Development", "http://localhost:5258"))
+            TxtApiUrlDesarrollo.Text = ConfigurationService.Instance.GetConfigValue("API_Url_Desarrollo", ConfigurationService.Instance.GetConfigValue("API_URL_Development", Variables_Generales.API_URL_DEVELOPMENT))
             ChkModoDebug.Checked = ConfigurationService.Instance.GetConfigValue("Modo_Debug", "False").ToLower() = "true"
 
             ' Versión desde ClickOnce

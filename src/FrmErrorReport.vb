@@ -301,7 +301,7 @@ Public Class FrmErrorReport
                          Dim apiBase As String = If(
                              Variables_Generales.API_MODE = "Production",
                              "https://api.soporte.example",
-                             "http://localhost:5258")
+                             Variables_Generales.API_URL_DEVELOPMENT)
 
                          Dim url = $"{apiBase}/api/diagnostics/error-report"
 
@@ -356,7 +356,7 @@ Public Class FrmErrorReport
             Dim apiBase As String = If(
                 Variables_Generales.API_MODE = "Production",
                 "https://api.soporte.example",
-                "http://localhost:5258"
+                Variables_Generales.API_URL_DEVELOPMENT
             )
             Dim content = New StringContent(payloadJson, Encoding.UTF8, "application/json")
             Dim resp = Await _http.PostAsync($"{apiBase}/api/diagnostics/error-report", content)

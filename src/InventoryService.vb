@@ -33,7 +33,7 @@ Public Class InventoryService
             _apiService.SetBaseUrl(baseUrl)
         Catch ex As Exception
             ' En caso de error, usar URL hardcodeada como fallback
-            Dim fallbackUrl = If(API_MODE = "Development", "http://localhost:5258", "https://api.inventory-backend.example")
+            Dim fallbackUrl = If(API_MODE = "Development", API_URL_DEVELOPMENT, "https://api.inventory-backend.example")
             ' Under Option Compare Text the API_MODE test above ignores case, so "development"
             ' also selects the local address.
             _apiService.SetBaseUrl(fallbackUrl)

@@ -227,7 +227,7 @@ Public Class LocalConfigurationService
     Public Function GetApiUrl() As String
         Dim currentMode = Variables_Generales.API_MODE
         Dim productionUrl = "https://api.configservice.example"
-        Dim developmentUrl = "http://localhost:5258"
+        Dim developmentUrl = Variables_Generales.API_URL_DEVELOPMENT
         Dim defaultApiUrl As String
 
         ' Option Compare Text makes these = and <> checks case-insensitive, so "development" also
