@@ -105,7 +105,7 @@ Public Class FrmArqueo
         ' two time strings as text under Option Compare Text, so Hora_Arqueo must use the same
         ' short-time format as Now.ToShortTimeString.
         If Now.ToShortTimeString < Hora_Arqueo Then
-            fechaInicio = DateAdd(DateInterval.Day, -1, Date.Now).ToShortDateString.ToString
+            fechaInicio = DateAdd(DateInterval.Day, -1, Date.Now).ToShortDateString
             Dtp_Fecha.Value = fechaInicio
         End If
 
@@ -324,8 +324,8 @@ Public Class FrmArqueo
                 .CommandText = Instruccion
                 ' OleDb binds parameters by position, so the AddWithValue order must match the
                 ' placeholder order in the query.
-                .Parameters.AddWithValue("@FechaInicio", Convert.ToDateTime(fechaInicio))
-                .Parameters.AddWithValue("@FechaTermino", Convert.ToDateTime(fechaInicio))
+                .Parameters.AddWithValue("@FechaInicio", fechaInicio)
+                .Parameters.AddWithValue("@FechaTermino", fechaInicio)
             End With
 
             Lector = Comando.ExecuteReader
@@ -511,7 +511,7 @@ Public Class FrmArqueo
             diferencia = Txt_Diferencia.Text
             saldoActual = Txt_Saldo_Actual.Text
             ' This time goes into the row, the printed slip and the API payload.
-            Hora = DateTime.Now.ToShortTimeString.ToString
+            Hora = DateTime.Now.ToShortTimeString
 
             '  INSERTA EL VALOR CALCULADO DE DIFERENCIA POR FECHA EN LA TABLA ARQUEO
 
@@ -564,7 +564,7 @@ Public Class FrmArqueo
             Dim fecha_actual As Date = Now.Date
             Dim fecha_inicio_actual As Date = (fecha_actual).ToShortDateString
             Dim fecha_inicio_Ayer As Date = DateAdd(DateInterval.Day, -1, fecha_inicio_actual)
-            fecha_inicio_Ayer = fecha_inicio_Ayer.ToShortDateString.ToString
+            fecha_inicio_Ayer = fecha_inicio_Ayer.ToShortDateString
             ' fecha is text and is converted to Date for this comparison. Saving yesterday's count
             ' marks Arqueo_Realizado.
             If fecha = fecha_inicio_Ayer Then
@@ -858,7 +858,7 @@ Public Class FrmArqueo
         ' date, and the delete itself still goes by ID.
         If Now.ToShortTimeString < Hora_Arqueo Then
             fechaAyer = DateAdd(DateInterval.Day, -1, Date.Now)
-            fecha = fechaAyer.ToShortDateString.ToString
+            fecha = fechaAyer.ToShortDateString
         End If
 
         ' VALIDA EL PERMISO PARA ELIMINAR ARQUEOS DE OTRAS FECHAS
@@ -905,7 +905,7 @@ Public Class FrmArqueo
             Dim fecha_actual As Date = Now.Date
             Dim fecha_inicio_actual As Date = (fecha_actual).ToShortDateString
             Dim fecha_inicio_Ayer As Date = DateAdd(DateInterval.Day, -1, fecha_inicio_actual)
-            fecha_inicio_Ayer = fecha_inicio_Ayer.ToShortDateString.ToString
+            fecha_inicio_Ayer = fecha_inicio_Ayer.ToShortDateString
             ' Deleting yesterday's count clears the flag that Confirmar_Click sets.
             If fecha = fecha_inicio_Ayer Then
                 Arqueo_Realizado = "No"
