@@ -91,7 +91,7 @@ Public Class FrmIngresos
         Dim t_fecha_text As String
 
         If Now.ToShortTimeString < Hora_Arqueo Then
-            t_fecha_text = DateAdd(DateInterval.Day, -1, Date.Now).ToShortDateString.ToString
+            t_fecha_text = DateAdd(DateInterval.Day, -1, Date.Now).ToShortDateString
 
             t_fecha = CType(t_fecha_text, Date)
 
@@ -217,10 +217,10 @@ Public Class FrmIngresos
 
         End If
 
-        If CStr(estado) = "Contado" Then
+        If estado = "Contado" Then
             condicion2 = " AND Estado <> 'Anulada' AND Estado <> 'Credito' "
-        ElseIf CStr(estado) <> "Todas" Then
-            condicion2 = " AND Estado = '" & Replace(CStr(estado), "'", "''") & "' "
+        ElseIf estado <> "Todas" Then
+            condicion2 = " AND Estado = '" & Replace(estado, "'", "''") & "' "
         Else
             If Rdb_Factura.Checked = False Then
                 condicion2 = " AND Estado <> 'Anulada' "
@@ -228,11 +228,11 @@ Public Class FrmIngresos
 
         End If
 
-        If CStr(cliente) <> "" Then
+        If cliente <> "" Then
             condicion4 = " AND Producto = '" & Replace(cliente, "'", "''") & "' "
         End If
 
-        If CStr(usuario) <> "" Then
+        If usuario <> "" Then
             condicion5 = " AND Usuario = '" & Replace(usuario, "'", "''") & "' "
         End If
 
