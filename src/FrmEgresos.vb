@@ -108,7 +108,7 @@ Public Class FrmEgresos
         ' Before Hora_Arqueo, the expense date defaults to the previous day. Both sides are
         ' compared as text under Option Compare Text, so they must use the same short-time format.
         If Now.ToShortTimeString < Hora_Arqueo Then
-            Dtp_Fecha.Value = DateAdd(DateInterval.Day, -1, Date.Now).ToShortDateString.ToString()
+            Dtp_Fecha.Value = DateAdd(DateInterval.Day, -1, Date.Now).ToShortDateString
         End If
 
         LlenarCombo()
@@ -467,7 +467,7 @@ Public Class FrmEgresos
         Dim Valor As String = Txt_Total.Text
 
         Instruccion = "INSERT INTO Domicilios ( Fecha, Hora, Usuario, Concepto, Detalle, Valor) "
-        Instruccion = Instruccion & " VALUES ('" & Texto_Sql(Fecha_Compra) & "','" & Texto_Sql(Hora_Compra) & "','" & Texto_Sql(Convert.ToString(Usuario)) & "','" & Texto_Sql(Concepto) & "','" & Texto_Sql(Detalle) & "','" & Texto_Sql(Valor) & "')"
+        Instruccion = Instruccion & " VALUES ('" & Texto_Sql(Fecha_Compra) & "','" & Texto_Sql(Hora_Compra) & "','" & Texto_Sql(Usuario) & "','" & Texto_Sql(Concepto) & "','" & Texto_Sql(Detalle) & "','" & Texto_Sql(Valor) & "')"
 
         Fun_Ejecutar_Consulta("Datos")
     End Sub
