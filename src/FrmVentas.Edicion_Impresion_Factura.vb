@@ -111,7 +111,7 @@ Partial Public Class FrmVentas
                             .Parameters.Clear()
                             .Parameters.AddWithValue("@Mesa", Nombre_Mesa)
                             .Parameters.AddWithValue("@Estado", Estado_Producto)
-                            .Parameters.AddWithValue("@Hora", Convert.ToDateTime(Hora_Ord))
+                            .Parameters.AddWithValue("@Hora", Hora_Ord)
                         End With
                     End If
                 End If
@@ -312,7 +312,7 @@ Partial Public Class FrmVentas
             e.Graphics.DrawString("Orden: " & N_Mesa, Fuente, Brushes.Black, 5, Tamaño_Linea)
 
             Tamaño_Linea += 15
-            e.Graphics.DrawString(Date.Now.ToShortDateString().ToString & " " & Date.Now.ToShortTimeString.ToString, Fuente, Brushes.Black, 5, Tamaño_Linea)
+            e.Graphics.DrawString(Date.Now.ToShortDateString() & " " & Date.Now.ToShortTimeString, Fuente, Brushes.Black, 5, Tamaño_Linea)
 
             Tamaño_Linea += 20
 
