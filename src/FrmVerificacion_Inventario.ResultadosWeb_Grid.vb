@@ -655,7 +655,7 @@ Partial Public Class FrmVerificacion_Inventario
         If Total_Daños = 0 Then
             Txt_Daños_Dia.Text = "0"
         Else
-            Txt_Daños_Dia.Text = Format(CDec(Total_Daños), "$#,##0")
+            Txt_Daños_Dia.Text = Format(Total_Daños, "$#,##0")
         End If
     End Sub
 
