@@ -356,7 +356,7 @@ Partial Module Funciones
 
         With Comando 'Solicito el comando principal
             .CommandText = Instruccion 'Asigno el comando enviado
-            .Parameters.AddWithValue("@FechaInicio", Convert.ToDateTime(Fecha))
+            .Parameters.AddWithValue("@FechaInicio", Fecha)
 
             Dim Tabla As New DataTable
             Dim Adaptador As New System.Data.OleDb.OleDbDataAdapter(Comando)
@@ -384,8 +384,8 @@ Partial Module Funciones
 
         With Comando 'Solicito el comando principal
             .CommandText = Instruccion 'Asigno el comando enviado
-            .Parameters.AddWithValue("@FechaInicio", Convert.ToDateTime(Fecha_Inicial))
-            .Parameters.AddWithValue("@FechaFinal", Convert.ToDateTime(Fecha_Final))
+            .Parameters.AddWithValue("@FechaInicio", Fecha_Inicial)
+            .Parameters.AddWithValue("@FechaFinal", Fecha_Final)
 
             Dim Tabla As New DataTable
             Dim Adaptador As New System.Data.OleDb.OleDbDataAdapter(Comando)
