@@ -158,10 +158,10 @@ Module FuncionesRefactorizadas
             End If
 
             ' CÁLCULO FINAL ORIGINAL
-            Dim saldoCalculadoOriginal = saldoCreditos - Convert.ToDecimal(totalAbonos)
+            Dim saldoCalculadoOriginal = saldoCreditos - totalAbonos
 
             ' RESULTADO ORIGINAL
-            resultadoOriginal.Add("TotalAbonos", Convert.ToDecimal(totalAbonos))
+            resultadoOriginal.Add("TotalAbonos", totalAbonos)
             resultadoOriginal.Add("SaldoCalculado", saldoCalculadoOriginal)
             resultadoOriginal.Add("Exitoso", True)
             resultadoOriginal.Add("TiempoEjecucion", DateTime.Now - inicioOriginal)
