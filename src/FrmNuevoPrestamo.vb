@@ -258,7 +258,7 @@ Private Sub BtnRegistrar_Click(sender As Object, e As EventArgs)
             "Fecha_Salida,Fecha_Esperada,Estado,Observaciones,Usuario) " &
             $"VALUES ('{EscaparSql(TxtCliente.Text.Trim())}','{EscaparSql(item.Nombre)}',{cantidad}," &
             $"'{fechaSalidaSql}','{fechaEsperadaSql}','Activo'," &
-            $"'{EscaparSql(TxtObservaciones.Text.Trim())}','{EscaparSql(CStr(Variables_Generales.Usuario))}')"
+            $"'{EscaparSql(TxtObservaciones.Text.Trim())}','{EscaparSql(Variables_Generales.Usuario)}')"
         ' The loan is inserted before the stock is lowered, as two separate statements. The
         ' loan row names the item by its Nombre, while the stock update uses its ID.
         Funciones.Fun_Ejecutar_Consulta("Datos")
