@@ -268,7 +268,7 @@ Partial Public Class FrmVerificacion_Inventario
                 ' An entry that is not a JSON object fails the cast, and the whole apply step is
                 ' reported as an error.
                 For Each it As JObject In itemsArr
-                    Dim insumo = CStr(it.Value(Of String)("insumo"))
+                    Dim insumo = it.Value(Of String)("insumo")
                     Dim contadoToken = it("contado")
                     ' Entries with no product name or a null count are left out, and they add to
                     ' the ignored total shown to the admin.
