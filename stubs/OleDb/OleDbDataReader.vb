@@ -34,7 +34,7 @@ Namespace Global.System.Data.OleDb
                 v = _l.GetValue(ordinal)
             Catch ex As FormatException
                 ' a date column holding text SQLite can't read
-                Dim f As Object = AccessSql.Fecha(Convert.ToString(_l.GetString(ordinal)), False)
+                Dim f As Object = AccessSql.Fecha(_l.GetString(ordinal), False)
                 Return If(f, CObj(DBNull.Value))
             End Try
             If TypeOf v Is Long AndAlso Entero32(ordinal) AndAlso CLng(v) >= Integer.MinValue AndAlso CLng(v) <= Integer.MaxValue Then Return CInt(v)
