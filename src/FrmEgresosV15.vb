@@ -104,8 +104,8 @@ Public Class FrmEgresosV15
         ' Desde TxtTotal, Enter salta a BtnGuardar.
         AddHandler CmbConcepto.KeyDown, Sub(s, ke) AvanzarConEnter(ke, CmbConcepto, If(DtpFecha.Enabled, CType(DtpFecha, Control), CType(CmbMetodo, Control)))
         AddHandler DtpFecha.KeyDown, Sub(s, ke) AvanzarConEnter(ke, DtpFecha, CmbMetodo)
-        AddHandler CmbMetodo.KeyDown, Sub(s, ke) AvanzarConEnter(ke, CmbMetodo, CType(TxtTotal, Control))
-        AddHandler TxtTotal.KeyDown, Sub(s, ke) AvanzarConEnter(ke, TxtTotal, CType(BtnGuardar, Control))
+        AddHandler CmbMetodo.KeyDown, Sub(s, ke) AvanzarConEnter(ke, CmbMetodo, TxtTotal)
+        AddHandler TxtTotal.KeyDown, Sub(s, ke) AvanzarConEnter(ke, TxtTotal, BtnGuardar)
 
         ' --- Pestaña 2 (Items) ---
         ConstruirPestañaItems()
