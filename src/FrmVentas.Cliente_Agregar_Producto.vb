@@ -28,7 +28,7 @@ Partial Public Class FrmVentas
             Dim Tabla = Fun_Cargar_Datos_Multiples("Datos")
             Dim Nombre_Cliente = Tabla.Rows(0)("Nombre").ToString
             Txt_Cliente.Text = Nombre_Cliente
-            Temporal = Convert.ToString(Tabla.Rows(0)("Direccion").ToString) & "-" & Convert.ToString(Tabla.Rows(0)("Anexo").ToString)
+            Temporal = Tabla.Rows(0)("Direccion").ToString & "-" & Tabla.Rows(0)("Anexo").ToString
 
             Instruccion = "SELECT COUNT(Mesa) FROM Mesas WHERE Mesa= '" & Nombre_Mesa & "'"
             If Fun_Verificar_Consulta("Datos") = 0 Then
