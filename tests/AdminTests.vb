@@ -85,7 +85,7 @@ Public Class AdminTests
 
         Dim principal = EntrarDesdeLaBarra("Lucia", "clave123")
         Assert.True(Entorno.Dialogos.Any(Function(d) d.Contains("Bienvenido, Lucia")), String.Join(vbLf, Entorno.Dialogos))
-        Dim concedidos = Usuario_Permisos.Columns.Cast(Of DataColumn).Where(Function(c) c.ColumnName <> "Activo").Where(Function(c) CStr(Usuario_Permisos.Rows(0)(c).ToString()) = "Si").Select(Function(c) c.ColumnName)
+        Dim concedidos = Usuario_Permisos.Columns.Cast(Of DataColumn).Where(Function(c) c.ColumnName <> "Activo").Where(Function(c) Usuario_Permisos.Rows(0)(c).ToString() = "Si").Select(Function(c) c.ColumnName)
         Assert.Equal({"Historial_Facturas", "Modificar_Asignaciones"}, concedidos.OrderBy(Function(c) c).ToArray())
         Assert.True(principal.Tsp_Insumos_Asigandos.Available)
         Assert.Equal("No", Usuario_Permisos.Rows(0)("Visualizar_Totales"))
