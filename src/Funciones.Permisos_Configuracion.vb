@@ -53,7 +53,7 @@ Partial Module Funciones
 
     Public Sub Comprobacion_Restricciones()
 
-        Dim Fecha_Consulta As Date = Date.Now.ToShortDateString.ToString
+        Dim Fecha_Consulta As Date = Date.Now.ToShortDateString
 
         Dim Ahora As Date = Now.ToShortTimeString
         Dim Fecha_Actual As Date = Now.ToShortDateString()
@@ -77,9 +77,9 @@ Partial Module Funciones
 
 
         If Ahora < Hora_Arqueo Then
-            Fecha_Consulta = DateAdd(DateInterval.Day, -2, Fecha_Actual).ToShortDateString.ToString
+            Fecha_Consulta = DateAdd(DateInterval.Day, -2, Fecha_Actual).ToShortDateString
         Else
-            Fecha_Consulta = DateAdd(DateInterval.Day, -1, Fecha_Actual).ToShortDateString.ToString
+            Fecha_Consulta = DateAdd(DateInterval.Day, -1, Fecha_Actual).ToShortDateString
         End If
 
         If Arqueo_Prioritario = "Si" Then

@@ -499,7 +499,7 @@ Partial Module Funciones
         Dim Fecha, Hora As String
 
         Fecha = Now.ToShortDateString
-        Hora = Date.Now.ToShortTimeString.ToString
+        Hora = Date.Now.ToShortTimeString
 
         Select Case Tipo
             Case "Apertura Cajon"
