@@ -111,15 +111,15 @@ Partial Public Class FrmVentas
                         Dim Ultima_Fecha As Date
 
                         If Hora_Entrante < Hora_Arqueo Then
-                            Ultima_Fecha = DateAdd(DateInterval.Day, -1, Fecha_Actual).ToShortDateString.ToString()
+                            Ultima_Fecha = DateAdd(DateInterval.Day, -1, Fecha_Actual).ToShortDateString
 
                         Else
                             Ultima_Fecha = Fecha_Actual
                         End If
 
-                        Ultima_Fecha = Date.Now.ToShortDateString.ToString()
+                        Ultima_Fecha = Date.Now.ToShortDateString
 
-                        Hora_Entrante = Date.Now.ToShortTimeString.ToString()
+                        Hora_Entrante = Date.Now.ToShortTimeString
                         Nota = Anotaciones.Text
 
                         If Rdb_LLevar.Checked = True Then

@@ -128,7 +128,7 @@ Partial Class FrmVentas
             ' The table number is characters 5 and 6 of the table name, so "Mesa07" gives 7. A
             ' non-numeric value throws and ends in the error message below.
             Dim numeroMesa As Integer = CInt(Mid(Nombre_Mesa, 5, 2))
-            Dim fecha As String = DateTime.Now.ToShortDateString().ToString()
+            Dim fecha As String = DateTime.Now.ToShortDateString()
             Dim ancho As Integer = 0
             Dim formato As New StringFormat()
             formato.Alignment = StringAlignment.Center
@@ -170,7 +170,7 @@ Partial Class FrmVentas
             End If
             posY = posY + 18
             fuente = New Font("Arial", 12, FontStyle.Regular)
-            e.Graphics.DrawString(DateTime.Now.ToShortTimeString().ToString() & " - " & fecha, fuente, Brushes.Black, 10, posY)
+            e.Graphics.DrawString(DateTime.Now.ToShortTimeString() & " - " & fecha, fuente, Brushes.Black, 10, posY)
             posY = posY + 30
 
             For fila = 0 To filas - 1
@@ -346,7 +346,7 @@ Partial Class FrmVentas
             End If
             posY = posY + 18
             fuente = New Font("Arial", 12, FontStyle.Regular)
-            e.Graphics.DrawString(DateTime.Now.ToShortTimeString().ToString(), fuente, Brushes.Black, 10, posY)
+            e.Graphics.DrawString(DateTime.Now.ToShortTimeString(), fuente, Brushes.Black, 10, posY)
             posY = posY + 30
 
             ' Only the grid's current row is printed. If no row is current, the access throws and

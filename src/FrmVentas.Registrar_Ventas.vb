@@ -49,7 +49,7 @@ Partial Public Class FrmVentas
                 If Domicilio = "Si" Then
                     Ventana_Principal.Lista_Domicilios.Rows.Add()
                     Dim _Fila As Integer = Ventana_Principal.Lista_Domicilios.Rows.Count
-                    Ventana_Principal.Lista_Domicilios.Rows(_Fila - 1).Cells(0).Value = "Domicilio " & Date.Now.ToShortTimeString().ToString
+                    Ventana_Principal.Lista_Domicilios.Rows(_Fila - 1).Cells(0).Value = "Domicilio " & Date.Now.ToShortTimeString()
                     Ventana_Principal.Lista_Domicilios.Rows(_Fila - 1).Cells(1).Value = Total_linea
                 End If
 
@@ -78,7 +78,7 @@ Partial Public Class FrmVentas
                 '----------------------------------------- ID VENTA ---------------------------------------------
 
                 If Tiempo_Actual < Hora_Arqueo Then
-                    Auxiliar_Fecha = DateAdd(DateInterval.Day, -1, Ultima_Venta).ToShortDateString.ToString
+                    Auxiliar_Fecha = DateAdd(DateInterval.Day, -1, Ultima_Venta).ToShortDateString
                 Else
                     Auxiliar_Fecha = Ultima_Venta
                 End If
