@@ -174,7 +174,7 @@ Public Class FrmConfiguracion
         Dim Rdb As RadioButton = sender
         ' Today's date with the time removed. It round-trips through the current culture's short
         ' date format.
-        Dim Fecha = CDate(DateTime.Now.ToShortDateString.ToString())
+        Dim Fecha = CDate(DateTime.Now.ToShortDateString)
         If Rdb.Checked = True Then
             Instruccion = "UPDATE Configuracion SET "
             Select Case Nombre

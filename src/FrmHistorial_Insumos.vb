@@ -220,7 +220,7 @@ Public Class FrmHistorial_Insumos
 
     Private Sub Anterior_Click(sender As Object, e As EventArgs) Handles Anterior.Click
         ' Dtp_Fecha is disabled and only displays Fecha. The day actually queried is Fecha.
-        Fecha = DateAdd(DateInterval.Day, -1, Fecha).ToShortDateString().ToString
+        Fecha = DateAdd(DateInterval.Day, -1, Fecha).ToShortDateString()
         Dtp_Fecha.Value = Fecha
         LlenarGrid()
     End Sub
