@@ -97,8 +97,7 @@ Public Class AgentIntegrationService
             Dim response As HttpResponseMessage = Await _httpClient.PostAsync($"{_baseUrl}/api/command", httpContent)
 
             If response.IsSuccessStatusCode Then
-                Dim responseContent As String = Await response.Content.ReadAsStringAsync()
-                Return responseContent
+                Return Await response.Content.ReadAsStringAsync()
             Else
                 Return $"Error: {response.StatusCode}"
             End If
@@ -152,8 +151,7 @@ Public Class AgentIntegrationService
             Dim response As HttpResponseMessage = Await _httpClient.PostAsync($"{_baseUrl}/api/task", httpContent)
 
             If response.IsSuccessStatusCode Then
-                Dim responseContent As String = Await response.Content.ReadAsStringAsync()
-                Return responseContent
+                Return Await response.Content.ReadAsStringAsync()
             Else
                 ' This error prefix differs from the "Error:" used in the catch block and in
                 ' SendCommandAsync.
