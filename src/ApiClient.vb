@@ -167,9 +167,7 @@ Public Class ApiClient
             ' A 4xx or 5xx reply does not throw here. Its body is returned like any other, and
             ' only this status text records the code.
             _lastRequestStatus = $"GET completado: {response.StatusCode}"
-            Dim responseBody = Await response.Content.ReadAsStringAsync()
-
-            Return responseBody
+            Return Await response.Content.ReadAsStringAsync()
         Catch ex As Exception
             _lastRequestStatus = $"Error GET: {ex.Message}"
             ' Every failure is rethrown as HttpRequestException with the original as inner
@@ -202,9 +200,7 @@ Public Class ApiClient
             Dim response = Await _httpClient.SendAsync(request)
 
             _lastRequestStatus = $"POST completado: {response.StatusCode}"
-            Dim responseBody = Await response.Content.ReadAsStringAsync()
-
-            Return responseBody
+            Return Await response.Content.ReadAsStringAsync()
         Catch ex As Exception
             _lastRequestStatus = $"Error POST: {ex.Message}"
             Throw New HttpRequestException($"Error en petición POST: {ex.Message}", ex)
@@ -231,9 +227,7 @@ Public Class ApiClient
             Dim response = Await _httpClient.SendAsync(request)
 
             _lastRequestStatus = $"PUT completado: {response.StatusCode}"
-            Dim responseBody = Await response.Content.ReadAsStringAsync()
-
-            Return responseBody
+            Return Await response.Content.ReadAsStringAsync()
         Catch ex As Exception
             _lastRequestStatus = $"Error PUT: {ex.Message}"
             Throw New HttpRequestException($"Error en petición PUT: {ex.Message}", ex)
@@ -258,9 +252,7 @@ Public Class ApiClient
             Dim response = Await _httpClient.SendAsync(request)
 
             _lastRequestStatus = $"DELETE completado: {response.StatusCode}"
-            Dim responseBody = Await response.Content.ReadAsStringAsync()
-
-            Return responseBody
+            Return Await response.Content.ReadAsStringAsync()
         Catch ex As Exception
             _lastRequestStatus = $"Error DELETE: {ex.Message}"
             Throw New HttpRequestException($"Error en petición DELETE: {ex.Message}", ex)
