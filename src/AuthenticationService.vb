@@ -133,8 +133,7 @@ Public Class AuthenticationService
 
     Private Function HashPassword(password As String) As String
         Using hasher As SHA256 = SHA256.Create()
-            Dim hashedPassword As String = Convert.ToBase64String(hasher.ComputeHash(Encoding.UTF8.GetBytes(password)))
-            Return hashedPassword
+            Return Convert.ToBase64String(hasher.ComputeHash(Encoding.UTF8.GetBytes(password)))
         End Using
     End Function
 
