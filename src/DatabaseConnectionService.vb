@@ -569,8 +569,7 @@ Public Class DatabaseConnectionService
                                           End If
 
                                           Try
-                                              Dim rowsAffected As Integer = cmd.ExecuteNonQuery()
-                                              Return rowsAffected
+                                              Return cmd.ExecuteNonQuery()
 
                                           Catch ex As OleDbException
 
@@ -710,8 +709,7 @@ Public Class DatabaseConnectionService
                         Next
                     End If
 
-                    Dim rowsAffected As Integer = Await command.ExecuteNonQueryAsync()
-                    Return rowsAffected
+                    Return Await command.ExecuteNonQueryAsync()
                 End Using
             End Using
 
