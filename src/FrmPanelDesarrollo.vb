@@ -673,8 +673,7 @@ Public Class FrmPanelDesarrollo
 
             ' This is a plain average of per-form scores, not weighted by modules. Current
             ' data gives (69 + 31 + 13 × 0) / 15 = 6.67, which CInt rounds to 7.
-            Dim promedio As Integer = CInt(sumaPorcentajes / totalFormularios)
-            Return promedio
+            Return CInt(sumaPorcentajes / totalFormularios)
 
         Catch ex As Exception
             Return 0
