@@ -255,9 +255,7 @@ Partial Module Funciones
         Comando.CommandText = Instruccion 'Asigno el comando enviado
         ' ExecuteScalar returns Nothing when there are no rows, and Convert.ToInt32 turns that
         ' into 0. Instruccion is not cleared here.
-        Dim Cantidad_Datos As Integer = Convert.ToInt32(Comando.ExecuteScalar) ' Se toma el primer dato que arroje la consulta
-
-        Return Cantidad_Datos
+        Return Convert.ToInt32(Comando.ExecuteScalar) ' Se toma el primer dato que arroje la consulta
 
     End Function
 
