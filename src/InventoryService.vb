@@ -145,8 +145,7 @@ Public Class InventoryService
             ' does not apply here. The response must use "sesionId" with this casing. A non-string
             ' value makes GetString throw, and the call returns empty.
             If resultDoc.TryGetProperty("sesionId", Nothing) Then
-                Dim sesionId As String = resultDoc.GetProperty("sesionId").GetString()
-                Return sesionId
+                Return resultDoc.GetProperty("sesionId").GetString()
             Else
                 Return String.Empty
             End If
