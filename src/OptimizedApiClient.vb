@@ -115,9 +115,7 @@ Public Class OptimizedApiClient
             ' Non-success status codes do not throw; the body is returned and the code shows only
             ' in this status text.
             _lastRequestStatus = $"DELETE completado: {response.StatusCode}"
-            Dim content As String = Await response.Content.ReadAsStringAsync()
-
-            Return content
+            Return Await response.Content.ReadAsStringAsync()
         Catch ex As Exception
             _lastRequestStatus = $"Error DELETE: {ex.Message}"
             ' Every failure, including timeouts, is rethrown as HttpRequestException with the
@@ -192,9 +190,7 @@ Public Class OptimizedApiClient
             Dim response As HttpResponseMessage = Await _httpClient.SendAsync(request)
 
             _lastRequestStatus = $"POST completado: {response.StatusCode}"
-            Dim responseContent As String = Await response.Content.ReadAsStringAsync()
-
-            Return responseContent
+            Return Await response.Content.ReadAsStringAsync()
         Catch ex As Exception
             _lastRequestStatus = $"Error POST: {ex.Message}"
             Throw New HttpRequestException($"Error en petición POST: {ex.Message}", ex)
@@ -217,9 +213,7 @@ Public Class OptimizedApiClient
             Dim response As HttpResponseMessage = Await _httpClient.SendAsync(request)
 
             _lastRequestStatus = $"PUT completado: {response.StatusCode}"
-            Dim responseContent As String = Await response.Content.ReadAsStringAsync()
-
-            Return responseContent
+            Return Await response.Content.ReadAsStringAsync()
         Catch ex As Exception
             _lastRequestStatus = $"Error PUT: {ex.Message}"
             Throw New HttpRequestException($"Error en petición PUT: {ex.Message}", ex)
