@@ -1031,8 +1031,7 @@ Partial Public Class VentanaPrincipalV15
             ' Log detallado por tabla: conserva una entrada por tabla con su cantidad de filas.
             LogMigDetalle(_migResumen.ToString())
 
-            Dim resumen = $"migracion(ok_mig={migOk},ok_res={refOk})"
-            Return resumen
+            Return $"migracion(ok_mig={migOk},ok_res={refOk})"
         Catch ex As Exception
             Return "migracion_error: " & ex.Message
         End Try
