@@ -181,8 +181,7 @@ Public Class FrmArticulosAlquiler
             Instruccion = "SELECT ID, Codigo, Nombre, Cantidad_Total, Disponible, " &
                           "Costo_Alquiler, Periodo, Activo FROM Articulos_Alquiler " &
                           "ORDER BY Nombre"
-            Dim dt As DataTable = Funciones.Fun_Cargar_Datos_Multiples("Datos")
-            Grid.DataSource = dt
+            Grid.DataSource = Funciones.Fun_Cargar_Datos_Multiples("Datos")
             ' The guard keeps the hide step from throwing when the result has no ID column.
             If Grid.Columns.Contains("ID") Then Grid.Columns("ID").Visible = False
         Catch ex As Exception

@@ -1441,8 +1441,7 @@ Public Class FrmCreditosV15
                 "       precio_unitario AS Precio, total AS Subtotal " &
                 "FROM venta_detalle " &
                 "WHERE venta_id = " & facturaId & " ORDER BY id"
-            Dim dt = DataService.ExecuteQuery(sql)
-            dgvProductosFactura.DataSource = dt
+            dgvProductosFactura.DataSource = DataService.ExecuteQuery(sql)
         Catch ex As Exception
             If _logger IsNot Nothing Then _logger.LogError("CargarProductosFactura", ex, Nothing)
         End Try

@@ -150,8 +150,7 @@ Public Class FrmDevolucion
             Variables_Generales.Instruccion =
                 "SELECT ID, Cliente, Articulo, Cantidad, Fecha_Salida, Fecha_Esperada " &
                 "FROM Prestamos WHERE Estado='Activo' ORDER BY Fecha_Esperada"
-            Dim dt = Funciones.Fun_Cargar_Datos_Multiples("Datos")
-            GridPrestamos.DataSource = dt
+            GridPrestamos.DataSource = Funciones.Fun_Cargar_Datos_Multiples("Datos")
             ' The ID column stays in the bound data so BtnRegistrar_Click can read it; it is only
             ' hidden from view.
             If GridPrestamos.Columns.Contains("ID") Then GridPrestamos.Columns("ID").Visible = False

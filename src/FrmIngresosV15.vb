@@ -491,8 +491,7 @@ Partial Public Class FrmIngresosV15
             Dim sql As String = "SELECT nombre_producto AS Producto, cantidad AS Cantidad, " &
                                 "       precio_unitario AS Precio, total AS Subtotal " &
                                 "FROM venta_detalle WHERE venta_id = " & ventaId & " ORDER BY id"
-            Dim dt = DataService.ExecuteQuery(sql)
-            dgvDetalleFactura.DataSource = dt
+            dgvDetalleFactura.DataSource = DataService.ExecuteQuery(sql)
         Catch ex As Exception
             If _logger IsNot Nothing Then _logger.LogError("CargarDetalleFactura", ex, Nothing)
         End Try
