@@ -73,8 +73,7 @@ Public Module FormularioDataGridView
 
         For Each par As KeyValuePair(Of String, Single) In anchos
             If grid.Columns.Contains(par.Key) Then
-                Dim anchoColumna As Integer = CInt(anchoTotal * par.Value / 100.0F)
-                grid.Columns(par.Key).Width = anchoColumna
+                grid.Columns(par.Key).Width = CInt(anchoTotal * par.Value / 100.0F)
             End If
         Next
     End Sub
