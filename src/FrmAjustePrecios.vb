@@ -189,8 +189,7 @@ Public Class FrmAjustePrecios
             ' still before "45".
             Dim caretFromEnd As Integer = Txt_Monto.Text.Length - Txt_Monto.SelectionStart
             Txt_Monto.Text = formatted
-            Dim newCaret As Integer = Math.Max(0, Txt_Monto.Text.Length - caretFromEnd)
-            Txt_Monto.SelectionStart = newCaret
+            Txt_Monto.SelectionStart = Math.Max(0, Txt_Monto.Text.Length - caretFromEnd)
             Txt_Monto.SelectionLength = 0
         Catch ex As Exception
 
