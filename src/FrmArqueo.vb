@@ -438,8 +438,7 @@ Public Class FrmArqueo
                 ' surplus and a negative value is a shortfall. Example: initial 100000 + income
                 ' 250000 - expenses 50000 = 300000 expected; with 295000 counted, the difference
                 ' is -5000.
-                Dim valor As Integer = CInt(Txt_Saldo_Actual.Text) - saldoActual
-                Txt_Diferencia.Text = valor
+                Txt_Diferencia.Text = CInt(Txt_Saldo_Actual.Text) - saldoActual
             End If
 
         Catch ex As Exception
