@@ -1191,8 +1191,7 @@ Public Class FrmInsumosV15
             ofd.Filter = "Imagenes|*.jpg;*.jpeg;*.png;*.bmp;*.gif|Todos|*.*"
             If ofd.ShowDialog() = DialogResult.OK Then
                 Try
-                    Dim img As Image = Image.FromFile(ofd.FileName)
-                    pbInsumo.Image = img
+                    pbInsumo.Image = Image.FromFile(ofd.FileName)
                     ' The source path is kept in Tag. Copying waits until SaveItem has an ID to
                     ' name the file with.
                     pbInsumo.Tag = ofd.FileName ' guardaremos el origen para copiar al guardar
