@@ -2207,8 +2207,7 @@ Public Class FrmVentaV15
         End If
         _lstAutocomplete.SelectedIndex = 0
         ' Posiciona la lista justo debajo del buscador (coords del form).
-        Dim pos As Point = Me.PointToClient(TxtBuscar.PointToScreen(New Point(0, TxtBuscar.Height)))
-        _lstAutocomplete.Location = pos
+        _lstAutocomplete.Location = Me.PointToClient(TxtBuscar.PointToScreen(New Point(0, TxtBuscar.Height)))
         _lstAutocomplete.Width = TxtBuscar.Width
         ' The height is the item count plus one row, capped at 240 px, so a single match still
         ' shows clearly.
