@@ -614,8 +614,7 @@ Public Class FrmGestion_CategoriasV15
         _cmbImpresora.SelectedIndex = _cmbImpresora.FindStringExact(If(item.Impresora, ""))
         ' Array.IndexOf is case-sensitive, so a stored tipo must match an OPCIONES_TIPO entry
         ' exactly or nothing is selected.
-        Dim idxTipo = Array.IndexOf(OPCIONES_TIPO, If(item.Tipo, ""))
-        _cmbTipo.SelectedIndex = idxTipo
+        _cmbTipo.SelectedIndex = Array.IndexOf(OPCIONES_TIPO, If(item.Tipo, ""))
         ' Keeps the priority between 1 and 99, so a stored orden_ux of 0 shows as 1 and 150 shows
         ' as 99. Saving writes the clamped value back.
         _numOrden.Value = New Decimal(Math.Min(99, Math.Max(1, item.OrdenUx)))
