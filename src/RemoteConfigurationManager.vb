@@ -219,8 +219,7 @@ Public Class LocalConfigurationService
         _config("LogLevel") = "Info"
         ' _config has no "ApiUrl" here after a fresh load or a reset, so this yields the built-in
         ' URL for the current mode.
-        Dim defaultApiUrl = GetApiUrl()
-        _config("ApiUrl") = defaultApiUrl
+        _config("ApiUrl") = GetApiUrl()
         SaveConfig()
     End Sub
 
