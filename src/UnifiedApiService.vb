@@ -433,8 +433,7 @@ Public Class UnifiedApiService
         Next
 
         ' If we reach here, all retries failed
-        Dim finalEx = lastException
-        Throw finalEx
+        Throw lastException
     End Function
 
     ' ===== IMPLEMENTACIONES INTERNAS =====
