@@ -221,8 +221,7 @@ Public NotInheritable Class InsumosConfigDownloadService
 
                 ' Parseo: {"success","data":{"insumos":[...]}} o {"insumos":[...]}.
                 Using doc = JsonDocument.Parse(body)
-                    Dim root = doc.RootElement
-                    Dim payload = root
+                    Dim payload = doc.RootElement
                     Dim dataEl As JsonElement = Nothing
                     ' Accepts both the wrapped shape and the bare one. "data" counts only when
                     ' it is an object.
