@@ -3,7 +3,7 @@ Imports System.Data
 Imports System.Data.SQLite
 
 ''' <summary>
-''' v1.2.11 · Implementacion de ICreditoService sobre SQLite directo.
+''' Implementacion de ICreditoService sobre SQLite directo.
 '''   - Los abonos se ligan a las ventas con la columna `venta_id` (NO `factura_id`).
 ''' </summary>
 Public Class CreditoService
@@ -208,7 +208,7 @@ Public Class CreditoService
                                 $"(esperado cliente_id={req.ClienteId}, factura tiene {facturaCliente}).")
                         End If
 
-                        ' v1.2.11 Fase 3: estados validos = credito, pendiente_pago.
+                        ' estados validos = credito, pendiente_pago.
                         ' parcial NO existe como estado: parcialidad sale del SUM agregado de credito_abono.
                         If Not facturaEstado.Equals("credito", StringComparison.OrdinalIgnoreCase) _
                            AndAlso Not facturaEstado.Equals("pendiente_pago", StringComparison.OrdinalIgnoreCase) Then
@@ -288,7 +288,7 @@ Public Class CreditoService
     End Function
 
     ' ================================================================
-    ' ESCRITURA - RegistrarAbonoFIFO BATCH (Fase 5 v1.2.11)
+    ' ESCRITURA - RegistrarAbonoFIFO BATCH
     ' ================================================================
     ''' <summary>
     ''' Registra UN abono y lo distribuye en cascada FIFO sobre las facturas a credito

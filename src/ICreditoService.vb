@@ -29,7 +29,7 @@ Public Interface ICreditoService
     Function RegistrarAbonoFIFO(clienteId As Integer, montoTotal As Decimal, metodoPago As String, observaciones As String, usuarioId As Integer) As Integer
 
     ''' <summary>
-    ''' Historial de abonos (v1.6; dto simple y listo para UI)
+    ''' Historial de abonos (dto simple y listo para UI)
     ''' </summary>
     Function HistorialAbonos(clienteId As Integer) As IList(Of AbonoMovimientoDto)
 
