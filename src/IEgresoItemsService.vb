@@ -1,7 +1,7 @@
 Imports System.Collections.Generic
 
 ''' <summary>
-''' Servicio para gestionar items/detalles de egresos (Conceptos de Egreso v1.6)
+''' Servicio para gestionar items/detalles de egresos (Conceptos de Egreso)
 ''' </summary>
 Public Interface IEgresoItemsService
     ''' <summary>
