@@ -3,7 +3,7 @@ Imports System.IO
 Imports System.Text.RegularExpressions
 
 ''' <summary>
-''' FASE 2: Servicio de escritura dual Access → SQLite.
+''' Servicio de escritura dual Access → SQLite.
 ''' Cuando se ejecuta una sentencia INSERT/UPDATE contra Access,
 ''' automáticamente replica la operación en callavia.db con los datos
 ''' normalizados del nuevo esquema.
