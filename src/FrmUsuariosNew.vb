@@ -4,7 +4,7 @@ Imports Callavia.Services
 Imports System.ComponentModel
 
 ''' <summary>
-''' REFACTORIZADO Fase 2: Formulario moderno para gestión de usuarios
+''' Formulario moderno para gestión de usuarios
 ''' Migrado a Clean Architecture siguiendo patrones EstadosResultadosNew
 ''' Integrado con DependencyContainer y Repository Pattern
 ''' </summary>
