@@ -127,7 +127,6 @@ Module Variables_Generales
     Public Carga_Incial_UltimoPaso As String = ""
     Public Pc_Auxiliar As String = "No"
 
-    ' FASE V16 - PREPARACION FINAL DEL PROGRAMA PARA EL VII foro
     Public DirectBootV15 As Boolean = False
     Public Nombre_Empresa As String = ""
 
