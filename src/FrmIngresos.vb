@@ -24,7 +24,7 @@ Public Class FrmIngresos
 
     Private _btnCambiarMetodo As Button
 
-    ' Impresión carta (Fase 3)
+    ' Impresión carta
     Private _cartaRenderer As CartaFacturaRenderer = Nothing
 
     Public Sub New()
@@ -1070,7 +1070,7 @@ Public Class FrmIngresos
         Dtp_Fecha_Final.MinDate = Dtp_Fecha_Inicial.Value
     End Sub
 
-#Region "Impresión Carta (Fase 3)"
+#Region "Impresión Carta"
 
     ''' <summary>
     ''' Imprime una copia de la factura seleccionada en formato Carta (8.5 x 11 pulgadas)
@@ -1180,7 +1180,7 @@ Public Class FrmIngresos
     End Sub
 #End Region
 
-#Region "Cambio de Medio de Pago (Fase 4 - PCC)"
+#Region "Cambio de Medio de Pago"
 
     ''' <summary>
     ''' Punto de inicialización del cambio de medio de pago.
