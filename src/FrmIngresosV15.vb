@@ -6,7 +6,7 @@ Imports System.Data.SQLite
 Partial Public Class FrmIngresosV15
     Inherits FrmBaseListadoVisual
 
-    ' Historial de cambios (Fase 11)
+    ' Historial de cambios
     Private _metodoSvc As IVentaMetodoService
     Private _ventaIdActual As Integer = 0
     Private _ventaAnuladaActual As Boolean = False
@@ -478,7 +478,7 @@ Partial Public Class FrmIngresosV15
         ' action button depends on it.
         ActualizarBotonesVenta()
         CargarDetalleFactura(_ventaIdActual)
-        ' Cargar historial para la venta actual (Fase 11)
+        ' Cargar historial para la venta actual
         CargarHistorialActual()
     End Sub
 
@@ -530,7 +530,7 @@ Partial Public Class FrmIngresosV15
     End Sub
 
     Protected Overrides Function ValidarCamposRequeridos() As String
-        Return String.Empty  ' Read-only en esta fase
+        Return String.Empty  ' Read-only
     End Function
 
     Protected Overrides Sub LimpiarCamposDetalle()
@@ -578,7 +578,7 @@ Partial Public Class FrmIngresosV15
     End Function
 
     ' =========================================================
-    ' Filtros (Fase 7B): construye WHERE dinámico a partir de los controles
+    ' Filtros: construye WHERE dinámico a partir de los controles
     ' de la zona B. Se usa tanto para el COUNT como para el SELECT paginado.
     ' =========================================================
     Private Function WhereBusquedaVentas() As String
@@ -782,7 +782,7 @@ Partial Public Class FrmIngresosV15
     End Sub
 
     ' =========================================================
-    ' Fase 11: Pestaña "Historial" con dgvHistorial
+    ' Pestaña "Historial" con dgvHistorial
     ' =========================================================
     Private Sub ConstruirPestañaHistorial()
         Dim tabHist As New TabPage("Historial") With {
@@ -879,7 +879,7 @@ Partial Public Class FrmIngresosV15
     End Sub
 
     ' =========================================================
-    ' Fase 11: Cambiar metodo de pago (sin trigger electronico)
+    ' Cambiar metodo de pago (sin trigger electronico)
     ' =========================================================
     Private Sub BtnEditarMetodo_Click(sender As Object, e As EventArgs)
         If _ventaIdActual = 0 Then Return
@@ -964,7 +964,7 @@ Partial Public Class FrmIngresosV15
     End Function
 
     ' =========================================================
-    ' Fase 7B: Filtros custom de la Zona B
+    ' Filtros custom de la Zona B
     ' Construye el sub-panel de filtros (periodo, estado, fechas, usuario,
     ' producto y boton de busqueda). El Período "Rango" habilita las fechas.
     ' =========================================================
