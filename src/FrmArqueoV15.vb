@@ -5,7 +5,7 @@ Imports System.IO
 Imports System.Text
 
 ''' <summary>
-''' Arqueo de Caja V1.5 — rediseño sobre FrmBaseListadoVisual (Issue T2).
+''' Arqueo de Caja V1.5 — rediseño sobre FrmBaseListadoVisual.
 '''
 ''' Modelo:
 '''   Base (saldo inicial + sugerencia del saldo final del arqueo anterior).
@@ -73,7 +73,7 @@ Public Class FrmArqueoV15
     Private _lblTotalContado As Label
     Private _suspendConteo As Boolean ' evita recalcular en bucle al escribir
 
-    ' Navegación por Enter (T7): desde la última fila de billetes avanza a
+    ' Navegación por Enter: desde la última fila de billetes avanza a
     ' monedas y deja el cursor sobre "Cantidad"; la última fila de monedas
     ' envía el foco a Confirmar. _gridEnEdicion guarda el grid cuya celda
     ' se está editando (un TextBox de edición se comparte).
@@ -414,7 +414,7 @@ Public Class FrmArqueoV15
         Return g
     End Function
 
-    ' Navegación por Enter en los grids de conteo (T7): la última fila de
+    ' Navegación por Enter en los grids de conteo: la última fila de
     ' billetes salta a monedas (fila 1, Cantidad) y la última de monedas
     ' salta a Confirmar. Al editar la celda, el TextBox de edición hereda
     ' el mismo salto por Enter.
@@ -884,7 +884,7 @@ Public Class FrmArqueoV15
             ' ConfigurarCamposDetalle creates. They must not run before the shell exists.
             CargarCajas()
             EnterViewMode()
-            ' Detección de arqueo existente por FECHA (T3): el día ya guardado
+            ' Detección de arqueo existente por FECHA: el día ya guardado
             ' carga el formulario EN MODO VISTA (READONLY, sin acciones de
             ' edición) y se muestra el cuadre persistido.
             DetectarYCargarArqueo()
@@ -973,7 +973,7 @@ Public Class FrmArqueoV15
                 ' and returns early when nothing was saved, so counts from the previously shown
                 ' day would otherwise remain.
                 LimpiarConteo()
-                CargarConteoGuardado(_arqueoExistenteId) ' conteo guardado (T7)
+                CargarConteoGuardado(_arqueoExistenteId) ' conteo guardado
                 ' The mode must be set before Recalcular, which branches on _modoVista.
                 AplicarModoFormulario(esVista:=True)
             Else
@@ -1198,7 +1198,7 @@ Public Class FrmArqueoV15
             _lblEgresosExt.Text = FormatMoneda(_tEgresosExt)
             ' Efectivo esperado, contado y semáforo.
             ' MODO VISTA: el cuadre parte del arqueo PERSISTIDO; el conteo en
-            ' vista ya lo precargó CargarConteoGuardado (T7).
+            ' vista ya lo precargó CargarConteoGuardado.
             If _modoVista AndAlso _arqueoExistenteId > 0 Then
                 ' View mode recomputes with the saved opening balance but with the day's income
                 ' and expenses as queried now.
