@@ -138,7 +138,7 @@ Public Class FrmCreditosV15
 
 #End Region
 
-#Region "Construccion de pestanias (paso 3 - rediseno de Element04/05)"
+#Region "Construccion de pestanias"
 
     ''' <summary>
     ''' Construye las DOS pestanias de forma visual, al estilo de FrmElementos04/05.
@@ -482,7 +482,7 @@ Public Class FrmCreditosV15
 
 #End Region
 
-#Region "Pestania 'Registrar Abono' (paso 3 - rediseno)"
+#Region "Pestania 'Registrar Abono'"
 
     ''' <summary>
     ''' Construye la pestania "Registrar Abono" con el estilo esquinado de Element04/05:
@@ -1038,7 +1038,7 @@ Public Class FrmCreditosV15
 
 #End Region
 
-#Region "Pestania 'Detalle' (paso 3 - rediseno)"
+#Region "Pestania 'Detalle'"
 
     Private Sub ConstruirPestañaDetalle(ByVal tbl As TableLayoutPanel)
         ' ----------------------------------------------------------
