@@ -60,7 +60,7 @@ Public Class FrmPanelDesarrollo
             ' be counted twice in both score totals.
             modulosDisponibles.Clear()
 
-            ' Módulos YA CREADOS (Fase 1: Replicación)
+            ' Módulos YA CREADOS
             modulosDisponibles.Add(New InformacionModulo With {
                 .Nombre = "DpiConfiguration",
                 .AplicadoEn = New List(Of String) From {"Créditos", "Insumos"},
@@ -93,7 +93,7 @@ Public Class FrmPanelDesarrollo
                 .Peso = 12
             })
 
-            ' Módulos de Estadísticas Financieras (Fase 1)
+            ' Módulos de Estadísticas Financieras
             modulosDisponibles.Add(New InformacionModulo With {
                 .Nombre = "CalculosSumatorias",
                 .AplicadoEn = New List(Of String) From {"Créditos"},
