@@ -12,7 +12,7 @@ Partial Public Class FrmRubrosV15
     Private TxtConcepto As TextBox
     Private CmbTipo As ComboBox
 
-    ' ---- Pestaña Asignacion (fase 1: pasiva) -------------------
+    ' ---- Pestaña Asignacion (pasiva) -------------------
     ' Combo de proveedores + botones Asignar / Quitar + ListBox con lo
     ' ya asignado. En esta version la asignacion es PASIVA: mensaje de
     ' confirmacion, sin guardar en la base y sin envio al panel.
@@ -278,7 +278,7 @@ Partial Public Class FrmRubrosV15
     End Sub
 
     ' ============================================================
-    ' PESTAÑA ASIGNACION (fase 1, pasiva)
+    ' PESTAÑA ASIGNACION (pasiva)
     ' Visual: agrega el proveedor seleccionado al ListBox. No guarda
     ' en la base ni envía al panel en esta versión.
     ' ============================================================
