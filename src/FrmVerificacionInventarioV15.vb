@@ -72,7 +72,7 @@ Public Class FrmVerificacionInventarioV15
         Return "Verificacion de Inventario - Conteo"
     End Function
 
-    ' Sin filtro de grupo operativo / cubrimiento en esta fase.
+    ' Sin filtro de grupo operativo / cubrimiento.
     Private Sub CargarFiltroGrupoOperador()
         ' With both fields cleared, WhereFiltroGrupo adds nothing, the title gets no zone suffix,
         ' and Confirmar skips the scope check.
