@@ -197,7 +197,7 @@ Public Class RemoteInboxSyncService
         ' Only the key length is logged, never the key itself.
         LogToFile("INFO", String.Format("baseUrl={0} businessId={1} apiKeyLen={2}", apiBaseUrl, businessId, If(String.IsNullOrEmpty(apiKey), 0, apiKey.Length)))
 
-        ' POLLING-STOP-BUG-V1 T1 diagnostico timezone: server usa ts positivos +
+        ' Diagnostico timezone: server usa ts positivos +
         ' offset local; delta= desktop_idle - server_last deberia ser ~0..5min.
         ' Si esto se ve >1h sabemos que el bug es server-side filter; si es ~0
         ' sabemos que el filter funciona y el timer desktop esta muerto.
@@ -227,11 +227,11 @@ Public Class RemoteInboxSyncService
                 conn.Open()
                 CallaviaSQLiteSchema.ApplySchema(conn)
 
-                ' Verificacion post-migration (rev 1028 §4.3): confirmar
+                ' Verificacion post-migration: confirmar
                 ' que la columna sync_id existe en las 2 tablas. Si ApplySchema
                 ' no propago la migration del schema canonico, el polling
                 ' va a romperse silenciosamente (ProcessEgreso pierde dedup
-                ' por sync_id). Loguear para virus-check-phase-b inmediato.
+                ' por sync_id). Loguear.
                 Try
                     Using cmdCheck As New SQLiteCommand("SELECT COUNT(*) FROM pragma_table_info('egresos') WHERE name='sync_id'", conn)
                         Dim egresosHasSync As Integer = Convert.ToInt32(cmdCheck.ExecuteScalar())
@@ -280,7 +280,7 @@ Public Class RemoteInboxSyncService
     ''' Para el polling. Idempotente.
     ''' </summary>
     Public Sub [Stop]()
-        ' T1 forense POLLING-STOP-BUG-V1: loggear QUIEN llama Stop() para
+        ' Loggear QUIEN llama Stop() para
         ' descartar dispose del form / shutdown temprano como causa del
         ' timer muerto.
         Dim caller As String = "(unknown)"
@@ -584,7 +584,7 @@ Public Class RemoteInboxSyncService
             TotalEgresosRecibidos += 1
             LogToFile("INFO", String.Format("ProcessEgreso OK sync_id={0} -> local_id={1}", payload.SyncId, localId))
 
-            ' Fix P0 #2 (rev 1049): si el egreso llegó con raw_json
+            ' Si el egreso llegó con raw_json
             ' conteniendo `items[]`, precarga la tabla `egreso_items` en el
             ' cliente para que la comanda visualizador muestre la lista
             ' remota. Idempotente: si ya existen items para ese egreso, no
@@ -758,7 +758,7 @@ Public Class RemoteInboxSyncService
     End Sub
 
     ''' <summary>
-    ''' Fix P0 #2 (rev 1049): inserta los items contenidos en el
+    ''' Inserta los items contenidos en el
     ''' <paramref name="rawJsonStr"/> (estructura <c>{"items":[...]}</c>)
     ''' como filas en la tabla local <c>egreso_items</c>, vinculándolas al
     ''' <paramref name="localEgresoId"/>. La inserción es idempotente: si ya
