@@ -1,7 +1,7 @@
 Imports System.Reflection
 
-' Ventas del lado legado: abrir una mesa o la caja (J10), tomar el pedido y registrar la venta en FrmVentas
-' (J11), el cajon (J12) y los domicilios pendientes (J13).
+' Ventas del lado legado: abrir una mesa o la caja, tomar el pedido y registrar la venta en FrmVentas,
+' el cajon y los domicilios pendientes.
 Public Class VentasTests
     Implements IDisposable
 
@@ -76,7 +76,7 @@ Public Class VentasTests
     End Function
 
     <Fact>
-    Public Sub J10_Mesa_abre_la_venta_salvo_con_arqueo_pendiente()
+    Public Sub Mesa_abre_la_venta_salvo_con_arqueo_pendiente()
         Preparar()
         Try
             Ejecutar("Datos", "UPDATE Configuracion SET Arqueo_Prioritario = 'Si'")
@@ -101,7 +101,7 @@ Public Class VentasTests
     End Sub
 
     <Fact>
-    Public Sub J11_Mesa_con_orden_y_pago_en_efectivo()
+    Public Sub Mesa_con_orden_y_pago_en_efectivo()
         Preparar()
         Try
             Dim frm = Abrir("Mesa05")
@@ -142,7 +142,7 @@ Public Class VentasTests
 
     ' Una cantidad con decimales (coma de es-CO) se suma a la linea de la mesa y la venta descuenta la receta.
     <Fact>
-    Public Sub J11_Cantidad_con_decimales_se_suma_y_se_registra()
+    Public Sub Cantidad_con_decimales_se_suma_y_se_registra()
         Preparar()
         Try
             Dim frm = Abrir("Mesa06")
@@ -158,10 +158,10 @@ Public Class VentasTests
         End Try
     End Sub
 
-    ' J11 y J13: en la caja, el domicilio se imprime y se registra desde la orden, queda pendiente en la
+    ' En la caja, el domicilio se imprime y se registra desde la orden, queda pendiente en la
     ' ventana principal y Confirmado lo despacha abriendo el cajon.
     <Fact>
-    Public Sub J13_Domicilio_de_caja_queda_pendiente_y_Confirmado_lo_despacha()
+    Public Sub Domicilio_de_caja_queda_pendiente_y_Confirmado_lo_despacha()
         Preparar()
         Try
             Ejecutar("Datos", "INSERT INTO Productos (Producto, Precio, Inventario_Directo, Grupo) VALUES ('Domicilio Centro', 2000, False, '')")
@@ -190,7 +190,7 @@ Public Class VentasTests
     End Sub
 
     <Fact>
-    Public Sub J11_Separar_pasa_lineas_a_otra_mesa()
+    Public Sub Separar_pasa_lineas_a_otra_mesa()
         Preparar()
         Try
             Nombre_Pc = "PC-DESARROLLO"
@@ -221,7 +221,7 @@ Public Class VentasTests
 
     ' El cliente creado en FrmClientes pasa a la venta, a Ingresos y a la factura tipo carta.
     <Fact>
-    Public Sub J11_Cliente_nuevo_queda_en_la_venta()
+    Public Sub Cliente_nuevo_queda_en_la_venta()
         Preparar()
         Try
             Dim frm = Abrir("Mesa02")
@@ -253,7 +253,7 @@ Public Class VentasTests
     ' El cliente elegido (el primero de la lista) o escrito en Cmb_Dato llena Txt_Cliente, y la venta a credito a
     ' ese cliente queda registrada y aparece en FrmCreditos.
     <Fact>
-    Public Sub J11_Cliente_de_la_lista_o_escrito_y_venta_a_credito()
+    Public Sub Cliente_de_la_lista_o_escrito_y_venta_a_credito()
         Preparar()
         Try
             Ejecutar("Datos", "INSERT INTO Clientes (ID, Nombre, Estado) VALUES ('1001', 'Ana Ruiz', 'Activo')")
@@ -284,7 +284,7 @@ Public Class VentasTests
     End Sub
 
     <Fact>
-    Public Sub J11_Orden_en_linea_del_auxiliar_se_carga_en_la_mesa()
+    Public Sub Orden_en_linea_del_auxiliar_se_carga_en_la_mesa()
         Preparar()
         Try
             Conectar_BD_Online()
@@ -310,7 +310,7 @@ Public Class VentasTests
     ' Pago dividido (efectivo + transferencia) y por transferencia: el estado de la venta, los abonos parciales
     ' y el cajon (solo se abre con efectivo).
     <Fact>
-    Public Sub J11_Pago_dividido_y_por_transferencia()
+    Public Sub Pago_dividido_y_por_transferencia()
         Preparar()
         Try
             Dim frm = Abrir("Mesa04")
@@ -335,7 +335,7 @@ Public Class VentasTests
     ' Registrar sin lineas no hace nada; sin existencias (con Restriccion_Inventario) la linea no entra; con
     ' efectivo insuficiente FrmCambio no deja seguir, y al cerrarlo la mesa sigue igual.
     <Fact>
-    Public Sub J11_Registrar_rechaza_orden_vacia_y_pago_incompleto()
+    Public Sub Registrar_rechaza_orden_vacia_y_pago_incompleto()
         Preparar()
         Try
             Dim frm = Abrir("Mesa06")
@@ -367,7 +367,7 @@ Public Class VentasTests
 
     ' Orden_Unica manda a la impresora de ordenes solo la linea seleccionada (el boton esta oculto en esta version).
     <Fact>
-    Public Sub J11_Orden_unica_imprime_la_linea_seleccionada()
+    Public Sub Orden_unica_imprime_la_linea_seleccionada()
         Preparar()
         Try
             Dim frm = Abrir("Mesa08")
@@ -386,7 +386,7 @@ Public Class VentasTests
 
     ' FrmVentas.Factura_PDF: la factura PDF (iTextSharp) se escribe en el escritorio del usuario.
     <Fact>
-    Public Sub J11_Factura_PDF_se_escribe_en_el_escritorio()
+    Public Sub Factura_PDF_se_escribe_en_el_escritorio()
         Preparar()
         Try
             Dim escritorio = Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory)
@@ -403,7 +403,7 @@ Public Class VentasTests
     End Sub
 
     <Fact>
-    Public Sub J12_Cajon_abre_por_la_impresora_de_facturas()
+    Public Sub Cajon_abre_por_la_impresora_de_facturas()
         Preparar()
         Try
             Dim desde = DateTime.Now
