@@ -36,7 +36,7 @@ Public Class AdminTests
         Return frm.flpUsersList.Controls.OfType(Of UserCard).First(Function(c) c.UserName = nombre)
     End Function
 
-    ' J24: un usuario creado en FrmUsuarios y luego con dos permisos marcados (sus datos y permisos a la vista,
+    ' Un usuario creado en FrmUsuarios y luego con dos permisos marcados (sus datos y permisos a la vista,
     ' guardados con su nombre completo) inicia sesion y solo tiene esos; un cambio de clave con la confirmacion
     ' distinta se rechaza; desactivarlo lo saca de la lista.
     <Fact>
@@ -104,7 +104,7 @@ Public Class AdminTests
         Return CBool(GetType(Control).GetField("is_visible", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(control))
     End Function
 
-    ' J25: impresora, cantidad de mesas y tema guardados en FrmConfiguracion (y venta unica y precios en la
+    ' Impresora, cantidad de mesas y tema guardados en FrmConfiguracion (y venta unica y precios en la
     ' avanzada) siguen en vigor tras reiniciar
     ' (la ventana principal muestra esas mesas); el tema llega a los formularios abiertos.
     <Fact>
@@ -155,7 +155,7 @@ Public Class AdminTests
         Assert.False(Marcado(vp.Mesa31))
     End Sub
 
-    ' J25: un grupo creado en FrmGestion_Grupos con la impresora "Orden 2" y asignado a un producto en
+    ' Un grupo creado en FrmGestion_Grupos con la impresora "Orden 2" y asignado a un producto en
     ' FrmConfiguracion_Inventario manda la orden de ese producto a esa impresora y no a la de ordenes.
     <Fact>
     Public Sub Grupo_de_productos_manda_su_orden_a_su_impresora()
@@ -222,7 +222,7 @@ Public Class AdminTests
         Return DirectCast(If(prop IsNot Nothing, prop.GetValue(f), f.GetType().GetField(nombre, banderas).GetValue(f)), T)
     End Function
 
-    ' J05 y J25: el primer elemento de una lista se puede elegir: el primer usuario del login entra con su clave
+    ' El primer elemento de una lista se puede elegir: el primer usuario del login entra con su clave
     ' (una clave errada se rechaza) y FrmConfiguracion_Inventario guarda la regla del primer producto.
     <Fact>
     Public Sub Listas_el_primer_elemento_se_elige_en_el_login_y_en_la_configuracion_de_inventario()
@@ -280,7 +280,7 @@ Public Class AdminTests
         Assert.Equal("Limonada|Empaque vaso", Valor("Datos", "SELECT Item & '|' & Insumo FROM Configuracion_Inventario"))
     End Sub
 
-    ' J29: el puntaje de uso sale de los datos del mes (ventas, arqueos, confirmaciones de inventario y
+    ' El puntaje de uso sale de los datos del mes (ventas, arqueos, confirmaciones de inventario y
     ' danos); el asesor entra con su clave y registra un equipo y el inicio de su visita en Firebase.
     <Fact>
     Public Sub Progreso_puntaje_de_los_datos_y_equipos_en_firebase()
@@ -325,7 +325,7 @@ Public Class AdminTests
         Assert.Contains(frm.Txt_Hora_Inicio.Text, movil)
     End Sub
 
-    ' J32: Ayuda Remota avisa si el programa no esta y corre el configurado; Actualizar Software responde
+    ' Ayuda Remota avisa si el programa no esta y corre el configurado; Actualizar Software responde
     ' con la version publicada en el sustituto del API y Acerca de con la del programa.
     <Fact>
     Public Sub Ayuda_remota_actualizar_y_acerca_de()
@@ -353,7 +353,7 @@ Public Class AdminTests
         Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("La Version de su software es: " & GetType(Ventana_Principal).Assembly.GetName().Version.ToString()))
     End Sub
 
-    ' J33: el cambio de entorno guarda API_MODE y muestra u oculta los menus de desarrollo; las ventanas hijas
+    ' El cambio de entorno guarda API_MODE y muestra u oculta los menus de desarrollo; las ventanas hijas
     ' se crean, se ordenan y se cierran todas.
     <Fact>
     Public Sub Entorno_y_ventanas_hijas()
@@ -382,7 +382,7 @@ Public Class AdminTests
         Assert.Empty(vp.MdiChildren)
     End Sub
 
-    ' J34: el boton V1.5 abre V1.5; con Shell_V15 = "Si" el arranque va directo a V1.5 sin pedir sesion y con
+    ' El boton V1.5 abre V1.5; con Shell_V15 = "Si" el arranque va directo a V1.5 sin pedir sesion y con
     ' "No" la pide.
     <Fact>
     Public Sub Boton_V15_y_arranque_directo()
@@ -409,7 +409,7 @@ Public Class AdminTests
         Assert.Contains(Entorno.Dialogos, Function(d) d.StartsWith("Login Usuarios"))
     End Sub
 
-    ' J24: el asistente de FrmUsuarios pregunta al agente (sustituto en el puerto 3000) y muestra su respuesta;
+    ' El asistente de FrmUsuarios pregunta al agente (sustituto en el puerto 3000) y muestra su respuesta;
     ' FrmUsuarios_New (modo Development) crea un usuario, que inicia sesion sin permisos.
     <Fact>
     Public Sub Usuarios_asistente_pregunta_al_agente_y_usuarios_new_crea()
@@ -443,7 +443,7 @@ Public Class AdminTests
         Assert.Equal("No", Usuario_Permisos.Rows(0)("Visualizar_Totales"))
     End Sub
 
-    ' J35: las pantallas sin menu funcionan al crearlas: informe de productos en Excel, consumos internos del
+    ' Las pantallas sin menu funcionan al crearlas: informe de productos en Excel, consumos internos del
     ' mes, ayuda (sin el programa de ayuda remota avisa), panel de desarrollo, bus de comandos de la prueba de insumos, usuarios (nuevo y legado) y la
     ' configuracion de desarrollo.
     <Fact>
@@ -522,7 +522,7 @@ Public Class AdminTests
         Assert.Equal("False", ConfigurationService.Instance.GetConfigValue("FuncionesWebHabilitadas", ""))
     End Sub
 
-    ' J25: la configuracion general (Development) hace la copia de seguridad, prueba el API y el webhook contra
+    ' La configuracion general (Development) hace la copia de seguridad, prueba el API y el webhook contra
     ' el sustituto, migra Access a la callavia.db de Ruta, la sube al servidor y guarda los datos de la empresa.
     <Fact>
     Public Sub Configuracion_general_respaldo_pruebas_migracion_y_empresa()

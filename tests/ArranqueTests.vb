@@ -14,7 +14,7 @@ Public Class ArranqueTests
     Private Const Negocio As String = "{""businesses"":[{""installationCode"":""INST-77"",""businessId"":""neg-77"",""displayName"":""Cafe Sol"",""legalName"":""Cafe Sol SAS"",""webToken"":""tok-77"",""isActiveNow"":true}]," &
         """versiones"":{""callavia_desktop"":{""version"":""9.9.9.9"",""stable"":true}}}"
 
-    ' J02: el asistente de primer uso vincula el negocio por su codigo de instalacion y rechaza uno desconocido.
+    ' El asistente de primer uso vincula el negocio por su codigo de instalacion y rechaza uno desconocido.
     <Fact>
     Public Sub Primer_arranque_vincula_por_codigo_y_rechaza_el_desconocido()
         Entorno.Preparar()
@@ -35,7 +35,7 @@ Public Class ArranqueTests
         End Using
     End Sub
 
-    ' J03: con un negocio vinculado, la carga inicial consulta la licencia; el sustituto siempre la niega y
+    ' Con un negocio vinculado, la carga inicial consulta la licencia; el sustituto siempre la niega y
     ' el programa muestra FrmSinSuscripcion y se cierra. Sin servidor, pide internet (FrmSinInternet).
     <Fact>
     Public Sub Licencia_negada_muestra_sin_suscripcion_y_sin_servidor_pide_internet()
@@ -55,7 +55,7 @@ Public Class ArranqueTests
         Assert.Equal(LicenseStatus.RequiereInternet, LicenseVerificationService.Instance.ValidarAlIniciar("CAFE SOL").Status)
     End Sub
 
-    ' J04: la intro avanza su barra y se cierra sola.
+    ' La intro avanza su barra y se cierra sola.
     <Fact>
     Public Sub Intro_se_cierra_sola()
         Entorno.Preparar()
@@ -64,7 +64,7 @@ Public Class ArranqueTests
         Assert.True(Esperar(Function() intro.IsDisposed OrElse Not intro.Visible, 25))
     End Sub
 
-    ' J05: con un usuario Propietario el arranque pide sesion; la clave errada se rechaza y la correcta deja
+    ' Con un usuario Propietario el arranque pide sesion; la clave errada se rechaza y la correcta deja
     ' usuario y rol en la ventana principal.
     <Fact>
     Public Sub Inicio_de_sesion_rechaza_clave_errada_y_llena_usuario_y_rol()
@@ -88,7 +88,7 @@ Public Class ArranqueTests
         Assert.Equal("Propietario", Global.Callavia.My.MyProject.Forms.Ventana_Principal.Txt_Rol.Text)
     End Sub
 
-    ' J06: el informe de un error llega al API; sin servidor queda en cola y ReintentarPendientesAsync lo envia.
+    ' El informe de un error llega al API; sin servidor queda en cola y ReintentarPendientesAsync lo envia.
     <Fact>
     Public Sub Informe_de_error_llega_al_api_o_queda_en_cola()
         Entorno.Preparar()
@@ -110,7 +110,7 @@ Public Class ArranqueTests
         End Using
     End Sub
 
-    ' J49: los insumos marcados se asignan a los productos marcados y se descuentan al vender en el POS.
+    ' Los insumos marcados se asignan a los productos marcados y se descuentan al vender en el POS.
     <Fact>
     Public Sub Asignador_masivo_crea_recetas_que_la_venta_descuenta()
         Entorno.Preparar()

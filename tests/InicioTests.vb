@@ -6,7 +6,7 @@ Public Class InicioTests
         Entorno.Limpiar()
     End Sub
 
-    ' J01: en plantillas nuevas se abren las tres bases, las mejoras de esquema de una base vieja se
+    ' En plantillas nuevas se abren las tres bases, las mejoras de esquema de una base vieja se
     ' reaplican sin error (desde la 3.4 una por arranque) hasta la version actual y la configuracion queda cargada.
     <Fact>
     Public Sub Base_vieja_se_actualiza_y_la_configuracion_carga()
@@ -42,7 +42,7 @@ Public Class InicioTests
         Assert.Equal(1, Consulta("Registros", "SELECT ID FROM Egresos WHERE Fecha = #" & hoy & "#").Rows.Count)
     End Sub
 
-    ' J35: Cerrar de FrmAyuda, mostrado modal sobre la ventana principal, cierra el programa (la ventana principal
+    ' Cerrar de FrmAyuda, mostrado modal sobre la ventana principal, cierra el programa (la ventana principal
     ' pide cerrarse; aqui se cancela para que su FormClosed no termine el proceso de las pruebas).
     <Fact>
     Public Sub Cerrar_de_ayuda_cierra_la_ventana_principal()
