@@ -28,7 +28,7 @@ Public Class CatalogoTests
         Return Controles(raiz).OfType(Of T).ToList()
     End Function
 
-    ' J14 + J16: un producto con tres precios y una receta de dos insumos muestra su costo calculado.
+    ' Un producto con tres precios y una receta de dos insumos muestra su costo calculado.
     <Fact>
     Public Sub Producto_con_tres_precios_y_receta_de_dos_insumos_muestra_su_costo()
         Preparar(3)
@@ -60,7 +60,7 @@ Public Class CatalogoTests
         Assert.Equal(6600D, CDec(Valor("Datos", "SELECT Costo FROM Productos WHERE Producto = 'Hamburguesa Doble'")))
     End Sub
 
-    ' J14: el ajuste masivo pone Precio_2 = Precio + monto en todos los productos.
+    ' El ajuste masivo pone Precio_2 = Precio + monto en todos los productos.
     <Fact>
     Public Sub Ajuste_masivo_cambia_el_precio_2_de_todos()
         Preparar(3)
@@ -78,7 +78,7 @@ Public Class CatalogoTests
         Assert.Equal({3000D, 2500D, 2000D, 1500D}, {CDec(t.Rows(0)(1)), CDec(t.Rows(0)(2)), CDec(t.Rows(1)(1)), CDec(t.Rows(1)(2))})
     End Sub
 
-    ' J14: cambiar el nombre de un producto llega a toda tabla que lo nombra.
+    ' Cambiar el nombre de un producto llega a toda tabla que lo nombra.
     <Fact>
     Public Sub Renombrar_producto_llega_a_todas_las_tablas()
         Preparar()
@@ -106,7 +106,7 @@ Public Class CatalogoTests
         prod.Close()
     End Sub
 
-    ' J15: un insumo nuevo entra con su cantidad y su movimiento de entrada; un costo nuevo llega a recetas y productos.
+    ' Un insumo nuevo entra con su cantidad y su movimiento de entrada; un costo nuevo llega a recetas y productos.
     <Fact>
     Public Sub Insumo_nuevo_registra_su_entrada_y_se_lista()
         Preparar()
@@ -135,7 +135,7 @@ Public Class CatalogoTests
         frm.Agregar.PerformClick()
     End Sub
 
-    ' J18 + J17: una entrada y un daño cambian la existencia del insumo y su historial del dia.
+    ' Una entrada y un daño cambian la existencia del insumo y su historial del dia.
     <Fact>
     Public Sub Entrada_y_danio_cambian_existencia_e_historial()
         Preparar()
@@ -167,7 +167,7 @@ Public Class CatalogoTests
         Assert.Equal("5|-2|10|13", vistos)
     End Sub
 
-    ' J17: la planilla de conteo que escribe FrmInventario, llenada y cargada, deja las mismas cantidades.
+    ' La planilla de conteo que escribe FrmInventario, llenada y cargada, deja las mismas cantidades.
     <Fact>
     Public Sub Planilla_excel_de_conteo_vuelve_con_las_mismas_cantidades()
         Preparar()
@@ -204,7 +204,7 @@ Public Class CatalogoTests
         Next
     End Sub
 
-    ' J30: un conteo fisico con una diferencia, confirmado, fija la existencia y escribe el ajuste.
+    ' Un conteo fisico con una diferencia, confirmado, fija la existencia y escribe el ajuste.
     <Fact>
     Public Sub Conteo_fisico_con_una_diferencia_confirmado_fija_existencia_y_ajuste()
         Preparar()
@@ -225,7 +225,7 @@ Public Class CatalogoTests
         Assert.Equal(2, frm.Inventario.Rows.Cast(Of DataGridViewRow).Count(Function(f) Not f.IsNewRow))
     End Sub
 
-    ' J30: un conteo borrado antes de cambiar de pagina (50 por pagina) no vuelve ni se confirma desde otra pagina.
+    ' Un conteo borrado antes de cambiar de pagina (50 por pagina) no vuelve ni se confirma desde otra pagina.
     <Fact>
     Public Sub Conteo_borrado_no_se_confirma_desde_otra_pagina()
         Preparar()
@@ -244,7 +244,7 @@ Public Class CatalogoTests
         Assert.Equal(10D, CDec(Valor("Datos", "SELECT Inventario FROM Insumos WHERE Insumo = 'I01'")))
     End Sub
 
-    ' J30: el conteo hecho en la pagina web (panel) se descarga del API a la columna Verificacion y se confirma.
+    ' El conteo hecho en la pagina web (panel) se descarga del API a la columna Verificacion y se confirma.
     <Fact>
     Public Sub Conteo_del_panel_web_se_descarga_y_confirma()
         Preparar()
@@ -266,7 +266,7 @@ Public Class CatalogoTests
         Assert.Equal(8D, CDec(Valor("Datos", "SELECT Inventario FROM Insumos WHERE Insumo = 'Harina'")))
     End Sub
 
-    ' J31: un prestamo baja la cantidad disponible, su devolucion la sube, y uno vencido se colorea.
+    ' Un prestamo baja la cantidad disponible, su devolucion la sube, y uno vencido se colorea.
     <Fact>
     Public Sub Prestamo_baja_disponible_devolucion_sube_y_vencido_se_colorea()
         Preparar()
@@ -308,7 +308,7 @@ Public Class CatalogoTests
         Assert.Equal("Devuelto", CStr(Valor("Datos", "SELECT Estado FROM Prestamos")))
     End Sub
 
-    ' J31: en modo Alquiler el menu Referencias recibe una sola vez los cuatro items, y avisa de los prestamos vencidos.
+    ' En modo Alquiler el menu Referencias recibe una sola vez los cuatro items, y avisa de los prestamos vencidos.
     <Fact>
     Public Sub Menu_de_alquiler_se_agrega_una_vez_y_avisa_vencidos()
         Preparar()
@@ -375,7 +375,7 @@ Public Class CatalogoTests
         Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("no puede superar la devuelta"))
     End Sub
 
-    ' J18: borrar un movimiento revierte la existencia, salvo que su dia ya tenga arqueo.
+    ' Borrar un movimiento revierte la existencia, salvo que su dia ya tenga arqueo.
     <Fact>
     Public Sub Borrar_movimiento_revierte_existencia_salvo_dia_arqueado()
         Preparar()
@@ -396,7 +396,7 @@ Public Class CatalogoTests
         Assert.Equal(1, CInt(Valor("Registros", "SELECT COUNT(*) FROM Movimientos_Inventario")))
     End Sub
 
-    ' J14: en la lista de productos un precio por debajo del costo no se guarda; uno por encima si.
+    ' En la lista de productos un precio por debajo del costo no se guarda; uno por encima si.
     <Fact>
     Public Sub Precio_por_debajo_del_costo_no_se_guarda()
         Preparar()
@@ -412,7 +412,7 @@ Public Class CatalogoTests
         Assert.Equal(6000D, CDec(Valor("Datos", "SELECT Precio FROM Productos")))
     End Sub
 
-    ' J18: desde Movimientos, el ajuste neto deja un solo movimiento con la diferencia entre un ajuste de entrada y uno de daño.
+    ' Desde Movimientos, el ajuste neto deja un solo movimiento con la diferencia entre un ajuste de entrada y uno de daño.
     <Fact>
     Public Sub Ajuste_neto_entre_entrada_y_danio_deja_la_diferencia()
         Preparar()
@@ -435,7 +435,7 @@ Public Class CatalogoTests
         Assert.Equal(9D, CDec(Valor("Datos", "SELECT Inventario FROM Insumos")))
     End Sub
 
-    ' J17 + J30: con Visualizar_Inventario, la existencia queda oculta hasta confirmar el conteo del dia.
+    ' Con Visualizar_Inventario, la existencia queda oculta hasta confirmar el conteo del dia.
     <Fact>
     Public Sub Existencia_oculta_hasta_confirmar_el_conteo_del_dia()
         Preparar()
@@ -456,7 +456,7 @@ Public Class CatalogoTests
         Assert.True(Forma(New FrmInventario()).Insumos.Columns("Inventario").Visible)
     End Sub
 
-    ' J16: las recetas solo se abren desde el menu con el permiso Modificar_Asignaciones.
+    ' Las recetas solo se abren desde el menu con el permiso Modificar_Asignaciones.
     <Fact>
     Public Sub Recetas_piden_el_permiso_modificar_asignaciones()
         Preparar()
@@ -474,7 +474,7 @@ Public Class CatalogoTests
         Assert.True(abierto)
     End Sub
 
-    ' J14: un producto de inventario directo crea su insumo, su asignacion y su entrada; al borrarlo se van con el.
+    ' Un producto de inventario directo crea su insumo, su asignacion y su entrada; al borrarlo se van con el.
     <Fact>
     Public Sub Producto_de_inventario_directo_crea_y_borra_su_insumo()
         Preparar()
@@ -496,7 +496,7 @@ Public Class CatalogoTests
         Next
     End Sub
 
-    ' J17: la existencia a una fecha pasada descuenta los movimientos y devuelve el consumo de las ventas desde entonces.
+    ' La existencia a una fecha pasada descuenta los movimientos y devuelve el consumo de las ventas desde entonces.
     <Fact>
     Public Sub Existencia_a_una_fecha_pasada()
         Preparar()
@@ -511,7 +511,7 @@ Public Class CatalogoTests
         Assert.True("10" = Convert.ToString(inv.Insumos.Rows(0).Cells("Inventario").Value), String.Join(vbLf, Entorno.Dialogos) & " " & Convert.ToString(inv.Insumos.Rows(0).Cells("Inventario").Value))
     End Sub
 
-    ' J43: la lista V1.5 muestra solo el nombre; un producto nuevo lleva su precio a precio_2 y precio_3, y editar otro los conserva.
+    ' La lista V1.5 muestra solo el nombre; un producto nuevo lleva su precio a precio_2 y precio_3, y editar otro los conserva.
     <Fact>
     Public Sub Productos_V15_muestran_solo_el_nombre_y_guardan_los_tres_precios()
         Entorno.Preparar()
@@ -531,7 +531,7 @@ Public Class CatalogoTests
         Assert.Equal({"Arepa:4000:4000:4000", "Pan:1000:1100:1200"}, Sql("SELECT nombre, precio, precio_2, precio_3 FROM productos ORDER BY nombre").Rows.Cast(Of DataRow).Select(Function(r) String.Join(":", r.ItemArray)).ToArray())
     End Sub
 
-    ' J35: en Movimientos internos, Buscar lista el mes elegido.
+    ' En Movimientos internos, Buscar lista el mes elegido.
     <Fact>
     Public Sub Movimientos_internos_buscar_lista_el_mes_elegido()
         Preparar()
@@ -545,7 +545,7 @@ Public Class CatalogoTests
         Assert.Equal({"Jugo"}, frm.Lista_Movimientos.Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow).Select(Function(r) CStr(r.Cells("Producto").Value)).ToArray())
     End Sub
 
-    ' J35: la caja Tipo de Movimientos internos se ve delante de su etiqueta: el borde derecho de la etiqueta, que cae
+    ' La caja Tipo de Movimientos internos se ve delante de su etiqueta: el borde derecho de la etiqueta, que cae
     ' dentro de la caja, no se ve sobre ella.
     <Fact>
     Public Sub Movimientos_internos_la_etiqueta_no_tapa_su_caja()
@@ -560,7 +560,7 @@ Public Class CatalogoTests
         frm.Close()
     End Sub
 
-    ' J22: editar el telefono de un cliente en la lista pregunta una vez y lo guarda.
+    ' Editar el telefono de un cliente en la lista pregunta una vez y lo guarda.
     <Fact>
     Public Sub Cliente_editado_en_la_lista_pregunta_una_vez_y_guarda()
         Preparar()

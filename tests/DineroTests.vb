@@ -45,7 +45,7 @@ Public Class DineroTests
         Return Format(v, "$#,##0")
     End Function
 
-    ' J19: el historial del dia con su total; anular (con el motivo de FrmApertura_Cajon en la bitacora) y reactivar.
+    ' El historial del dia con su total; anular (con el motivo de FrmApertura_Cajon en la bitacora) y reactivar.
     <Fact>
     Public Sub Ingresos_anular_con_motivo_saca_la_factura_del_total_y_reactivar_la_devuelve()
         Preparar()
@@ -74,7 +74,7 @@ Public Class DineroTests
         Assert.Equal(Pesos(17000), frm.Txt_TotalMes.Text)
     End Sub
 
-    ' J19: Cambiar Metodo abre FrmCambioMetodo y deja el cambio y su motivo en callavia.db de Ruta.
+    ' Cambiar Metodo abre FrmCambioMetodo y deja el cambio y su motivo en callavia.db de Ruta.
     <Fact>
     Public Sub Ingresos_cambia_el_medio_de_pago_con_su_motivo()
         Preparar()
@@ -102,7 +102,7 @@ Public Class DineroTests
         End Using
     End Sub
 
-    ' J20: una venta a credito pagada en dos abonos muestra su saldo tras cada uno; un abono mayor que el saldo se rechaza.
+    ' Una venta a credito pagada en dos abonos muestra su saldo tras cada uno; un abono mayor que el saldo se rechaza.
     <Fact>
     Public Sub Creditos_dos_abonos_dejan_la_factura_pagada_y_el_abono_de_mas_se_rechaza()
         Preparar()
@@ -132,7 +132,7 @@ Public Class DineroTests
         Assert.Equal("Abono-Transferencia", Valor("Registros", "SELECT Estado FROM Creditos WHERE ID = 7 AND Total = 20000"))
     End Sub
 
-    ' J20: en Abono se ocultan el saldo global y los botones de la factura; al volver a Credito se muestran.
+    ' En Abono se ocultan el saldo global y los botones de la factura; al volver a Credito se muestran.
     <Fact>
     Public Sub Creditos_cambiar_el_estado_oculta_y_muestra_saldos_y_botones()
         Preparar()
@@ -146,7 +146,7 @@ Public Class DineroTests
         Next
     End Sub
 
-    ' J20: anular el abono de una factura ya pagada la devuelve a Credito con su saldo.
+    ' Anular el abono de una factura ya pagada la devuelve a Credito con su saldo.
     <Fact>
     Public Sub Creditos_anular_un_abono_devuelve_la_factura_pagada_a_credito()
         Preparar()
@@ -173,7 +173,7 @@ Public Class DineroTests
         Assert.Equal(Pesos(30000), frm.Txt_Saldo_Abonos_Factura.Text)
     End Sub
 
-    ' J21: un rubro nuevo, un egreso con dos items bajo ese rubro; un egreso vacio se rechaza.
+    ' Un rubro nuevo, un egreso con dos items bajo ese rubro; un egreso vacio se rechaza.
     <Fact>
     Public Sub Egresos_con_dos_items_aparecen_bajo_su_rubro_y_el_egreso_vacio_se_rechaza()
         Preparar()
@@ -214,7 +214,7 @@ Public Class DineroTests
         Assert.Equal(50000D, CDec(Fila(frm.Egresos, "Concepto", "Servicios Publicos").Cells("Total").Value))
     End Sub
 
-    ' J23: el arqueo del dia suma ventas, abonos y egresos al saldo esperado, guarda el conteo y llega al API;
+    ' El arqueo del dia suma ventas, abonos y egresos al saldo esperado, guarda el conteo y llega al API;
     ' FrmAnalisis_Costos saca la utilidad del dia y FrmControl_Registros el total de ventas registradas.
     <Fact>
     Public Sub Arqueo_suma_ventas_abonos_y_egresos_guarda_el_conteo_y_lo_sube_al_api()
@@ -265,7 +265,7 @@ Public Class DineroTests
         End Using
     End Sub
 
-    ' J22: registrar un cliente (la identificacion toma el telefono) y buscarlo; sin datos se rechaza.
+    ' Registrar un cliente (la identificacion toma el telefono) y buscarlo; sin datos se rechaza.
     <Fact>
     Public Sub Clientes_registra_y_busca_un_cliente_y_rechaza_el_que_falta_de_datos()
         Preparar()
@@ -286,7 +286,7 @@ Public Class DineroTests
         Assert.Equal("3001234567", Fila(frm.Clientes, "Nombre", "Ana Ruiz").Cells("Telefono").Value)
     End Sub
 
-    ' J26: inscribir al cliente, acumular 10 puntos por compra y redimir; redimir de mas se rechaza.
+    ' Inscribir al cliente, acumular 10 puntos por compra y redimir; redimir de mas se rechaza.
     <Fact>
     Public Sub Fidelizacion_acumula_por_compra_y_redime_sin_pasar_del_saldo()
         Preparar()
@@ -314,7 +314,7 @@ Public Class DineroTests
         Assert.Equal(5L, CLng(Valor("Registros", "SELECT Cantidad FROM Fidelizacion WHERE ID_Cliente = '900' AND Concepto = 'Puntos'")))
     End Sub
 
-    ' J27: la apertura del cajon desde el arqueo queda en la bitacora y FrmNotificaciones la muestra.
+    ' La apertura del cajon desde el arqueo queda en la bitacora y FrmNotificaciones la muestra.
     <Fact>
     Public Sub Notificaciones_muestra_la_apertura_de_cajon_registrada()
         Preparar()
@@ -330,7 +330,7 @@ Public Class DineroTests
         Assert.Equal({"Otro", "Varios"}, {CStr(fila.Cells("Concepto").Value), CStr(fila.Cells("Detalle").Value)})
     End Sub
 
-    ' J28: los reportes del mes suman las filas del mes (ventas no anuladas, insumos por receta, arqueos, egresos por grupo).
+    ' Los reportes del mes suman las filas del mes (ventas no anuladas, insumos por receta, arqueos, egresos por grupo).
     <Fact>
     Public Sub Reportes_del_mes_suman_ventas_arqueos_y_egresos()
         Preparar()
