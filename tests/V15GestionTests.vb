@@ -54,7 +54,7 @@ Public Class V15GestionTests
         Return If(c.Parent Is Nothing, {}, {c.Parent}.Concat(Padres(c.Parent)))
     End Function
 
-    ' J50: un usuario nuevo con su rol y un permiso quitado queda tras reiniciar; se edita y se borra.
+    ' Un usuario nuevo con su rol y un permiso quitado queda tras reiniciar; se edita y se borra.
     <Fact>
     Public Sub Usuarios_crea_edita_y_borra_y_la_clave_debe_coincidir()
         Preparar()
@@ -86,7 +86,7 @@ Public Class V15GestionTests
         Assert.Empty(Grilla(frm).Rows)
     End Sub
 
-    ' J51: el cliente nuevo queda tras reiniciar, el duplicado se rechaza, el POS lo elige y borrarlo lo oculta.
+    ' El cliente nuevo queda tras reiniciar, el duplicado se rechaza, el POS lo elige y borrarlo lo oculta.
     <Fact>
     Public Sub Clientes_crea_rechaza_duplicado_se_elige_para_la_venta_y_se_borra()
         Preparar()
@@ -121,7 +121,7 @@ Public Class V15GestionTests
         Assert.Empty(Grilla(frm).Rows)
     End Sub
 
-    ' J52: una seccion pide impresora; un grupo nuevo queda tras reiniciar, se renombra y al borrarlo se suelta de sus insumos.
+    ' Una seccion pide impresora; un grupo nuevo queda tras reiniciar, se renombra y al borrarlo se suelta de sus insumos.
     <Fact>
     Public Sub Categorias_seccion_pide_impresora_y_el_grupo_borrado_se_suelta_de_sus_insumos()
         Preparar()
@@ -154,7 +154,7 @@ Public Class V15GestionTests
         Assert.IsType(Of DBNull)(Valor("SELECT grupo_id FROM insumos"))
     End Sub
 
-    ' J58: un rubro nuevo queda tras reiniciar, se edita su tipo y se borra.
+    ' Un rubro nuevo queda tras reiniciar, se edita su tipo y se borra.
     <Fact>
     Public Sub Rubros_crea_edita_y_borra()
         Preparar()
@@ -190,7 +190,7 @@ Public Class V15GestionTests
         Return _dia.AddDays(dias).ToString("yyyy-MM-dd")
     End Function
 
-    ' J54: el cajero no ve el boton; el propietario abre la bandeja y ve el doble arqueo del dia en su caja.
+    ' El cajero no ve el boton; el propietario abre la bandeja y ve el doble arqueo del dia en su caja.
     <Fact>
     Public Sub Notificaciones_solo_para_el_propietario_muestran_el_arqueo_repetido()
         Preparar()
@@ -222,7 +222,7 @@ Public Class V15GestionTests
         End Try
     End Sub
 
-    ' J55: un egreso de caja abre el cajon, lleva dos items que cuadran, queda tras reiniciar, se edita y se borra.
+    ' Un egreso de caja abre el cajon, lleva dos items que cuadran, queda tras reiniciar, se edita y se borra.
     <Fact>
     Public Sub Egresos_de_caja_abren_el_cajon_llevan_items_y_se_editan_y_borran()
         Preparar()
@@ -277,7 +277,7 @@ Public Class V15GestionTests
         Return Campo(Of Label)(frm, nombre).Text
     End Function
 
-    ' J56: cambiar el medio de pago pide motivo, queda en el historial y el arqueo lo pasa a transferencias; anular y reactivar.
+    ' Cambiar el medio de pago pide motivo, queda en el historial y el arqueo lo pasa a transferencias; anular y reactivar.
     <Fact>
     Public Sub Ingresos_cambia_el_medio_con_historial_que_llega_al_arqueo_y_anula_y_reactiva()
         Preparar()
@@ -329,7 +329,7 @@ Public Class V15GestionTests
         End Try
     End Sub
 
-    ' J57: dos facturas a credito de 20000 y 30000; un abono de 25000 paga la primera y abona la segunda (FIFO), otro de
+    ' Dos facturas a credito de 20000 y 30000; un abono de 25000 paga la primera y abona la segunda (FIFO), otro de
     ' 15000 deja 10000; anular ese abono devuelve el saldo y la factura se anula con su motivo.
     <Fact>
     Public Sub Creditos_abono_en_dos_partes_fifo_y_anulaciones_ajustan_el_saldo()
@@ -377,7 +377,7 @@ Public Class V15GestionTests
         End Try
     End Sub
 
-    ' J59: saldo inicial sugerido, ventas, abono y egreso del dia; un conteo de 1000 menos da FALTANTE, se guarda, se ve tras
+    ' Saldo inicial sugerido, ventas, abono y egreso del dia; un conteo de 1000 menos da FALTANTE, se guarda, se ve tras
     ' reiniciar y se borra.
     <Fact>
     Public Sub Arqueo_suma_el_dia_marca_faltante_y_se_guarda_ve_y_borra()
@@ -432,7 +432,7 @@ Public Class V15GestionTests
         Return d
     End Function
 
-    ' J53: el plan baja del servidor, la colaboradora responde el quiz y su avance llega al servidor.
+    ' El plan baja del servidor, la colaboradora responde el quiz y su avance llega al servidor.
     <Fact>
     Public Sub Capacitacion_baja_el_plan_se_responde_y_el_avance_sube()
         Preparar()
@@ -461,7 +461,7 @@ Public Class V15GestionTests
         End Using
     End Sub
 
-    ' J60: los pedidos del panel bajan una vez, se listan con su detalle y se actualiza su estado.
+    ' Los pedidos del panel bajan una vez, se listan con su detalle y se actualiza su estado.
     <Fact>
     Public Sub Pedidos_remotos_bajan_una_vez_y_se_actualizan()
         Preparar()
@@ -488,7 +488,7 @@ Public Class V15GestionTests
         End Using
     End Sub
 
-    ' J61: la conexion se prueba y restaurar trae grupos y colaboradores.
+    ' La conexion se prueba y restaurar trae grupos y colaboradores.
     <Fact>
     Public Sub Configuracion_prueba_conexion_y_restaura_grupos_y_colaboradores()
         Preparar()
@@ -507,7 +507,7 @@ Public Class V15GestionTests
         End Using
     End Sub
 
-    ' J61: los modulos guardados siguen marcados tras un reinicio.
+    ' Los modulos guardados siguen marcados tras un reinicio.
     <Fact>
     Public Sub Configuracion_guarda_los_modulos_y_los_lee_tras_reiniciar()
         Preparar()
@@ -524,7 +524,7 @@ Public Class V15GestionTests
         Assert.Equal(30D, Campo(Of NumericUpDown)(frm, "NudLimiteImpresion").Value)
     End Sub
 
-    ' J35: una grilla legada de letra de 12 pt llenada por Fun_Cargar_Tabla da a sus filas el alto de su letra mas 9
+    ' Una grilla legada de letra de 12 pt llenada por Fun_Cargar_Tabla da a sus filas el alto de su letra mas 9
     ' (el de WinForms para la de 8,25 pt es 22 px); en filas de 22 px Mono no pinta el texto de 12 pt.
     <Fact>
     Public Sub Filas_de_una_grilla_legada_tienen_el_alto_de_su_letra()

@@ -18,7 +18,7 @@ Public Class V15InventarioTests
         Entorno.Limpiar()
     End Sub
 
-    ' J43: un producto con inventario directo crea su insumo y su receta 1:1, y guarda seccion, categorias y grupo.
+    ' Un producto con inventario directo crea su insumo y su receta 1:1, y guarda seccion, categorias y grupo.
     <Fact>
     Public Sub Producto_con_inventario_directo_crea_su_insumo_y_su_clasificacion()
         Preparar()
@@ -60,7 +60,7 @@ Public Class V15InventarioTests
              INSERT INTO recetas (producto_id, insumo_id, cantidad) VALUES (1, 1, 0.5), (1, 2, 0.25)")
     End Sub
 
-    ' J44: cambiar el costo de un insumo recalcula el costo de los productos que lo usan.
+    ' Cambiar el costo de un insumo recalcula el costo de los productos que lo usan.
     <Fact>
     Public Sub Costo_nuevo_del_insumo_llega_al_costo_del_producto()
         Preparar()
@@ -91,7 +91,7 @@ Public Class V15InventarioTests
         Assert.Equal(1L, Valor("SELECT COUNT(*) FROM recetas WHERE insumo_id = 1"))
     End Sub
 
-    ' J45: articulo de alquiler creado, corregido y eliminado.
+    ' Articulo de alquiler creado, corregido y eliminado.
     <Fact>
     Public Sub Articulo_de_alquiler_se_crea_corrige_y_elimina()
         Preparar()
@@ -126,7 +126,7 @@ Public Class V15InventarioTests
         Return g.Rows.Cast(Of DataGridViewRow).Select(Function(r) String.Join("|", r.Cells.Cast(Of DataGridViewCell).Select(Function(c) Convert.ToString(c.Value)))).ToList()
     End Function
 
-    ' J47 + J46: una entrada y un dano cambian la existencia, se corrigen y borran revirtiendo su efecto, y el hub
+    ' Una entrada y un dano cambian la existencia, se corrigen y borran revirtiendo su efecto, y el hub
     ' los muestra en el historial del insumo y en los danos del mes.
     <Fact>
     Public Sub Entrada_y_dano_mueven_la_existencia_y_salen_en_el_historial_del_hub()
@@ -201,7 +201,7 @@ Public Class V15InventarioTests
         Return Campo(Of DataGridView)(frm, "Grid_ReporteDiario")
     End Function
 
-    ' J48: un conteo enviado al escucha local (localhost:5959) llena la grilla; confirmarlo escribe los ajustes, la
+    ' Un conteo enviado al escucha local (localhost:5959) llena la grilla; confirmarlo escribe los ajustes, la
     ' existencia y la sesion que lista el reporte del dia. Una pantalla anterior desechada sin cerrarse suelta el puerto.
     <Fact>
     Public Sub Conteo_recibido_por_el_escucha_local_se_confirma_con_sus_ajustes()
@@ -232,7 +232,7 @@ Public Class V15InventarioTests
         Assert.Equal("-3", Celda(g, "Insumo", "Harina", "Diferencia"))
     End Sub
 
-    ' J48: una existencia fraccionaria (12,5) contada en 13 sobra 0,5 y confirmar la deja en 13; la entera tambien cuadra.
+    ' Una existencia fraccionaria (12,5) contada en 13 sobra 0,5 y confirmar la deja en 13; la entera tambien cuadra.
     <Fact>
     Public Sub Conteo_tecleado_sobre_existencia_fraccionaria_ajusta_la_fraccion()
         Preparar()
@@ -251,7 +251,7 @@ Public Class V15InventarioTests
         Assert.Equal({"12,5", "0,5"}, {"Cantidad_Sistema", "Diferencia"}.Select(Function(c) Celda(g, "Insumo", "Harina", c)).ToArray())
     End Sub
 
-    ' J48: las sesiones de conteo guardadas en el panel (sustituto del API) se descargan por dia, se aplican (gana la
+    ' Las sesiones de conteo guardadas en el panel (sustituto del API) se descargan por dia, se aplican (gana la
     ' mas reciente) y se confirman.
     <Fact>
     Public Sub Conteos_del_panel_se_descargan_aplican_y_confirman()
@@ -282,7 +282,7 @@ Public Class V15InventarioTests
         End Using
     End Sub
 
-    ' J48: tipo de conteo y grupo de conteo por usuario, sin negocio configurado: quedan en la base local y vuelven
+    ' Tipo de conteo y grupo de conteo por usuario, sin negocio configurado: quedan en la base local y vuelven
     ' al abrir de nuevo.
     <Fact>
     Public Sub Tipo_de_conteo_y_grupos_por_usuario_se_guardan_localmente()
@@ -304,7 +304,7 @@ Public Class V15InventarioTests
         Assert.Equal("1", Convert.ToString(Campo(Of DataGridView)(otra, "_gridAsignacionesV12").Rows(0).Cells("Usuario").Value))
     End Sub
 
-    ' J48: con negocio configurado la configuracion del conteo viene del panel (sustituto del API) y se guarda alla.
+    ' Con negocio configurado la configuracion del conteo viene del panel (sustituto del API) y se guarda alla.
     <Fact>
     Public Sub Configuracion_del_conteo_se_trae_del_panel_y_se_guarda_alla()
         Preparar()
