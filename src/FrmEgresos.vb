@@ -474,8 +474,8 @@ Public Class FrmEgresos
 
     Private Shared Function Texto_Sql(ByVal valor As String) As String
         ' Doubles single quotes so the value can sit inside a quoted SQL literal; "Don't" becomes
-        ' "Don''t". A null value gives "".
-        Return Convert.ToString(valor).Replace("'", "''")
+        ' "Don''t".
+        Return valor.Replace("'", "''")
     End Function
 
     Private Sub Cmb_Concepto_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles Cmb_Concepto.Leave
