@@ -56,12 +56,12 @@ Public Class AuthenticationService
 
             If result.Rows.Count > 0 Then
                 Dim storedPassword As String = result.Rows(0)("Contraseña").ToString()
-                ' Contraseña guardada como hash tras un cambio: solo se compara el hash
+                ' Contraseña guardada con el hash SHA-256 anterior: solo se compara el hash
                 If IsStoredPasswordHash(storedPassword) Then
                     Return String.Equals(storedPassword, HashPassword(password), StringComparison.Ordinal)
                 End If
-                ' Contraseña en texto plano
-                Return String.Equals(storedPassword, password, StringComparison.Ordinal)
+                ' Contraseña con hash salado, o en texto plano
+                Return PasswordHasher.VerifyPassword(password, storedPassword)
             End If
 
             Return False
@@ -241,7 +241,7 @@ Public Class AuthenticationService
             End If
 
             ' Hashear nueva password
-            Dim hashedPassword As String = HashPassword(newPassword)
+            Dim hashedPassword As String = PasswordHasher.HashPassword(newPassword)
 
             Dim query As String = "UPDATE Usuarios SET Contraseña = @password WHERE Nombre = @username"
             Dim parameters As New Dictionary(Of String, Object) From {

@@ -44,7 +44,7 @@ Public Class FrmLoginNew
             Pass_Existente = tabla.Rows(0)("Contraseña").ToString()
             Rol_Existente = tabla.Rows(0)("Rol").ToString()
 
-            If String.Equals(Pass_Existente, Txt_Contraseña.Text, StringComparison.Ordinal) Then
+            If PasswordHasher.VerifyPassword(Txt_Contraseña.Text, Pass_Existente) Then
                 Usuario = Cmb_Usuario.Text
 
                 Ventana_Principal.Txt_Usuario.Text = Usuario

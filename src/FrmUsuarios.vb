@@ -1425,7 +1425,7 @@ Public Class FrmUsuarios
 
             ' Crear nuevo usuario directamente en SQLite
             Dim newUser As New User(username, "Usuario", role) With {
-                .PasswordHash = txtPassword.Text,
+                .PasswordHash = PasswordHasher.HashPassword(txtPassword.Text),
                 .IsActive = isActive,
                 .CreatedAt = DateTime.Now
             }
@@ -1637,7 +1637,7 @@ Public Class FrmUsuarios
 
             Dim updateSQL As String = "UPDATE Usuarios SET Contraseña = @Password WHERE Nombre = @Username"
             Dim parameters As New Dictionary(Of String, Object) From {
-                {"@Password", newPassword},
+                {"@Password", PasswordHasher.HashPassword(newPassword)},
                 {"@Username", username}
             }
 

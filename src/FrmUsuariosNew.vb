@@ -1342,7 +1342,7 @@ Public Class FrmUsuariosNew
 
             ' Crear usuario con la contraseña validada en el formulario
             Dim newUser As New User(username, "Usuario", role) With {
-                .PasswordHash = txtPassword.Text,
+                .PasswordHash = PasswordHasher.HashPassword(txtPassword.Text),
                 .IsActive = isActive,
                 .CreatedAt = DateTime.Now
             }

@@ -363,7 +363,7 @@ Public Class FrmUsuariosV15
             Dim pwdNew As String = TxtPwdNueva.Text
 
             If _mode = UiMode.Create Then
-                Dim sqlIns = "INSERT INTO Usuarios (Nombre, Rol, Activo, Contraseña) VALUES ('" & SqlEscape(login) & "','" & SqlEscape(rol) & "','" & activoStr & "','" & SqlEscape(pwdNew) & "')"
+                Dim sqlIns = "INSERT INTO Usuarios (Nombre, Rol, Activo, Contraseña) VALUES ('" & SqlEscape(login) & "','" & SqlEscape(rol) & "','" & activoStr & "','" & SqlEscape(PasswordHasher.HashPassword(pwdNew)) & "')"
                 DataService.ExecuteNonQuery(sqlIns)
                 Dim seq = DataService.ExecuteScalar("SELECT MAX(ID) FROM Usuarios WHERE Nombre = '" & SqlEscape(login) & "'")
                 Dim newId As Integer = If(seq IsNot Nothing AndAlso Not IsDBNull(seq), CInt(seq), -1)
@@ -387,7 +387,7 @@ Public Class FrmUsuariosV15
 
             Dim sqlUpd As String = "UPDATE Usuarios SET Nombre = '" & SqlEscape(login) & "', Rol = '" & SqlEscape(rol) & "', Activo = '" & activoStr & "'"
             If Not String.IsNullOrWhiteSpace(pwdNew) Then
-                sqlUpd &= ", Contraseña = '" & SqlEscape(pwdNew) & "'"
+                sqlUpd &= ", Contraseña = '" & SqlEscape(PasswordHasher.HashPassword(pwdNew)) & "'"
             End If
             sqlUpd &= " WHERE ID = " & eid
             DataService.ExecuteNonQuery(sqlUpd)

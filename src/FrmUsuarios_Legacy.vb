@@ -158,7 +158,7 @@ Public Class FrmUsuarios_Legacy
                 Dim Permiso As String
                 If Rol = "Basico" Or Contraseña <> "" Then
                     Instruccion = "INSERT INTO Usuarios (Nombre, Rol, Contraseña)"
-                    Instruccion &= " VALUES ('" & Nombre.Replace("'", "''") & "','" & Rol.Replace("'", "''") & "','" & Contraseña.Replace("'", "''") & "')"
+                    Instruccion &= " VALUES ('" & Nombre.Replace("'", "''") & "','" & Rol.Replace("'", "''") & "','" & PasswordHasher.HashPassword(Contraseña) & "')"
                     Fun_Ejecutar_Consulta(Tabla)
 
                     Instruccion = "UPDATE Usuarios SET "

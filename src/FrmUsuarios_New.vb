@@ -572,7 +572,7 @@ Partial Public Class FrmUsuarios_New
             ' Valores para los parámetros
             Dim usuarioEscapado = usuario
             Dim rolEscapado = rol
-            Dim contraseñaEscapada = If(String.IsNullOrWhiteSpace(contraseña), "", contraseña)
+            Dim contraseñaEscapada = If(String.IsNullOrWhiteSpace(contraseña), "", PasswordHasher.HashPassword(contraseña))
             Dim emailEscapado = If(String.IsNullOrWhiteSpace(email), "", email)
             Dim nombreCompletoEscapado = nombreCompleto
 

@@ -4,28 +4,33 @@ Imports System.Security.Cryptography
 Imports System.Text
 
 Public Class PasswordHasher
+
+    ' Salted PBKDF2 (SHA-256): "PBKDF2$" + salt + "$" + hash, both in Base64
+    Private Const HashPrefix As String = "PBKDF2$"
+    Private Const Iterations As Integer = 100000
     
     Public Shared Function HashPassword(password As String) As String
         Try
-            Using sha As SHA256 = SHA256.Create()
-                Dim hashedBytes As Byte() = sha.ComputeHash(Encoding.UTF8.GetBytes(password))
-                Return Convert.ToBase64String(hashedBytes)
+            Using pbkdf2 As New Rfc2898DeriveBytes(password, 16, Iterations, HashAlgorithmName.SHA256)
+                Return HashPrefix & Convert.ToBase64String(pbkdf2.Salt) & "$" & Convert.ToBase64String(pbkdf2.GetBytes(32))
             End Using
         Catch ex As Exception
-            Using sha As SHA256 = SHA256.Create()
-                Dim hashedBytes As Byte() = sha.ComputeHash(Encoding.UTF8.GetBytes(password))
-                Return Convert.ToBase64String(hashedBytes)
+            Using pbkdf2 As New Rfc2898DeriveBytes(password, 16, Iterations, HashAlgorithmName.SHA256)
+                Return HashPrefix & Convert.ToBase64String(pbkdf2.Salt) & "$" & Convert.ToBase64String(pbkdf2.GetBytes(32))
             End Using
         End Try
     End Function
     
     Public Shared Function VerifyPassword(password As String, hashedPassword As String) As Boolean
         Try
-            Dim hashOfInput As String = HashPassword(password)
-            Return hashOfInput = hashedPassword
+            ' A password stored before hashing (plain text) is compared as it is
+            If hashedPassword Is Nothing OrElse Not hashedPassword.StartsWith(HashPrefix, StringComparison.Ordinal) Then Return String.Equals(password, hashedPassword, StringComparison.Ordinal)
+            Dim parts As String() = hashedPassword.Split("$"c)
+            Using pbkdf2 As New Rfc2898DeriveBytes(password, Convert.FromBase64String(parts(1)), Iterations, HashAlgorithmName.SHA256)
+                Return Convert.ToBase64String(pbkdf2.GetBytes(32)) = parts(2)
+            End Using
         Catch ex As Exception
-            Dim hashOfInput As String = HashPassword(password)
-            Return hashOfInput = hashedPassword
+            Return False
         End Try
     End Function
     

@@ -37,8 +37,8 @@ Public Class AdminTests
     End Function
 
     ' Un usuario creado en FrmUsuarios y luego con dos permisos marcados (sus datos y permisos a la vista,
-    ' guardados con su nombre completo) inicia sesion y solo tiene esos; un cambio de clave con la confirmacion
-    ' distinta se rechaza; desactivarlo lo saca de la lista.
+    ' guardados con su nombre completo) inicia sesion y solo tiene esos; la clave se guarda con hash, un cambio
+    ' de clave con la confirmacion distinta se rechaza y el bueno vale para entrar; desactivarlo lo saca de la lista.
     <Fact>
     Public Sub Usuarios_crea_usuario_con_dos_permisos_que_inicia_sesion_solo_con_ellos()
         Preparar()
@@ -53,7 +53,8 @@ Public Class AdminTests
         frm.cmbRole.SelectedItem = "Empleado"
         frm.btnSave.PerformClick()
         Esperar(Function() Entorno.Dialogos.Any(Function(d) d.Contains("guardado")))
-        Assert.True("clave123" = CStr(Valor("Datos", "SELECT Contraseña FROM Usuarios WHERE Nombre = 'Lucia'")), String.Join(vbLf, Entorno.Dialogos))
+        Dim guardada = CStr(Valor("Datos", "SELECT Contraseña FROM Usuarios WHERE Nombre = 'Lucia'"))
+        Assert.True(guardada <> "clave123" AndAlso PasswordHasher.VerifyPassword("clave123", guardada), String.Join(vbLf, Entorno.Dialogos))
         Assert.Equal("No", Valor("Datos", "SELECT Modificar_Asignaciones FROM Usuarios WHERE Nombre = 'Lucia'"))
 
         Disparar(Tarjeta(frm, "Lucia").pnlUserCard, "DoubleClick")
@@ -81,9 +82,13 @@ Public Class AdminTests
         frm.txtPasswordConfirm.Text = "nueva124"
         frm.btnChangePassword.PerformClick()
         Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("no coinciden"))
-        Assert.Equal("clave123", Valor("Datos", "SELECT Contraseña FROM Usuarios WHERE Nombre = 'Lucia'"))
+        Assert.Equal(guardada, Valor("Datos", "SELECT Contraseña FROM Usuarios WHERE Nombre = 'Lucia'"))
+        frm.txtPasswordConfirm.Text = "nueva123"
+        frm.btnChangePassword.PerformClick()
+        Esperar(Function() Entorno.Dialogos.Any(Function(d) d.Contains("cambiada")))
+        Assert.NotEqual("nueva123", Valor("Datos", "SELECT Contraseña FROM Usuarios WHERE Nombre = 'Lucia'"))
 
-        Dim principal = EntrarDesdeLaBarra("Lucia", "clave123")
+        Dim principal = EntrarDesdeLaBarra("Lucia", "nueva123")
         Assert.True(Entorno.Dialogos.Any(Function(d) d.Contains("Bienvenido, Lucia")), String.Join(vbLf, Entorno.Dialogos))
         Dim concedidos = Usuario_Permisos.Columns.Cast(Of DataColumn).Where(Function(c) c.ColumnName <> "Activo").Where(Function(c) Usuario_Permisos.Rows(0)(c).ToString() = "Si").Select(Function(c) c.ColumnName)
         Assert.Equal({"Historial_Facturas", "Modificar_Asignaciones"}, concedidos.OrderBy(Function(c) c).ToArray())
@@ -435,7 +440,8 @@ Public Class AdminTests
         nuevo.CmbRol.SelectedItem = "Empleado"
         nuevo.BtnGuardar.PerformClick()
         Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("Usuario creado correctamente"))
-        Assert.Equal("Empleado|clave9|Si", String.Join("|", Valor("Datos", "SELECT Rol & '|' & Contraseña & '|' & Activo FROM Usuarios WHERE Nombre = 'Marta'")))
+        Assert.Equal("Empleado|Si", Valor("Datos", "SELECT Rol & '|' & Activo FROM Usuarios WHERE Nombre = 'Marta'"))
+        Assert.NotEqual("clave9", Valor("Datos", "SELECT Contraseña FROM Usuarios WHERE Nombre = 'Marta'"))
 
         Dim principal = EntrarDesdeLaBarra("Marta", "clave9")
         Assert.Equal("Marta|Empleado", principal.Txt_Usuario.Text & "|" & principal.Txt_Rol.Text)
@@ -501,7 +507,9 @@ Public Class AdminTests
         Entorno.Dialogos.Clear()
         usuariosNew.btnSave.PerformClick()
         Esperar(Function() Entorno.Dialogos.Any(Function(d) d.Contains("guardado")))
-        Assert.Equal("Empleado|rosa123", Valor("Datos", "SELECT Rol & '|' & Contraseña FROM Usuarios WHERE Nombre = 'Rosa'"))
+        Assert.Equal("Empleado", Valor("Datos", "SELECT Rol FROM Usuarios WHERE Nombre = 'Rosa'"))
+        Dim claveRosa = CStr(Valor("Datos", "SELECT Contraseña FROM Usuarios WHERE Nombre = 'Rosa'"))
+        Assert.True(claveRosa <> "rosa123" AndAlso PasswordHasher.VerifyPassword("rosa123", claveRosa))
 
         Dim legado As New FrmUsuarios_Legacy()
         legado.Show()
@@ -510,6 +518,7 @@ Public Class AdminTests
         legado.Txt_Contraseña.Text = "77"
         legado.Agregar.PerformClick()
         Assert.Equal("Administrador|No|Si", String.Join("|", Valor("Datos", "SELECT Rol & '|' & Modificar_Productos & '|' & Ajustes_Ventas FROM Usuarios WHERE Nombre = 'Pedro'")))
+        Assert.NotEqual("77", Valor("Datos", "SELECT Contraseña FROM Usuarios WHERE Nombre = 'Pedro'"))
 
         Dim desarrollo As New FrmConfiguracion_Desarrollo()
         desarrollo.Show()

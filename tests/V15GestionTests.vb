@@ -73,13 +73,18 @@ Public Class V15GestionTests
         Reiniciar()
         frm = Forma(New FrmUsuariosV15())
         Assert.Equal({"Pedro"}, Columna(Grilla(frm), "Nombre"))
-        Dim u = Sql("SELECT rol, contraseña, activo, Visualizar_Arqueo, Visualizar_Totales FROM usuarios").Rows(0)
-        Assert.Equal({"Caja", "4321", "Si", "No", "Si"}, u.ItemArray.Select(Function(x) Convert.ToString(x)).ToArray())
+        Dim u = Sql("SELECT rol, activo, Visualizar_Arqueo, Visualizar_Totales, contraseña FROM usuarios").Rows(0)
+        Assert.Equal({"Caja", "Si", "No", "Si"}, u.ItemArray.Take(4).Select(Function(x) Convert.ToString(x)).ToArray())
+        Assert.True(CStr(u(4)) <> "4321" AndAlso PasswordHasher.VerifyPassword("4321", CStr(u(4))))
         Seleccionar(frm, "Nombre", "Pedro")
         Clic(frm, "OnGuardarClick")
         Campo(Of ComboBox)(frm, "CmbEstado").SelectedItem = "Inactivo"
+        Campo(Of TextBox)(frm, "TxtPwdNueva").Text = "8765"
+        Campo(Of TextBox)(frm, "TxtPwdConfirmar").Text = "8765"
         Clic(frm, "OnGuardarClick")
         Assert.Equal("No", Valor("SELECT activo FROM usuarios"))
+        Dim nueva = CStr(Valor("SELECT contraseña FROM usuarios"))
+        Assert.True(nueva <> "8765" AndAlso PasswordHasher.VerifyPassword("8765", nueva))
         Seleccionar(frm, "Nombre", "Pedro")
         Clic(frm, "OnEliminarClick")
         Assert.Equal(0L, Valor("SELECT COUNT(*) FROM usuarios"))
