@@ -79,8 +79,7 @@ Public Class AuthenticateUserUseCase
     End Function
 
     ''' <summary>
-    ''' Autentica un usuario con username y contraseña (versión simplificada)
-    ''' SOLUCION TEMPORAL: Validación hardcodeada para admin/admin
+    ''' Autentica un usuario con username y contraseña contra la tabla Usuarios
     ''' </summary>
     Public Async Function AuthenticateAsync(request As LoginRequest) As Task(Of LoginResponse)
         Try
@@ -89,15 +88,16 @@ Public Class AuthenticateUserUseCase
                 Return LoginResponse.CreateError("Credenciales inválidas")
             End If
 
-            ' VALIDACIÓN HARDCODEADA: Solo admin/admin
-            If request.Username.ToLower() = "admin" AndAlso String.Equals(request.Password, "admin", StringComparison.Ordinal) Then
-                ' Crear usuario simulado
+            ' Credenciales verificadas por el servicio de autenticación
+            If Not DependencyContainer.Instance.IsRegistered(Of IAuthenticationService)() Then DependencyContainer.ConfigureAuthenticationServices()
+            Dim auth = Await DependencyContainer.Instance.Resolve(Of IAuthenticationService)().AuthenticateAsync(request.Username, request.Password)
+            If auth.IsSuccess Then
                 Dim userInfo As New Dictionary(Of String, Object) From {
-                    {"Id", "1"},
-                    {"Username", request.Username},
-                    {"FullName", "Administrador"},
-                    {"Email", "admin@empresa.example"},
-                    {"Role", "Admin"}
+                    {"Id", auth.User.Id},
+                    {"Username", auth.User.Username},
+                    {"FullName", auth.User.FullName},
+                    {"Email", auth.User.Email},
+                    {"Role", auth.User.Role}
                 }
 
                 ' Generar token simple

@@ -32,11 +32,12 @@ Public Class AuthenticationController
     ''' Método para validar sesión
     ''' </summary>
     ''' <param name="sessionId">Identificador de la sesión</param>
-    Public Function ValidateSession(sessionId As Guid) As Task(Of Boolean)
+    Public Async Function ValidateSession(sessionId As Guid) As Task(Of Boolean)
         Try
-            Return Task.FromResult(True)
+            Dim session = Await _sessionRepository.GetSession(sessionId)
+            Return session IsNot Nothing AndAlso session.IsActive()
         Catch ex As Exception
-            Return Task.FromResult(False)
+            Return False
         End Try
     End Function
 

@@ -217,10 +217,13 @@ Public Class LoginViewModel
     ''' </summary>
     Private Function AuthenticateUser(username As String, password As String) As Boolean
         Try
-            If username.ToLower() = "admin" AndAlso String.Equals(password, "admin", StringComparison.Ordinal) Then
-                Return True
-            End If
-            Return False
+            ' Se compara con la contraseña guardada del usuario en la tabla Usuarios
+            Using da As New OleDb.OleDbDataAdapter("SELECT Contraseña FROM Usuarios WHERE Nombre = ?", Conexion_Datos)
+                da.SelectCommand.Parameters.AddWithValue("@Nombre", username)
+                Dim tabla As New DataTable
+                da.Fill(tabla)
+                Return tabla.Rows.Count > 0 AndAlso PasswordHasher.VerifyPassword(password, tabla.Rows(0)("Contraseña").ToString())
+            End Using
         Catch ex As Exception
             Return False
         End Try

@@ -34,8 +34,14 @@ Public Class SecurityService
     ''' <returns>True si tiene permisos</returns>
     Public Function HasPermission(userId As String, action As String) As Boolean
         Try
-            ' Por ahora, permitir todo a usuarios autenticados
-            Return Not String.IsNullOrEmpty(userId)
+            ' Solo los permisos que la fila del usuario en Usuarios marca "Si"
+            If String.IsNullOrEmpty(userId) Then Return False
+            Using da As New OleDb.OleDbDataAdapter("SELECT * FROM Usuarios WHERE Nombre = ?", Conexion_Datos)
+                da.SelectCommand.Parameters.AddWithValue("@Nombre", userId)
+                Dim permisos As New DataTable
+                da.Fill(permisos)
+                Return permisos.Rows.Count > 0 AndAlso permisos.Columns.Contains(action) AndAlso String.Equals(permisos.Rows(0)(action).ToString(), "Si", StringComparison.OrdinalIgnoreCase)
+            End Using
         Catch ex As Exception
             Return False
         End Try

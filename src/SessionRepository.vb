@@ -1,10 +1,14 @@
 Public Class SessionRepository
     Implements ISessionRepository
 
+    Private ReadOnly _sesiones As New Concurrent.ConcurrentDictionary(Of Guid, Session)()
+
     Public Function CreateSession(token As String, sessionInfo As SessionInfo) As Task Implements ISessionRepository.CreateSession
         ' Implementación básica para el sistema de sesiones simple
         Try
             Console.WriteLine($"SessionRepository.CreateSession: Creando sesión para usuario '{sessionInfo.Username}'")
+            Dim id As Guid
+            If Guid.TryParse(token, id) Then _sesiones(id) = New Session(sessionInfo.Username, token) With {.Id = id.ToString(), .ExpiresAt = sessionInfo.ExpiresAt}
             Console.WriteLine($"SessionRepository.CreateSession: Sesión creada - Expira: {sessionInfo.ExpiresAt}")
             Return Task.CompletedTask
         Catch ex As Exception
@@ -26,21 +30,18 @@ Public Class SessionRepository
     End Function
 
     Public Function GetSession(sessionId As Guid) As Task(Of Session) Implements ISessionRepository.GetSession
-        ' Implementación básica para el sistema actual
-        Return Task.FromResult(New Session() With {
-            .Id = sessionId.ToString(),
-            .UserId = Guid.NewGuid().ToString(),
-            .StartTime = DateTime.Now.AddHours(-1),
-            .ExpiresAt = DateTime.Now.AddHours(7),
-            .Status = SessionStatus.Active,
-            .Token = Guid.NewGuid().ToString()
-        })
+        ' La sesión creada con ese id, o Nothing si no existe
+        Dim session As Session = Nothing
+        _sesiones.TryGetValue(sessionId, session)
+        Return Task.FromResult(session)
     End Function
 
     Public Function InvalidateSession(sessionId As Guid) As Task Implements ISessionRepository.InvalidateSession
         ' Implementación básica para invalidar sesión
         Try
             Console.WriteLine($"SessionRepository.InvalidateSession: Invalidando sesión {sessionId}")
+            Dim session As Session = Nothing
+            If _sesiones.TryGetValue(sessionId, session) Then session.CloseSession()
             Return Task.CompletedTask
         Catch ex As Exception
             Console.WriteLine($"SessionRepository.InvalidateSession: Error - {ex.Message}")

@@ -262,6 +262,43 @@ Public Class AdminTests
         Assert.Equal("Limonada|Empaque vaso", Valor("Datos", "SELECT Item & '|' & Insumo FROM Configuracion_Inventario"))
     End Sub
 
+    Private Shared Function Fin(Of T)(tarea As Task(Of T)) As T
+        Esperar(Function() tarea.IsCompleted)
+        Return tarea.Result
+    End Function
+
+    ' Los servicios de autenticacion solo aceptan la clave guardada del usuario (ninguna fija), la cambian con
+    ' un hash con sal, la sesion vale hasta cerrarla y cada permiso es el que marca la fila del usuario.
+    <Fact>
+    Public Sub Autenticacion_con_la_clave_guardada_sesion_hasta_cerrarla_y_permisos_de_la_fila()
+        Preparar()
+        Ejecutar("Datos", "INSERT INTO Usuarios (Nombre, Contraseña, Rol, Activo, Visualizar_Arqueo, Visualizar_Totales) VALUES ('Ana', '1234', 'Propietario', 'Si', 'Si', 'No')")
+        Ejecutar("Datos", "INSERT INTO Usuarios (Nombre, Contraseña, Rol, Activo) VALUES ('Beto', '99', 'Empleado', 'Si')")
+        Assert.False(Fin(AuthenticateUserUseCase.Instance.AuthenticateAsync(New LoginRequest("admin", "admin"))).Success)
+        Assert.Equal("Propietario", Fin(AuthenticateUserUseCase.Instance.AuthenticateAsync(New LoginRequest("Ana", "1234"))).User("Role"))
+        Dim modelo As New LoginViewModel With {.Username = "admin", .Password = "admin"}
+        modelo.LoginCommand.Execute(Nothing)
+        Assert.Equal("Usuario o contraseña incorrectos", modelo.ErrorMessage)
+        modelo.Username = "Ana" : modelo.Password = "1234"
+        modelo.LoginCommand.Execute(Nothing)
+        Assert.Equal("", modelo.ErrorMessage)
+
+        Dim servicio = DependencyContainer.Instance.Resolve(Of IAuthenticationService)()
+        Dim controlador As New AuthenticationController(servicio, DependencyContainer.Instance.Resolve(Of ISessionRepository)())
+        Dim sesion = Guid.Parse(Fin(controlador.Login("Ana", "1234")).SessionToken.Value)
+        Assert.True(Fin(controlador.ValidateSession(sesion)))
+        Assert.False(Fin(controlador.ValidateSession(Guid.NewGuid())))
+        controlador.Logout(sesion).Wait()
+        Assert.False(Fin(controlador.ValidateSession(sesion)))
+
+        Assert.True(SecurityService.Instance.HasPermission("Ana", "Visualizar_Arqueo"))
+        Assert.False(SecurityService.Instance.HasPermission("Ana", "Visualizar_Totales"))
+
+        Assert.True(Fin(servicio.ChangePasswordAsync("Ana", "1234", "Nueva#2026")) AndAlso Fin(servicio.ChangePasswordAsync("Beto", "99", "Nueva#2026")))
+        Assert.NotEqual(Valor("Datos", "SELECT Contraseña FROM Usuarios WHERE Nombre = 'Ana'"), Valor("Datos", "SELECT Contraseña FROM Usuarios WHERE Nombre = 'Beto'"))
+        Assert.True(Fin(servicio.AuthenticateAsync("Beto", "Nueva#2026")).IsSuccess)
+    End Sub
+
     ' Lo escrito en una lista que es uno de sus elementos se acepta al salir de ella (Fun_Cmb_Leave) y la regla
     ' se guarda; lo escrito que no esta en la lista se rechaza con el mensaje y se borra.
     <Fact>
