@@ -1828,7 +1828,7 @@ Public Class FrmVerificacionInventarioV15
                 http.Timeout = TimeSpan.FromSeconds(20)
                 Dim body As String = System.Text.Json.JsonSerializer.Serialize(New Dictionary(Of String, String) From {
                     {"email", email},
-                    {"password", "test_password"},
+                    {"password", My.Settings.API_Clave_Login_Legacy},
                     {"negocioId", negocioId}
                 })
                 Dim content As New System.Net.Http.StringContent(body, System.Text.Encoding.UTF8, "application/json")

@@ -252,7 +252,7 @@ Partial Public Class FrmVerificacion_Inventario
 
                 Dim loginPayload As New Dictionary(Of String, String) From {
                 {"email", email},
-                {"password", "test_password"},
+                {"password", My.Settings.API_Clave_Login_Legacy},
                 {"negocioId", factorNegocio}
             }
 

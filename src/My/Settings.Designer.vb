@@ -55,6 +55,15 @@ Namespace My
                 Me("TemaCallaviaActual") = Value
             End Set
         End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("test_password")>
+        Public ReadOnly Property API_Clave_Login_Legacy() As String
+            Get
+                Return CType(Me("API_Clave_Login_Legacy"), String)
+            End Get
+        End Property
     End Class
 End Namespace
 
