@@ -10,15 +10,9 @@ Public Class PasswordHasher
     Private Const Iterations As Integer = 100000
     
     Public Shared Function HashPassword(password As String) As String
-        Try
-            Using pbkdf2 As New Rfc2898DeriveBytes(password, 16, Iterations, HashAlgorithmName.SHA256)
-                Return HashPrefix & Convert.ToBase64String(pbkdf2.Salt) & "$" & Convert.ToBase64String(pbkdf2.GetBytes(32))
-            End Using
-        Catch ex As Exception
-            Using pbkdf2 As New Rfc2898DeriveBytes(password, 16, Iterations, HashAlgorithmName.SHA256)
-                Return HashPrefix & Convert.ToBase64String(pbkdf2.Salt) & "$" & Convert.ToBase64String(pbkdf2.GetBytes(32))
-            End Using
-        End Try
+        Using pbkdf2 As New Rfc2898DeriveBytes(password, 16, Iterations, HashAlgorithmName.SHA256)
+            Return HashPrefix & Convert.ToBase64String(pbkdf2.Salt) & "$" & Convert.ToBase64String(pbkdf2.GetBytes(32))
+        End Using
     End Function
     
     Public Shared Function VerifyPassword(password As String, hashedPassword As String) As Boolean
