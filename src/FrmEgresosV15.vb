@@ -1069,20 +1069,21 @@ Public Class FrmEgresosV15
         ' The base layout must exist before the filters replace PanelFiltros' contents.
         InicializarFormularioBase()
         ConstruirZonaBFiltros()
+        ' Refresca el grid cuando llega un egreso remoto. Best-effort: si el
+        ' servicio falla, simplemente no se refresca automaticamente.
+        Try
+            ' The service is a shared instance that outlives the form. The handler is removed in
+            ' FormClosed. It is added before the first LoadPage, so an egreso that arrives while
+            ' that page loads still refreshes the grid.
+            AddHandler RemoteInboxSyncService.Instance.EgresoRecibido, AddressOf OnEgresoRecibido
+        Catch
+        End Try
         ' Must run before the first LoadPage so the larger page size applies to it.
         OcultarPaginacion()
         _pageIndex = 1
         LoadPage(1)
         EnterViewMode()
         MostrarFormularioBase()
-        ' Refresca el grid cuando llega un egreso remoto. Best-effort: si el
-        ' servicio falla, simplemente no se refresca automaticamente.
-        Try
-            ' The service is a shared instance that outlives the form. The handler is removed in
-            ' FormClosed.
-            AddHandler RemoteInboxSyncService.Instance.EgresoRecibido, AddressOf OnEgresoRecibido
-        Catch
-        End Try
     End Sub
 
     ''' <summary>

@@ -943,6 +943,13 @@ Partial Public Class FrmMovInventarioV15
         ' also created here before LoadPage updates it.
         ConstruirZonaBFiltros()
 
+        ' Refresco en vivo cuando llega un movimiento por `remote_sync_inbox`,
+        ' suscrito antes de la primera carga para no perder uno que llegue mientras tanto.
+        Try
+            AddHandler RemoteInboxSyncService.Instance.MovInventarioRecibido, AddressOf OnMovInventarioRecibido
+        Catch ex As Exception
+        End Try
+
         _pageIndex = 1
         LoadPage(1)
         EnterViewMode()
@@ -950,12 +957,6 @@ Partial Public Class FrmMovInventarioV15
 
         AddHandler ListaItems.DataBindingComplete,
             AddressOf OnGridDataBindingComplete
-
-        ' Refresco en vivo cuando llega un movimiento por `remote_sync_inbox`.
-        Try
-            AddHandler RemoteInboxSyncService.Instance.MovInventarioRecibido, AddressOf OnMovInventarioRecibido
-        Catch ex As Exception
-        End Try
     End Sub
 
     Private Sub OnMovInventarioRecibido(mov As MovimientoInventarioSyncDto)
