@@ -975,7 +975,7 @@ Partial Public Class FrmInsumos_Test_Layout
     End Sub
 
     ''' <summary>
-    ''' Txt_Costo_Leave - formatear con separador de miles y sin decimales
+    ''' Txt_Costo_Leave - formatear con separador de miles, conservando los decimales
     ''' </summary>
     Private Sub Txt_Costo_Leave(sender As Object, e As EventArgs)
         Try
@@ -983,9 +983,9 @@ Partial Public Class FrmInsumos_Test_Layout
             ' An empty box is left empty. Text that does not parse is cleared, and text that
             ' parses is rewritten in display format.
             If String.IsNullOrWhiteSpace(tb.Text) Then Return
-            Dim parsed = ParseNumberFromText(tb.Text)
-            If parsed.HasValue Then
-                tb.Text = FormatNumberForDisplay(parsed.Value)
+            Dim parsed As Decimal
+            If Decimal.TryParse(tb.Text, parsed) Then
+                tb.Text = parsed.ToString("#,##0.####")
             Else
                 tb.Text = String.Empty
             End If
@@ -1480,10 +1480,9 @@ Partial Public Class FrmInsumos_Test_Layout
             Dim item = _itemsCompletos.FirstOrDefault(Function(i) i.Id = itemId)
             If item IsNot Nothing Then
                 If Txt_Insumo IsNot Nothing Then Txt_Insumo.Text = item.Nombre
-                ' CType from Decimal to Long rounds half to even, so the fraction is dropped
-                ' before display. Sample costs 5.5 and 6.5 both show as 6, 4.5 shows as 4 and 18.5
-                ' shows as 18.
-                If Txt_Costo IsNot Nothing Then Txt_Costo.Text = FormatNumberForDisplay(CType(item.Costo, Long))
+                ' The cost keeps its fraction, in the culture's format that SaveItem reads back:
+                ' 5.5 shows as "5,5" and 1234.5 as "1.234,5" under es-CO.
+                If Txt_Costo IsNot Nothing Then Txt_Costo.Text = item.Costo.ToString("#,##0.####")
                 If Cmb_Grupo IsNot Nothing Then
                     ' Items.IndexOf compares strings exactly and ignores Option Compare Text.
                     ' Groups that are not in the combo list, such as "Ingredientes" and
@@ -1514,11 +1513,10 @@ Partial Public Class FrmInsumos_Test_Layout
             End If
 
             Dim nombre = If(Txt_Insumo IsNot Nothing, Txt_Insumo.Text, String.Empty)
-            ' Obtener costo usando helper para TextBox formateado con separador de miles
+            ' Obtener costo del TextBox formateado con separador de miles y decimales de la cultura
             Dim costo As Decimal = 0D
             If Txt_Costo IsNot Nothing Then
-                Dim parsedCosto = ParseNumberFromText(Txt_Costo.Text)
-                If parsedCosto.HasValue Then costo = CDec(parsedCosto.Value)
+                Decimal.TryParse(Txt_Costo.Text, costo)
             End If
             Dim grupo = If(Cmb_Grupo IsNot Nothing AndAlso Cmb_Grupo.SelectedItem IsNot Nothing, Cmb_Grupo.SelectedItem.ToString(), "General")
 

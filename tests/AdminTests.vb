@@ -487,7 +487,8 @@ Public Class AdminTests
     End Sub
 
     ' Las pantallas sin menu funcionan al crearlas: informe de productos en Excel, consumos internos del
-    ' mes, ayuda (sin el programa de ayuda remota avisa), panel de desarrollo, bus de comandos de la prueba de insumos, usuarios (nuevo y legado) y la
+    ' mes, ayuda (sin el programa de ayuda remota avisa), panel de desarrollo, bus de comandos de la prueba de insumos (su costo conserva
+    ' los decimales), usuarios (nuevo y legado) y la
     ' configuracion de desarrollo.
     <Fact>
     Public Sub Pantallas_sin_menu_funcionan_al_crearlas()
@@ -530,6 +531,9 @@ Public Class AdminTests
         Dim prueba As New FrmInsumos_Test_Layout()
         prueba.Show()
         prueba.Txt_Insumo.Text = "Harina"
+        prueba.Txt_Costo.Text = "5,5"
+        Disparar(prueba.Txt_Costo, "Leave")
+        Assert.Equal("5,5", prueba.Txt_Costo.Text)
         prueba.BtnNuevo.PerformClick()
         Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("Item 'Harina' creado exitosamente"))
 
