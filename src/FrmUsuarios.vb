@@ -1277,6 +1277,7 @@ Public Class FrmUsuarios
             ' Cargar información del usuario con chequeo de nulos
             If txtUsername IsNot Nothing Then txtUsername.Text = user.Username
             If txtPassword IsNot Nothing Then txtPassword.Text = "****"
+            user.PasswordHash = Nothing ' La clave solo cambia en su pestaña: guardar o desactivar no reescribe la cargada
             If cmbRole IsNot Nothing Then cmbRole.Text = user.Role
             If chkActive IsNot Nothing Then chkActive.Checked = user.IsActive
 
@@ -1450,6 +1451,12 @@ Public Class FrmUsuarios
             Dim success = Await _userRepository.UpdateAsync(_currentUser)
             If Not success Then
                 Throw New Exception("No se pudieron actualizar los datos del usuario")
+            End If
+
+            ' UpdateAsync busca la fila por el nombre cargado: un nombre editado se guarda aparte
+            If txtUsername.Text.Trim() <> _currentUser.Username Then
+                Await DependencyContainer.Instance.Resolve(Of DatabaseConnectionService)().ExecuteCommandWithFallbackAsync("UPDATE Usuarios SET Nombre = @Nuevo WHERE Nombre = @Nombre", New Dictionary(Of String, Object) From {{"@Nuevo", txtUsername.Text.Trim()}, {"@Nombre", _currentUser.Username}})
+                _currentUser.Username = txtUsername.Text.Trim()
             End If
 
         Catch ex As Exception

@@ -38,7 +38,8 @@ Public Class AdminTests
 
     ' Un usuario creado en FrmUsuarios y luego con dos permisos marcados (sus datos y permisos a la vista,
     ' guardados con su nombre completo) inicia sesion y solo tiene esos; la clave se guarda con hash, un cambio
-    ' de clave con la confirmacion distinta se rechaza y el bueno vale para entrar; desactivarlo lo saca de la lista.
+    ' de clave con la confirmacion distinta se rechaza y el bueno vale para entrar; editar luego su nombre lo
+    ' guarda sin perder la clave nueva; desactivarlo lo saca de la lista.
     <Fact>
     Public Sub Usuarios_crea_usuario_con_dos_permisos_que_inicia_sesion_solo_con_ellos()
         Preparar()
@@ -96,12 +97,21 @@ Public Class AdminTests
         Assert.Equal("No", Usuario_Permisos.Rows(0)("Visualizar_Totales"))
 
         Entorno.Dialogos.Clear()
-        Disparar(Tarjeta(frm, "Lucia").pnlUserCard, "Click")
-        Esperar(Function() frm.txtUsername.Text = "Lucia")
+        Disparar(Tarjeta(frm, "Lucia").pnlUserCard, "DoubleClick")
+        Esperar(Function() frm.lblStatus.Text.StartsWith("Modo edición"))
+        frm.tcUserDetails.SelectedTab = frm.tpInformation
+        frm.txtUsername.Text = "Luciana"
+        frm.btnSave.PerformClick()
+        Esperar(Function() Entorno.Dialogos.Any(Function(d) d.Contains("guardado")))
+        Assert.True(PasswordHasher.VerifyPassword("nueva123", CStr(Valor("Datos", "SELECT Contraseña FROM Usuarios WHERE Nombre = 'Luciana'"))), String.Join(vbLf, Entorno.Dialogos))
+
+        Entorno.Dialogos.Clear()
+        Disparar(Tarjeta(frm, "Luciana").pnlUserCard, "Click")
+        Esperar(Function() frm.txtUsername.Text = "Luciana")
         frm.btnDelete.PerformClick()
         Esperar(Function() Entorno.Dialogos.Any(Function(d) d.Contains("eliminado")))
-        Assert.Equal("No", Valor("Datos", "SELECT Activo FROM Usuarios WHERE Nombre = 'Lucia'"))
-        Assert.DoesNotContain(frm.flpUsersList.Controls.OfType(Of UserCard), Function(c) c.UserName = "Lucia")
+        Assert.Equal("No", Valor("Datos", "SELECT Activo FROM Usuarios WHERE Nombre = 'Luciana'"))
+        Assert.DoesNotContain(frm.flpUsersList.Controls.OfType(Of UserCard), Function(c) c.UserName = "Luciana")
     End Sub
 
     ' Visible propio del control (el de Mono tambien mira al padre, que aqui no se muestra).
