@@ -1473,7 +1473,7 @@ Public Class FrmUsuarios
         {"VIS_COSTOS", "Visualizar_Costos"}, {"EGR_INVENTARIADOS", "Egresos_Inventariados"}, {"VIS_ARQUEO", "Visualizar_Arqueo"},
         {"MOD_REFRIGERIOS", "Modificar_Refrigerios"}, {"MOD_ASIGNACIONES", "Modificar_Asignaciones"}}
 
-    Private Async Function SavePermissionsAsync(username As String, permissions As List(Of String)) As Task
+    Friend Shared Async Function SavePermissionsAsync(username As String, permissions As List(Of String)) As Task
         Dim parameters As New Dictionary(Of String, Object)
         For Each kvp In PermissionColumns
             parameters.Add("@p" & parameters.Count, If(permissions.Contains(kvp.Key), "Si", "No"))

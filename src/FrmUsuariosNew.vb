@@ -1259,8 +1259,9 @@ Public Class FrmUsuariosNew
                     Console.WriteLine($"Permisos originales: {String.Join(", ", _originalPermissions)}")
                 End If
 
-                ' Actualizar el usuario actual con los nuevos permisos
+                ' Actualizar el usuario actual con los nuevos permisos (columnas Si/No que lee el inicio de sesión)
                 ' Como es admin, puede modificar todos los permisos
+                Await FrmUsuarios.SavePermissionsAsync(_currentUser.Username, permisosSeleccionados)
                 _currentUser.Role = _currentUser.Role ' Mantener el rol actual
                 _currentUser.IsActive = _currentUser.IsActive ' Mantener estado actual
 
@@ -1368,16 +1369,23 @@ Public Class FrmUsuariosNew
             ' Aplicar cambios al usuario existente
             _currentUser.Role = cmbRole.SelectedItem.ToString()
             _currentUser.IsActive = chkActive.Checked
+            If txtPassword.Text <> "****" AndAlso txtPassword.Text <> "" Then _currentUser.PasswordHash = PasswordHasher.HashPassword(txtPassword.Text)
 
             ' Usuario administrador autenticado - no requiere validación de contraseña
             Console.WriteLine("Usuario administrador autenticado - No se requiere validación de contraseña")
 
-            ' Actualizar usuario (el repository maneja el hash de la contraseña si es necesario)
+            ' Actualizar usuario (con el hash de la contraseña si se escribió una nueva)
             Console.WriteLine("Guardando cambios en la base de datos...")
             Dim resultado As Boolean = Await _userRepository.UpdateAsync(_currentUser)
 
             If Not resultado Then
                 Throw New Exception("No se pudieron actualizar los datos del usuario")
+            End If
+
+            ' UpdateAsync busca la fila por el nombre cargado: un nombre editado se guarda aparte
+            If txtUsername.Text.Trim() <> _currentUser.Username Then
+                Await DependencyContainer.Instance.Resolve(Of DatabaseConnectionService)().ExecuteCommandWithFallbackAsync("UPDATE Usuarios SET Nombre = @Nuevo WHERE Nombre = @Nombre", New Dictionary(Of String, Object) From {{"@Nuevo", txtUsername.Text.Trim()}, {"@Nombre", _currentUser.Username}})
+                _currentUser.Username = txtUsername.Text.Trim()
             End If
 
             Console.WriteLine($"✅ Usuario actualizado correctamente: {_currentUser.Username}")
@@ -1465,10 +1473,10 @@ Public Class FrmUsuariosNew
 
             Console.WriteLine($"=== FIN INFORMACIÓN DETALLADA ===")
 
-            ' Cargar usuario por índice (SOLUCIÓN TEMPORAL para problema de lógica)
+            ' Cargar usuario por el ID de la fila (el orden del grid cambia al ordenarlo por una columna)
             If selectedRowIndex >= 0 AndAlso selectedRowIndex < _users.Count Then
-                _currentUser = _users(selectedRowIndex)
-                Console.WriteLine($"SOLUCIÓN TEMPORAL: Usando índice de fila {selectedRowIndex} para cargar usuario: {_currentUser.Username}")
+                _currentUser = _users.FirstOrDefault(Function(u) u.Id = userIdString)
+                Console.WriteLine($"Usando ID {userIdString} de la fila {selectedRowIndex} para cargar usuario: {_currentUser?.Username}")
             Else
                 Console.WriteLine($"Error: Índice de fila {selectedRowIndex} fuera de rango (0-{_users.Count - 1})")
                 MessageBox.Show($"Error: Índice de fila inválido: {selectedRowIndex}", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)

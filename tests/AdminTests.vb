@@ -498,7 +498,7 @@ Public Class AdminTests
 
     ' Las pantallas sin menu funcionan al crearlas: informe de productos en Excel, consumos internos del
     ' mes, ayuda (sin el programa de ayuda remota avisa), panel de desarrollo, bus de comandos de la prueba de insumos (su costo conserva
-    ' los decimales), usuarios (nuevo y legado) y la
+    ' los decimales), usuarios (nuevo, ordenado y editado, y legado) y la
     ' configuracion de desarrollo.
     <Fact>
     Public Sub Pantallas_sin_menu_funcionan_al_crearlas()
@@ -547,6 +547,7 @@ Public Class AdminTests
         prueba.BtnNuevo.PerformClick()
         Assert.Contains(Entorno.Dialogos, Function(d) d.Contains("Item 'Harina' creado exitosamente"))
 
+        Ejecutar("Datos", "INSERT INTO Usuarios (Nombre, Contraseña, Rol, Activo) VALUES ('Ana', '1234', 'Empleado', 'Si')")
         Dim usuariosNew As New FrmUsuariosNew()
         usuariosNew.Show()
         Esperar(Function() usuariosNew.btnAdd.Enabled)
@@ -561,6 +562,20 @@ Public Class AdminTests
         Assert.Equal("Empleado", Valor("Datos", "SELECT Rol FROM Usuarios WHERE Nombre = 'Rosa'"))
         Dim claveRosa = CStr(Valor("Datos", "SELECT Contraseña FROM Usuarios WHERE Nombre = 'Rosa'"))
         Assert.True(claveRosa <> "rosa123" AndAlso PasswordHasher.VerifyPassword("rosa123", claveRosa))
+        ' Con la lista ordenada al reves por nombre, editar la fila de Rosa carga a Rosa; su nombre, clave y un permiso se guardan.
+        usuariosNew.dgvUsers.Sort(usuariosNew.colUsername, System.ComponentModel.ListSortDirection.Descending)
+        usuariosNew.dgvUsers.CurrentCell = usuariosNew.dgvUsers.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells("colUsername").Value) = "Rosa").Cells("colUsername")
+        usuariosNew.btnEdit.PerformClick()
+        Esperar(Function() usuariosNew.btnSave.Text = "Actualizar")
+        Assert.Equal("Rosa", usuariosNew.txtUsername.Text)
+        usuariosNew.txtUsername.Text = "Rosalia"
+        usuariosNew.txtPassword.Text = "nueva456"
+        usuariosNew.dgvPermissions.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Tag) = "VIS_TOTALES").Cells("colAccess").Value = True
+        Entorno.Dialogos.Clear()
+        usuariosNew.btnSave.PerformClick()
+        Esperar(Function() Entorno.Dialogos.Any(Function(d) d.Contains("guardado")))
+        Assert.True(PasswordHasher.VerifyPassword("nueva456", CStr(Valor("Datos", "SELECT Contraseña FROM Usuarios WHERE Nombre = 'Rosalia'"))), String.Join(vbLf, Entorno.Dialogos))
+        Assert.Equal("Si", Valor("Datos", "SELECT Visualizar_Totales FROM Usuarios WHERE Nombre = 'Rosalia'"))
 
         Dim legado As New FrmUsuarios_Legacy()
         legado.Show()
