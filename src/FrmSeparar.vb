@@ -175,7 +175,7 @@ Public Class FrmSeparar
         Dim Datos As DataTable = Fun_Cargar_Datos_Multiples("Datos")
 
         'Recorre la consulta de la base de datos, siempre que la consulta tenga algun resultado
-        For Mesa = 1 To Datos.Rows.Count - 1
+        For Mesa = 0 To Datos.Rows.Count - 1
 
             ' Extrae el numero de la mesa revisada, para saber cuales se muestran en el combo
 
@@ -201,6 +201,9 @@ Public Class FrmSeparar
     Private Sub Pasar_Click(sender As Object, e As EventArgs) Handles Pasar.Click
 
         Fila = Mesa_Traspaso.Rows.Count
+        ' The spinner's limit is the current row's quantity, however the row was selected; a
+        ' higher value drops to it.
+        If Mesa_Principal.CurrentRow IsNot Nothing Then Nup_Cantidad.Maximum = Mesa_Principal.CurrentRow.Cells("Cantidad").Value
         ' The spinner text is converted to Integer here. The spinner's Minimum of 1 keeps it above
         ' zero.
         Cantidad = Nup_Cantidad.Text
@@ -322,7 +325,10 @@ Public Class FrmSeparar
         With Mesa_Traspaso
 
             ' Asignamos el numero de la mesa
-            If Cmb_Mesa.Text = "Caja" Then
+            If Cmb_Mesa.Text = "" Then
+                MsgBox("Seleccione la mesa de destino", vbInformation, Nombre_Empresa)
+                Exit Sub
+            ElseIf Cmb_Mesa.Text = "Caja" Then
                 Num_Mesa = "Mesa00"
             ElseIf CInt(Cmb_Mesa.Text) > 0 And CInt(Cmb_Mesa.Text) < 10 Then
                 ' Single digits are padded to match the stored names: 7 becomes "Mesa07", while 12

@@ -194,11 +194,20 @@ Public Class VentasTests
         Preparar()
         Try
             Nombre_Pc = "PC-DESARROLLO"
+            Agregar(Abrir("Mesa03"), "Gaseosa", "1")
             Dim frm = Abrir("Mesa05")
             Agregar(frm, "Hamburguesa", "2")
             Agregar(frm, "Gaseosa", "1")
+            Dim libres As New List(Of String)
             Entorno.AlMostrar("FrmSeparar") = Sub(f)
                                                   Dim s = CType(f, FrmSeparar)
+                                                  libres.AddRange(s.Cmb_Mesa.Items.Cast(Of Object).Select(Function(m) m.ToString()))
+                                                  ' La Gaseosa (1) se elige sin pulsar su texto y se piden 2: pasa 1.
+                                                  s.Mesa_Principal.CurrentCell = s.Mesa_Principal.Rows(1).Cells(0)
+                                                  s.Nup_Cantidad.UpButton()
+                                                  s.Pasar.PerformClick()
+                                                  ' Sin mesa de destino Confirmar avisa y no pasa nada.
+                                                  s.Confirmar.PerformClick()
                                                   s.Cmb_Mesa.Text = "7"
                                                   s.Mesa_Principal.CurrentCell = s.Mesa_Principal.Rows(0).Cells(0)
                                                   s.Nup_Cantidad.Value = 1
@@ -210,6 +219,9 @@ Public Class VentasTests
                                                   s.Cerrar.PerformClick()
                                               End Sub
             frm.Separar.PerformClick()
+            Assert.DoesNotContain(Entorno.Dialogos, Function(d) d.StartsWith("Error"))
+            Assert.Contains("7", libres)
+            Assert.DoesNotContain("3", libres)
             Assert.Equal(0, frm.Ordenes.Rows.Count)
             Assert.Equal("0", Valor("Datos", "SELECT COUNT(*) FROM Mesa WHERE Mesa = 'Mesa05'"))
             Assert.Equal("27000", Valor("Datos", "SELECT SUM(Total) FROM Mesa WHERE Mesa = 'Mesa07'"))
