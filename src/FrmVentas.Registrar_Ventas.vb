@@ -168,7 +168,7 @@ Partial Public Class FrmVentas
 
                                     Instruccion = "UPDATE Insumos SET "
                                     Instruccion = Instruccion + "Inventario = Inventario - '" & Cantidad & "' "
-                                    Instruccion = Instruccion + "WHERE Insumo = '" & Producto & "' "
+                                    Instruccion = Instruccion + "WHERE Insumo = '" & Producto.Replace("'", "''") & "' "
                                     Fun_Ejecutar_Consulta("Datos")
 
                                 End If
@@ -176,7 +176,7 @@ Partial Public Class FrmVentas
 
                                 Instruccion = "UPDATE Insumos SET "
                                 Instruccion = Instruccion + "Inventario = Inventario - '" & Cantidad & "' "
-                                Instruccion = Instruccion + "WHERE Insumo = '" & Producto & "' "
+                                Instruccion = Instruccion + "WHERE Insumo = '" & Producto.Replace("'", "''") & "' "
                                 Fun_Ejecutar_Consulta("Datos")
 
                             End If
@@ -185,7 +185,7 @@ Partial Public Class FrmVentas
 
                             Instruccion = "SELECT Insumo, Cantidad" &
                                     " FROM Insumos_Asignados" &
-                                    " WHERE Producto = '" & Producto & "' "
+                                    " WHERE Producto = '" & Producto.Replace("'", "''") & "' "
                             Dim Tabla_Composicion As DataTable = Fun_Cargar_Datos_Multiples("Datos")
 
                             For Each _Fila As DataRow In Tabla_Composicion.Rows
@@ -222,7 +222,7 @@ Partial Public Class FrmVentas
                     End If
                     Instruccion += ")"
 
-                    Instruccion = Instruccion + " VALUES ('" & ID & "','" & Auxiliar_Fecha & "','" & Producto & "','" & Cantidad & "','" & Precio & "','" & Total & "','" & Tiempo_Actual & "', '" & Estado_Mesa & "','" & Cliente.Replace("'", "''") & "','" & ID_Cliente & "','" & Tipo & "'"
+                    Instruccion = Instruccion + " VALUES ('" & ID & "','" & Auxiliar_Fecha & "','" & Producto.Replace("'", "''") & "','" & Cantidad & "','" & Precio & "','" & Total & "','" & Tiempo_Actual & "', '" & Estado_Mesa & "','" & Cliente.Replace("'", "''") & "','" & ID_Cliente & "','" & Tipo & "'"
 
                     If Actualizar_Frecuencia = "Si" Or Modo_App = 2 Then
                         Instruccion = Instruccion + " ,'" + _Lugar_Comanda_Temp + "'"
@@ -257,7 +257,7 @@ Partial Public Class FrmVentas
                     If Modo_App = 0 Then
                         If Domicilio = "Si" Or Actualizar_Frecuencia = "Si" Then
 
-                            Instruccion = "SELECT Insumo, Cantidad FROM Configuracion_Inventario WHERE Item = '" & Producto & "' "
+                            Instruccion = "SELECT Insumo, Cantidad FROM Configuracion_Inventario WHERE Item = '" & Producto.Replace("'", "''") & "' "
                             Dim _Tabla_Directa As DataTable = Fun_Cargar_Datos_Multiples("Datos")
 
                             If _Tabla_Directa.Rows.Count > 0 Then
@@ -307,7 +307,7 @@ Partial Public Class FrmVentas
                             Id_Comanda = Id_Comanda + 1
 
                             Instruccion = "INSERT INTO Control_Pedidos (ID_Comanda, Fecha, Producto, Cantidad, Precio, Total, Estado, Hora_Realizacion, Mesa, Usuario, Tipo, Id_Factura)"
-                            Instruccion = Instruccion + " VALUES (" & Id_Comanda & ",'" & Auxiliar_Fecha & "','" & Producto & "'," & Cantidad.ToString(System.Globalization.CultureInfo.InvariantCulture) & ",'" & Precio & "','" & Total & "','" & Tipo_Mesa & "','" & Tiempo_Actual & "','" & Nombre_Mesa & "','" & Tipo & "','" & _Lugar_Comanda & "'," & ID & ")"
+                            Instruccion = Instruccion + " VALUES (" & Id_Comanda & ",'" & Auxiliar_Fecha & "','" & Producto.Replace("'", "''") & "'," & Cantidad.ToString(System.Globalization.CultureInfo.InvariantCulture) & ",'" & Precio & "','" & Total & "','" & Tipo_Mesa & "','" & Tiempo_Actual & "','" & Nombre_Mesa & "','" & Tipo & "','" & _Lugar_Comanda & "'," & ID & ")"
                             Fun_Ejecutar_Consulta("Registros")
                         ElseIf Estado_Comando = "Impresa" Then
                             Dim Id_Comanda As Integer = _Fila_Tabla.Cells("Id_Comanda").Value
@@ -320,7 +320,7 @@ Partial Public Class FrmVentas
                                 Instruccion = Instruccion + " Id_Factura = '" & ID & "' "
 
                                 Instruccion = Instruccion + " WHERE Mesa = '" & Nombre_Mesa & "' "
-                                Instruccion = Instruccion + " AND Producto = '" & Producto & "' "
+                                Instruccion = Instruccion + " AND Producto = '" & Producto.Replace("'", "''") & "' "
                                 Instruccion = Instruccion + " AND ID_Comanda = " & Id_Comanda & " "
                                 Instruccion += " AND Estado = 'Impresa' "
                                 Fun_Ejecutar_Consulta("Registros")

@@ -140,17 +140,21 @@ Public Class VentasTests
         End Try
     End Sub
 
-    ' Una cantidad con decimales (coma de es-CO) se suma a la linea de la mesa y la venta descuenta la receta.
+    ' Una cantidad con decimales (coma de es-CO) se suma a la linea de la mesa y la venta descuenta la receta; un
+    ' producto con apostrofe tambien se registra.
     <Fact>
     Public Sub Cantidad_con_decimales_se_suma_y_se_registra()
         Preparar()
         Try
+            Ejecutar("Datos", "INSERT INTO Productos (Producto, Precio, Inventario_Directo, Grupo) VALUES ('Pony''s', 2000, False, '')")
+            Llenar_Cmb_Productos()
             Dim frm = Abrir("Mesa06")
             Agregar(frm, "Hamburguesa", "1")
             Agregar(frm, "Hamburguesa", "1,5")
+            Agregar(frm, "Pony's", "1")
             PagarCon("Efectivo", "")
             frm.Registrar.PerformClick()
-            Assert.True("30000" = Valor("Registros", "SELECT SUM(Total) FROM Ingresos"), Diagnostico())
+            Assert.True("32000" = Valor("Registros", "SELECT SUM(Total) FROM Ingresos"), Diagnostico())
             Assert.Equal("0", Valor("Datos", "SELECT COUNT(*) FROM Mesa WHERE Mesa = 'Mesa06'"))
             Assert.Equal("7,5", Valor("Datos", "SELECT Inventario FROM Insumos WHERE Insumo = 'Pan'"))
         Finally
