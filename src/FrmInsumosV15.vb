@@ -1220,7 +1220,7 @@ Public Class FrmInsumosV15
             Dim ext As String = IO.Path.GetExtension(origen)
             ' The destination is the item ID plus the source extension. For example, ID 42 with a
             ' source ending in .png becomes 42.png in the Insumos image folder. An existing file
-            ' with that name is overwritten.
+            ' with that name is overwritten, and one with another extension is deleted below.
             Dim destino As String = IO.Path.Combine(_imgFolderInsumo, $"{insumoId}{ext}")
 
             ' Liberar imagen del PictureBox antes de sobreescribir
@@ -1233,6 +1233,10 @@ Public Class FrmInsumosV15
             End If
 
             IO.File.Copy(origen, destino, True)
+            For Each otraExt As String In {".jpg", ".jpeg", ".png", ".bmp", ".gif"}
+                Dim otraRuta As String = IO.Path.Combine(_imgFolderInsumo, $"{insumoId}{otraExt}")
+                If Not String.Equals(otraRuta, destino, StringComparison.OrdinalIgnoreCase) AndAlso IO.File.Exists(otraRuta) Then IO.File.Delete(otraRuta)
+            Next
             ' A non-null Tag means a picked image that has not been saved yet. Clearing it stops a
             ' later save from copying the file again.
             pbInsumo.Tag = Nothing

@@ -60,7 +60,16 @@ Public Class V15InventarioTests
              INSERT INTO recetas (producto_id, insumo_id, cantidad) VALUES (1, 1, 0.5), (1, 2, 0.25)")
     End Sub
 
-    ' Cambiar el costo de un insumo recalcula el costo de los productos que lo usan.
+    Private Shared Function Foto(c As Color, ext As String) As String
+        Dim archivo = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ext)
+        Using bmp As New Bitmap(4, 4)
+            Using gr = Graphics.FromImage(bmp) : gr.Clear(c) : End Using
+            bmp.Save(archivo, If(ext = ".png", Imaging.ImageFormat.Png, Imaging.ImageFormat.Jpeg))
+        End Using
+        Return archivo
+    End Function
+
+    ' Cambiar el costo de un insumo recalcula el costo de los productos que lo usan; una foto nueva reemplaza la anterior.
     <Fact>
     Public Sub Costo_nuevo_del_insumo_llega_al_costo_del_producto()
         Preparar()
@@ -69,9 +78,16 @@ Public Class V15InventarioTests
         Seleccionar(frm, "Insumo", "Harina")
         Clic(frm, "OnGuardarClick")
         Campo(Of TextBox)(frm, "Txt_Costo").Text = "3000"
+        ' La foto elegida (en el Tag, como la deja el dialogo) se cambia luego por una de otra extension.
+        Dim pb = Campo(Of PictureBox)(frm, "pbInsumo")
+        pb.Tag = Foto(Color.Red, ".jpg")
         Clic(frm, "OnGuardarClick")
         Assert.Equal(3000.0, Valor("SELECT costo FROM insumos WHERE id = 1"))
         Assert.Equal(1750.0, Valor("SELECT costo FROM productos WHERE id = 1"))
+        Clic(frm, "OnGuardarClick")
+        pb.Tag = Foto(Color.Blue, ".png")
+        Clic(frm, "OnGuardarClick")
+        Assert.Equal(Color.Blue.ToArgb(), CType(pb.Image, Bitmap).GetPixel(1, 1).ToArgb())
     End Sub
 
     <Fact>
