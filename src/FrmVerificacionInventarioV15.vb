@@ -911,7 +911,8 @@ Public Class FrmVerificacionInventarioV15
             Dim errores As New List(Of String)
 
             ' Each item runs its INSERT and UPDATE as two separate statements. A failure in one
-            ' item is recorded and the loop continues with the next.
+            ' item is recorded and the loop continues with the next. An item that succeeds keeps
+            ' no pending difference, so a later Confirmar does not apply it again.
             For Each a In ajustes
                 Try
                     ' The movement type depends only on the sign. Every positive difference is
@@ -933,6 +934,7 @@ Public Class FrmVerificacionInventarioV15
                     Dim sqlInv As String = "UPDATE Insumos SET Inventario = Inventario + " & a.Diferencia.ToString(CultureInfo.InvariantCulture) &
                         " WHERE ID = " & a.IDInsumo
                     DataService.ExecuteNonQuery(sqlInv)
+                    _estadoVerif(a.IDInsumo).Diferencia = "0"
 
                     ajustesInsertados += 1
                 Catch ex As Exception
@@ -941,8 +943,8 @@ Public Class FrmVerificacionInventarioV15
             Next
 
             ' Session history is written and the in-memory count cleared only when every item
-            ' succeeded. After a partial result, _estadoVerif stays as it was and the grid is not
-            ' reloaded.
+            ' succeeded. After a partial result, _estadoVerif keeps every counted item (the applied
+            ' ones with no pending difference) and the grid is not reloaded.
             If errores.Count = 0 Then
                 ' Registrar sesion de verificacion en historial
                 GuardarSesionVerificacion(fechaSql, usuarioId)

@@ -259,9 +259,14 @@ Public Class V15InventarioTests
         For Each conteo In {({"Harina", "13"}), ({"Azucar", "3,5"})}
             Editar(g, g.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells("Insumo").Value) = conteo(0)).Index, "Cantidad_Fisica", conteo(1))
         Next
+        ' Si falla el ajuste del azucar, confirmar otra vez no repite el de la harina ya aplicado.
+        Sql("CREATE TRIGGER falla BEFORE INSERT ON movimientos_inventario WHEN NEW.insumo_id = 2 BEGIN SELECT RAISE(ABORT, 'bloqueado'); END")
+        Clic(frm, "BtnConfirmar_Click")
+        Assert.Contains(Entorno.Dialogos, Function(d) d.StartsWith("Resultado parcial: Procesados: 1."))
+        Sql("DROP TRIGGER falla")
         ConfirmarYReportar(frm)
         Assert.Equal(New Object() {13.0, 3.5}, {Valor("SELECT inventario FROM insumos WHERE id = 1"), Valor("SELECT inventario FROM insumos WHERE id = 2")})
-        Assert.Equal("Ajuste-Entrada|0.5|Verificacion: Sobrante", Valor("SELECT tipo || '|' || cantidad || '|' || nota FROM movimientos_inventario WHERE insumo_id = 1"))
+        Assert.Equal("Ajuste-Entrada|0.5|Verificacion: Sobrante", Valor("SELECT group_concat(tipo || '|' || cantidad || '|' || nota) FROM movimientos_inventario WHERE insumo_id = 1"))
         ' El detalle de ajustes de la sesion muestra la existencia y la diferencia como se contaron.
         Clic(frm, "BtnReporteAjustes_Click")
         Assert.Equal({"12,5", "0,5"}, {"Cantidad_Sistema", "Diferencia"}.Select(Function(c) Celda(g, "Insumo", "Harina", c)).ToArray())
