@@ -354,24 +354,23 @@ Partial Public Class FrmVerificacion_Inventario
 
             ' Construir filtros para la consulta
             Dim filtros As New List(Of String)()
-            ' These filters come from the form's own controls (Txt_Filtro, Cmb_GrupoFiltro,
-            ' Cmb_MetodoFiltro), not from the dialog. The dialog's tipo and grupo only go into the
-            ' session metadata and serve as the default group for each row.
+            ' The text filter comes from the form's Txt_Filtro; the group and the method are the
+            ' tipo and grupo chosen in the dialog, as shown in the confirmed summary.
             If Txt_Filtro IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(Txt_Filtro.Text.Trim()) Then
                 ' Single quotes are doubled so the text stays inside the SQL string literal.
                 filtros.Add($"Insumo LIKE '%{Txt_Filtro.Text.Trim().Replace("'", "''")}%'")
             End If
 
-            If Cmb_GrupoFiltro IsNot Nothing AndAlso Cmb_GrupoFiltro.SelectedItem IsNot Nothing Then
-                Dim grupoFiltro As String = Cmb_GrupoFiltro.SelectedItem.ToString()
+            If Not String.IsNullOrEmpty(grupoInventario) Then
+                Dim grupoFiltro As String = grupoInventario
                 If grupoFiltro <> "Todos" Then
                     filtros.Add($"Grupo = '{grupoFiltro.Replace("'", "''")}'")
                 End If
             End If
 
             ' Aplicar filtro de método de inventario en la sesión
-            If Cmb_MetodoFiltro IsNot Nothing AndAlso Cmb_MetodoFiltro.SelectedItem IsNot Nothing Then
-                Dim metodoFiltro As String = Cmb_MetodoFiltro.SelectedItem.ToString()
+            If Not String.IsNullOrEmpty(tipoInventario) Then
+                Dim metodoFiltro As String = tipoInventario
                 If metodoFiltro = "Parcial" Then
                     ' The "Parcial" method only sends supplies with stock above zero.
                     filtros.Add("Inventario > 0")

@@ -5,6 +5,7 @@ Public Class CatalogoTests
 
     Private ReadOnly _cultura As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
     Private ReadOnly _empresa As String = Nombre_Empresa
+    Private ReadOnly _usuario As String = Usuario
 
     ' Un PC de la lista trabaja en español de Colombia (fechas dd/MM/yyyy).
     Private Sub Preparar(Optional precios As Integer = 1)
@@ -21,6 +22,7 @@ Public Class CatalogoTests
         Modo_Inventario = "Tradicional"
         Business_Id = Nothing
         Nombre_Empresa = _empresa
+        Usuario = _usuario
         Threading.Thread.CurrentThread.CurrentCulture = _cultura
     End Sub
 
@@ -264,6 +266,34 @@ Public Class CatalogoTests
             frm.Confirmar.PerformClick()
         End Using
         Assert.Equal(8D, CDec(Valor("Datos", "SELECT Inventario FROM Insumos WHERE Insumo = 'Harina'")))
+    End Sub
+
+    ' La sesion web de conteo lleva solo el grupo y el tipo elegidos en su dialogo (Secos, Parcial).
+    <Fact>
+    Public Sub Sesion_web_de_conteo_lleva_el_grupo_y_tipo_del_dialogo()
+        Preparar()
+        Consulta("Datos", "INSERT INTO Insumos (Insumo, Inventario, Costo, Grupo) VALUES ('Harina', 10, 500, 'Secos')")
+        Consulta("Datos", "INSERT INTO Insumos (Insumo, Inventario, Costo, Grupo) VALUES ('Azucar', 0, 300, 'Secos')")
+        Consulta("Datos", "INSERT INTO Insumos (Insumo, Inventario, Costo, Grupo) VALUES ('Leche', 5, 900, 'Lacteos')")
+        Business_Id = "neg-1"
+        Nombre_Empresa = "Tienda Prueba"
+        Usuario = "Ana"
+        Using api = Entorno.IniciarApi("{""businesses"":[{""businessId"":""neg-1"",""displayName"":""Tienda Prueba""}]}")
+            Dim frm = Forma(New FrmVerificacion_Inventario())
+            ' El dialogo se arma en codigo, sin nombre; el resumen que le sigue se acepta y lo demas se responde No.
+            Entorno.RespuestaDialogos = DialogResult.No
+            Entorno.AlMostrar("") = Sub(f)
+                                        Dim combos = f.Controls.OfType(Of ComboBox)().ToList()
+                                        combos(0).SelectedItem = "Parcial"
+                                        combos(1).SelectedItem = "Secos"
+                                        Entorno.AlMostrar("") = Sub(m) m.DialogResult = DialogResult.Yes
+                                        f.AcceptButton.PerformClick()
+                                    End Sub
+            Clic(frm, "GenerarLista_Click")
+            Dim sesion = Newtonsoft.Json.Linq.JObject.Parse(IO.File.ReadAllText(api.Archivo))("sesiones")?.First
+            Assert.True(sesion IsNot Nothing, String.Join(vbLf, Entorno.Dialogos))
+            Assert.Equal("Secos|Parcial|Harina", $"{sesion("grupo")}|{sesion("tipo")}|" & String.Join(",", sesion("insumos").Select(Function(i) CStr(i("insumo")))))
+        End Using
     End Sub
 
     ' Un prestamo baja la cantidad disponible, su devolucion la sube, y uno vencido se colorea.
