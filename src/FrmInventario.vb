@@ -810,7 +810,7 @@ inta:            Next
                         ProgressBar1.Increment(1)
                     Next
                     Worksheet.Pictures.Insert(Ruta_Imagen).Select
-                    Worksheet.Shapes.AddPicture("Picture 3", Office.MsoTriState.msoFalse, Office.MsoTriState.msoTrue, Worksheet.Cells.Item(1, 1).Top, Worksheet.Cells.Item(1, 1).Left, Worksheet.Cells.Item(1, 1), Worksheet.Cells.Item(2, 2))
+                    Worksheet.Shapes.AddPicture(Ruta_Imagen, Office.MsoTriState.msoFalse, Office.MsoTriState.msoTrue, Worksheet.Cells.Item(1, 1).Left, Worksheet.Cells.Item(1, 1).Top, -1, -1)
                     Worksheet.Protect("callavia19", UserInterfaceOnly:=True)
 
                 Next Hojas
