@@ -65,8 +65,8 @@ Public NotInheritable Class ArqueoCuadreService
     End Function
 
     ''' <summary>
-    ''' If opening the connection or any query throws, sums already read are kept, the rest stay
-    ''' zero, and a result is still returned.
+    ''' If opening the connection or any query throws, the exception reaches the caller, so a
+    ''' failed read never shows as zero sums.
     ''' </summary>
     Public Shared Function CalcularDesdeBD(sqliteConnStr As String, fecha As Date, saldoInicial As Decimal, efectivoContado As Decimal) As ArqueoCalculo
         Dim ingresosEfec As Decimal = 0D
@@ -104,6 +104,7 @@ Public NotInheritable Class ArqueoCuadreService
                 anulacionesCount = CInt(SumarDecimal(conn, "SELECT COUNT(*) FROM ventas WHERE date(fecha)=@f AND lower(COALESCE(estado,''))='anulada'", key))
             End Using
         Catch ex As Exception
+            Throw
         End Try
         Return Calcular(saldoInicial, ingresosEfec, egresosCaja, efectivoContado, ingresosTransf, creditosDia, egresosExternos, anulacionesCount)
     End Function
