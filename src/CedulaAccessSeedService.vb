@@ -76,8 +76,8 @@ Public NotInheritable Class CedulaAccessSeedService
                           res)
             End Using
 
-            ' Ok is True even when a table was skipped by SeedTabla's silent Catch.
-            res.Ok = True
+            ' Ok is False when SeedTabla could not finish a table; ErrorMsg tells why.
+            res.Ok = (res.ErrorMsg = "")
             Return res
         Catch ex As Exception
             res.Ok = False
@@ -90,8 +90,8 @@ Public NotInheritable Class CedulaAccessSeedService
                                  accessTabla As String, accessNombreCol As String, _
                                  sqliteTabla As String, res As SeedResult)
         ' Any error, such as a missing table or a failing ALTER, abandons the rest of this
-        ' table only. Rows already updated keep their uuid, and the counters keep what was
-        ' counted so far.
+        ' table only and is kept in res.ErrorMsg. Rows already updated keep their uuid, and the
+        ' counters keep what was counted so far.
         Try
             ' ----- Paso 1: asegurar columna sync_uuid -----
             Dim tuvoEstaColumnaAntes As Boolean =
@@ -159,7 +159,7 @@ Public NotInheritable Class CedulaAccessSeedService
                 End Using
             Next
         Catch ex As Exception
-            ' No-op : graceful si alguna tabla todavia no existe.
+            res.ErrorMsg = ex.Message
         End Try
     End Sub
 
