@@ -262,8 +262,8 @@ Public Class DualWriteService
 
     ''' <summary>
     ''' INSERT INTO Egresos → INSERT INTO egresos
-    ''' Access: INSERT INTO Egresos(IDArqueo, Fecha, Hora, Total, Detallado)
-    ''' SQLite: INSERT INTO egresos (fecha, total, concepto) VALUES (...)
+    ''' Access: INSERT INTO Egresos (ID, Pago, Fecha, Total, Metodo)
+    ''' SQLite: INSERT INTO egresos (fecha, total, concepto, legacy_access_id) VALUES (...)
     ''' </summary>
     Private Function TransformEgreso(sql As String) As String
         Try
@@ -277,8 +277,8 @@ Public Class DualWriteService
             Dim fecha = CleanValue(list(2))
             Dim total = CleanValue(list(3))
 
-            Return $"INSERT OR IGNORE INTO egresos (fecha, total, concepto) " &
-                   $"VALUES ('{Escape(fecha)}', {Numero(total)}, 'Egreso migrado #{Escape(idArqueo)}')"
+            Return $"INSERT OR IGNORE INTO egresos (fecha, total, concepto, legacy_access_id) " &
+                   $"VALUES ('{Escape(fecha)}', {Numero(total)}, 'Egreso migrado #{Escape(idArqueo)}', '{Escape(idArqueo)}')"
         Catch
             Return Nothing
         End Try
@@ -371,6 +371,7 @@ Public Class DualWriteService
 
     ''' <summary>
     ''' UPDATE Egresos SET Total = X, Concepto = 'Y' WHERE ID = Z
+    ''' Updates the egresos row whose legacy_access_id is Z, as TransformEgreso stores it.
     ''' </summary>
     Private Function TransformUpdateEgresos(sql As String) As String
         Try
@@ -389,7 +390,7 @@ Public Class DualWriteService
             ' When neither concepto nor total is found, no statement is produced, and the caller
             ' counts a skip.
             If sets.Count = 0 Then Return Nothing
-            Return $"UPDATE egresos SET {String.Join(", ", sets)} WHERE id = {accessId}"
+            Return $"UPDATE egresos SET {String.Join(", ", sets)} WHERE legacy_access_id = {accessId}"
         Catch
             Return Nothing
         End Try
