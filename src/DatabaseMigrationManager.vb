@@ -39,18 +39,25 @@ Public Class DatabaseMigrationManager
             ' A missing source throws inside the Try, so the failure is still recorded in
             ' history and False is returned. The backup made next is written beside the Access
             ' file, not into the BackupService folder, so it is never pruned. A failed backup
-            ' does not stop the copy.
+            ' does not stop the migration.
             If Not File.Exists(accessPath) Then
                 Throw New FileNotFoundException($"Base de datos Access no encontrada: {accessPath}")
             End If
             
-            ' CREAR RESPALDO Y COPIAR ARCHIVO DIRECTAMENTE
+            ' CREAR RESPALDO Y MIGRAR LAS TABLAS
             
             ' Crear respaldo del archivo Access original
             CreateBackup(accessPath)
             
-            ' Copiar archivo Access directamente a la ubicación de SQLite
-            File.Copy(accessPath, sqlitePath, True)
+            ' Migrar las tablas del archivo Access al esquema SQLite y resolver sus referencias;
+            ' una tabla con error o filas omitidas cuenta como migración fallida
+            Dim migracion As New CallaviaFullMigrationService()
+            Dim tablasConError As Integer = 0
+            AddHandler migracion.TableError, Sub(tabla, mensaje) tablasConError += 1
+            If Not migracion.MigrateAll(accessPath, accessPath, sqlitePath).Result OrElse tablasConError > 0 OrElse
+               Not migracion.ResolveReferences(sqlitePath, accessPath, accessPath).Result Then
+                Throw New InvalidOperationException($"No se pudo migrar a SQLite: {accessPath}")
+            End If
             
             ' Registrar migración exitosa
             RegisterMigration("AccessToSQLite", accessPath, sqlitePath, True)
