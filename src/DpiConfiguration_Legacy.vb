@@ -83,11 +83,12 @@ Module DpiConfiguration_Legacy
 
                 ' Hipótesis 2: Formulario diseñado en DPI 150%
                 Dim hipotesis150 As New System.Drawing.SizeF()
-                ' At 144 DPI, a 1590×1419 form gives a 100% hypothesis of 1060×946 (redondez 0)
-                ' and a 150% hypothesis of about 706.67×630.67 (redondez about 0.67), so the 100%
-                ' hypothesis wins.
-                hipotesis150.Width = (SF.Width / ((DPI / 96) * 1.5))
-                hipotesis150.Height = (SF.Height / ((DPI / 96) * 1.5))
+                ' The size is taken as the 150% size at any DPI, so its 100% size is a third
+                ' smaller. At 96 DPI a 1590×1419 form gives 1590×1419 (redondez 0) against
+                ' 1060×946 (redondez 0), a tie that keeps the 100% hypothesis. At 144 DPI both
+                ' hypotheses give 1060×946, and the form stays at 1590×1419.
+                hipotesis150.Width = (SF.Width / 1.5)
+                hipotesis150.Height = (SF.Height / 1.5)
 
                 ' Evaluar cuál hipótesis produce números más "redondos"
                 Dim redondez100 As Single = Math.Abs(hipotesis100.Width - Math.Round(hipotesis100.Width)) +
