@@ -164,8 +164,10 @@ Public Class ApiConnectionManager
     Public Sub SetGlobalTimeout(timeout As Integer)
         Try
             For Each kvp In _connections
-                ' The value is in seconds and reaches only per-URL clients, not pooled ones.
-                kvp.Value.Timeout = TimeSpan.FromSeconds(timeout)
+                ' The value is in seconds and reaches only per-URL clients, not pooled ones. A
+                ' client that has sent a request cannot take a new timeout, so each is replaced
+                ' by a new client for the same address; one already handed out keeps the old.
+                _connections(kvp.Key) = New HttpClient() With {.BaseAddress = kvp.Value.BaseAddress, .Timeout = TimeSpan.FromSeconds(timeout)}
             Next
         Catch ex As Exception
         End Try
