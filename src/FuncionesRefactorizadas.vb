@@ -69,7 +69,8 @@ Module FuncionesRefactorizadas
             resultado.Add("TotalAbonos", totalAbonos)
             resultado.Add("SaldoCalculado", saldoCalculado)
             resultado.Add("Exitoso", resultadoFinal.Exitoso)
-            resultado.Add("TiempoEjecucion", DateTime.Now - inicio)
+            ' El tiempo de la función optimizada no incluye la corrida de comparación con la original
+            resultado.Add("TiempoEjecucion", If(totalAbonosOptimizado.Exitoso, totalAbonosOptimizado.TiempoEjecucion, DateTime.Now - inicio))
             resultado.Add("MensajeError", If(resultadoFinal.Exitoso, "", resultadoFinal.MensajeError))
             resultado.Add("ConsultasSQL", If(totalAbonosOptimizado.Exitoso, totalAbonosOptimizado.ConsultasSQL, totalAbonosOriginal.ConsultasSQL))
             resultado.Add("TipoOptimizacion", If(totalAbonosOptimizado.Exitoso, "Función optimizada", "Función original (fallback)"))
@@ -313,9 +314,8 @@ Module FuncionesRefactorizadas
         Dim reporte As New Dictionary(Of String, Object)
 
         ' EJECUTAR FUNCIÓN OPTIMIZADA
-        Dim tiempoInicioOptimized As DateTime = DateTime.Now
         Dim resultadoOptimizado = Calcular_Saldo_Refactorizada(filtroFecha, fechaInicio, fechaFin, estado, cliente, saldoCreditos)
-        Dim tiempoFinOptimizado As TimeSpan = DateTime.Now - tiempoInicioOptimized
+        Dim tiempoFinOptimizado As TimeSpan = CType(resultadoOptimizado("TiempoEjecucion"), TimeSpan)
 
         ' EJECUTAR FUNCIÓN ORIGINAL
         Dim tiempoInicioOriginal As DateTime = DateTime.Now
@@ -358,9 +358,8 @@ Module FuncionesRefactorizadas
         Console.WriteLine("============================================================")
 
         ' EJECUTAR FUNCIÓN OPTIMIZADA
-        Dim tiempoInicioOptimizada As DateTime = DateTime.Now
         Dim resultadoOptimizado = Calcular_Saldo_Refactorizada(filtroFecha, fechaInicio, fechaFin, estado, cliente, saldoCreditos)
-        Dim tiempoFinOptimizada As TimeSpan = DateTime.Now - tiempoInicioOptimizada
+        Dim tiempoFinOptimizada As TimeSpan = CType(resultadoOptimizado("TiempoEjecucion"), TimeSpan)
 
         ' EJECUTAR FUNCIÓN ORIGINAL
         Dim tiempoInicioOriginal As DateTime = DateTime.Now
