@@ -194,7 +194,7 @@ Partial Public Class FrmVentas
 
                                 Instruccion = "UPDATE Insumos SET "
                                 Instruccion = Instruccion + "Inventario = Inventario - " & _Cantidad.ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
-                                Instruccion = Instruccion + "WHERE Insumo = '" & _Insumo & "' "
+                                Instruccion = Instruccion + "WHERE Insumo = '" & _Insumo.Replace("'", "''") & "' "
                                 Fun_Ejecutar_Consulta("Datos")
 
                             Next
@@ -267,7 +267,7 @@ Partial Public Class FrmVentas
 
                                     Instruccion = "UPDATE Insumos SET "
                                     Instruccion = Instruccion + "Inventario = Inventario - " & (Cantidad * _Cantidad).ToString(System.Globalization.CultureInfo.InvariantCulture) & " "
-                                    Instruccion = Instruccion + "WHERE Insumo = '" & _Insumo & "' "
+                                    Instruccion = Instruccion + "WHERE Insumo = '" & _Insumo.Replace("'", "''") & "' "
                                     Fun_Ejecutar_Consulta("Datos")
                                 Next
 

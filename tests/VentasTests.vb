@@ -141,12 +141,14 @@ Public Class VentasTests
     End Sub
 
     ' Una cantidad con decimales (coma de es-CO) se suma a la linea de la mesa y la venta descuenta la receta; un
-    ' producto con apostrofe tambien se registra.
+    ' producto con apostrofe, y su insumo, tambien se registra.
     <Fact>
     Public Sub Cantidad_con_decimales_se_suma_y_se_registra()
         Preparar()
         Try
             Ejecutar("Datos", "INSERT INTO Productos (Producto, Precio, Inventario_Directo, Grupo) VALUES ('Pony''s', 2000, False, '')")
+            Ejecutar("Datos", "INSERT INTO Insumos (Insumo, Inventario_Directo, Inventario) VALUES ('Malta''s', False, 10)")
+            Ejecutar("Datos", "INSERT INTO Insumos_Asignados (Producto, Insumo, Cantidad) VALUES ('Pony''s', 'Malta''s', 1)")
             Llenar_Cmb_Productos()
             Dim frm = Abrir("Mesa06")
             Agregar(frm, "Hamburguesa", "1")
@@ -157,6 +159,7 @@ Public Class VentasTests
             Assert.True("32000" = Valor("Registros", "SELECT SUM(Total) FROM Ingresos"), Diagnostico())
             Assert.Equal("0", Valor("Datos", "SELECT COUNT(*) FROM Mesa WHERE Mesa = 'Mesa06'"))
             Assert.Equal("7,5", Valor("Datos", "SELECT Inventario FROM Insumos WHERE Insumo = 'Pan'"))
+            Assert.Equal("9", Valor("Datos", "SELECT Inventario FROM Insumos WHERE Insumo = 'Malta''s'"))
         Finally
             Entorno.Cerrar()
         End Try
