@@ -342,6 +342,7 @@ Public Class VentasTests
             frm = Abrir("Mesa04")
             Agregar(frm, "Gaseosa", "1")
             PagarCon("Transferencia", "")
+            Entorno.Impresos(DateTime.Now, 0) ' la primera venta termina de imprimir antes de contar las de la segunda
             Dim desde = DateTime.Now
             frm.Registrar.PerformClick()
             Assert.Equal("3000", Valor("Registros", "SELECT SUM(Total) FROM Ingresos WHERE Estado = 'Transferencia'"))
