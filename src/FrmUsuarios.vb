@@ -1454,7 +1454,7 @@ Public Class FrmUsuarios
             End If
 
             ' UpdateAsync busca la fila por el nombre cargado: un nombre editado se guarda aparte
-            If txtUsername.Text.Trim() <> _currentUser.Username Then
+            If Not String.Equals(txtUsername.Text.Trim(), _currentUser.Username) Then
                 Await DependencyContainer.Instance.Resolve(Of DatabaseConnectionService)().ExecuteCommandWithFallbackAsync("UPDATE Usuarios SET Nombre = @Nuevo WHERE Nombre = @Nombre", New Dictionary(Of String, Object) From {{"@Nuevo", txtUsername.Text.Trim()}, {"@Nombre", _currentUser.Username}})
                 _currentUser.Username = txtUsername.Text.Trim()
             End If

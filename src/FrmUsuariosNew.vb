@@ -838,7 +838,7 @@ Public Class FrmUsuariosNew
             End If
 
             ' Si se ingresó contraseña, validar confirmación
-            If Not _isEditMode Then
+            If Not _isEditMode OrElse (txtPassword.Text <> "****" AndAlso txtPassword.Text <> "") Then
                 If String.IsNullOrWhiteSpace(txtPasswordConfirm.Text) Then
                     MessageBox.Show("La confirmación de contraseña es requerida", "Validación", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     txtPasswordConfirm.Focus()
@@ -1383,7 +1383,7 @@ Public Class FrmUsuariosNew
             End If
 
             ' UpdateAsync busca la fila por el nombre cargado: un nombre editado se guarda aparte
-            If txtUsername.Text.Trim() <> _currentUser.Username Then
+            If Not String.Equals(txtUsername.Text.Trim(), _currentUser.Username) Then
                 Await DependencyContainer.Instance.Resolve(Of DatabaseConnectionService)().ExecuteCommandWithFallbackAsync("UPDATE Usuarios SET Nombre = @Nuevo WHERE Nombre = @Nombre", New Dictionary(Of String, Object) From {{"@Nuevo", txtUsername.Text.Trim()}, {"@Nombre", _currentUser.Username}})
                 _currentUser.Username = txtUsername.Text.Trim()
             End If

@@ -570,6 +570,7 @@ Public Class AdminTests
         Assert.Equal("Rosa", usuariosNew.txtUsername.Text)
         usuariosNew.txtUsername.Text = "Rosalia"
         usuariosNew.txtPassword.Text = "nueva456"
+        usuariosNew.txtPasswordConfirm.Text = "nueva456"
         usuariosNew.dgvPermissions.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Tag) = "VIS_TOTALES").Cells("colAccess").Value = True
         Entorno.Dialogos.Clear()
         usuariosNew.btnSave.PerformClick()
