@@ -1453,11 +1453,7 @@ Public Class FrmUsuarios
                 Throw New Exception("No se pudieron actualizar los datos del usuario")
             End If
 
-            ' UpdateAsync busca la fila por el nombre cargado: un nombre editado se guarda aparte
-            If Not String.Equals(txtUsername.Text.Trim(), _currentUser.Username) Then
-                Await DependencyContainer.Instance.Resolve(Of DatabaseConnectionService)().ExecuteCommandWithFallbackAsync("UPDATE Usuarios SET Nombre = @Nuevo WHERE Nombre = @Nombre", New Dictionary(Of String, Object) From {{"@Nuevo", txtUsername.Text.Trim()}, {"@Nombre", _currentUser.Username}})
-                _currentUser.Username = txtUsername.Text.Trim()
-            End If
+            Await SaveUsernameAsync(_currentUser, txtUsername.Text.Trim())
 
         Catch ex As Exception
             Throw
@@ -1472,6 +1468,13 @@ Public Class FrmUsuarios
         {"AJUST_ARQUEO", "Ajustes_Arqueo"}, {"MOD_ARQUEOS", "Modificar_Arqueos"}, {"VIS_TOTALES", "Visualizar_Totales"},
         {"VIS_COSTOS", "Visualizar_Costos"}, {"EGR_INVENTARIADOS", "Egresos_Inventariados"}, {"VIS_ARQUEO", "Visualizar_Arqueo"},
         {"MOD_REFRIGERIOS", "Modificar_Refrigerios"}, {"MOD_ASIGNACIONES", "Modificar_Asignaciones"}}
+
+    ' UpdateAsync busca la fila por el nombre cargado: un nombre editado se guarda aparte
+    Friend Shared Async Function SaveUsernameAsync(user As User, nombre As String) As Task
+        If String.Equals(nombre, user.Username) Then Return
+        Await DependencyContainer.Instance.Resolve(Of DatabaseConnectionService)().ExecuteCommandWithFallbackAsync("UPDATE Usuarios SET Nombre = @Nuevo WHERE Nombre = @Nombre", New Dictionary(Of String, Object) From {{"@Nuevo", nombre}, {"@Nombre", user.Username}})
+        user.Username = nombre
+    End Function
 
     Friend Shared Async Function SavePermissionsAsync(username As String, permissions As List(Of String)) As Task
         Dim parameters As New Dictionary(Of String, Object)

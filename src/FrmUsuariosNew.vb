@@ -1382,11 +1382,7 @@ Public Class FrmUsuariosNew
                 Throw New Exception("No se pudieron actualizar los datos del usuario")
             End If
 
-            ' UpdateAsync busca la fila por el nombre cargado: un nombre editado se guarda aparte
-            If Not String.Equals(txtUsername.Text.Trim(), _currentUser.Username) Then
-                Await DependencyContainer.Instance.Resolve(Of DatabaseConnectionService)().ExecuteCommandWithFallbackAsync("UPDATE Usuarios SET Nombre = @Nuevo WHERE Nombre = @Nombre", New Dictionary(Of String, Object) From {{"@Nuevo", txtUsername.Text.Trim()}, {"@Nombre", _currentUser.Username}})
-                _currentUser.Username = txtUsername.Text.Trim()
-            End If
+            Await FrmUsuarios.SaveUsernameAsync(_currentUser, txtUsername.Text.Trim())
 
             Console.WriteLine($"✅ Usuario actualizado correctamente: {_currentUser.Username}")
 
